@@ -1,0 +1,5 @@
+Option Strict On
+Option Explicit On
+
+Friend NotInheritable Class Settings
+End Class
