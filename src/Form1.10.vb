@@ -9,10 +9,6 @@ Partial Public Class Form1
     '            debut des  constantes
     '--------------------------------------------------------------------------------------------------------------
 
-    ''' <summary>
-    ''' Row offset of the exchange poles file inside the file block: 4 + 10 gives row 14.
-    ''' </summary>
-    Const decalage_lignes_parameters_files As Integer = 10
     '--------------------------------------------------------------------------------------------------------------
     '            debut des  Variables
     '--------------------------------------------------------------------------------------------------------------

@@ -4,7 +4,6 @@ Imports Microsoft.VisualBasic.FileIO
 
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
-    Const decalage_lignes_parameters_files As Integer = 10
 
     Public Sub Charge_les_variables_des_scenarios_csv_fait()
         '##### tab scenarios simu files

@@ -632,7 +632,7 @@ Partial Public Class Form1
                     'si 1 noeud est un noeud spécifique de correspondance VL-Main et TC
                     'son coût potentiel devient celui de la correspondance en mode VL depuis la zone d'origne du trajet
                     For row_i_noeud = 1 To row_max_noeud
-                        If noeud(row_i_noeud).noeud_existe = True Then
+                        If Nodes(row_i_noeud).noeud_existe = True Then
                             If noeud_est_correspondance_VP_TC_ou_TC_VP(row_i_noeud, scenario_i) = True Then
 
                                 ' Nodes still at cout_gen_trajet_max were not reached by the first
@@ -659,7 +659,7 @@ Partial Public Class Form1
                 If link_ouvert_au_sub_parent(scenario_i, row_link_i, type_sub_parent_i) = True Then
                     ' Links leaving a zone are kept only at the origin zone, so no path can pass
                     ' through another zone as an intermediate node. Zone rows double as node rows.
-                    If noeud(noeud_row_depart_du_row_link(row_link_i)).est_une_zone = False Or noeud_row_depart_du_row_link(row_link_i) = row_zone_depart Then
+                    If Nodes(noeud_row_depart_du_row_link(row_link_i)).est_une_zone = False Or noeud_row_depart_du_row_link(row_link_i) = row_zone_depart Then
                         troncon_a_utilise(row_link_i) = True
                     End If
                 End If

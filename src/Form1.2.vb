@@ -3,7 +3,6 @@ Imports System.Drawing.Text
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Const decalage_lignes_parameters_files As Int32 = 10
 
     'variables globales pour tester les erreurs dans le fichier des liens - json
 

@@ -6,7 +6,6 @@ Partial Public Class Form1
 
 #Region "Variables globales"
 
-    Const decalage_lignes_parameters_files As Integer = 10 'C est un decalage pour taille police de maniere a ne pas écrire le nom des params sur la ligne du numéro de noeud...
 
 
 

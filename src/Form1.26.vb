@@ -11,8 +11,6 @@ Partial Public Class Form1
 #Region "Déclaration des variables globales"
 
 
-    Const decalage_lignes_parameters_files As Integer = 10
-    Const premiere_ligne_du_tab_scenarios As Integer = 10 + 17
 
 
 

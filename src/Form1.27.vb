@@ -11,7 +11,6 @@ Partial Public Class Form1
 #Region "                  ..............Déclaration des variables partagées "
 
 
-    Const decalage_lignes_parameters_files As Integer = 10
     '..........Indices pour scanner les lignes de tableaux ou dans les structures
 
     '..........Pour lire les temps de simu

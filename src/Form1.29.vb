@@ -7,7 +7,6 @@ Partial Public Class Form1
 
 #Region "Déclarations des variables"
 
-    Const decalage_lignes_parameters_files As Integer = 10
 
 #End Region ' Déclarations des variables
 

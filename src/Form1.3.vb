@@ -7,6 +7,9 @@ Imports System.Windows.Forms
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
+    ' Delegate of the work queued on the UI thread with BeginInvoke (Button6_Click).
+    Delegate Sub WorkerAction()
+
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Form1))

@@ -2,7 +2,6 @@ Imports System.IO
 Partial Public Class Form1
     Inherits Form
 
-    Const decalage_lignes_parameters_files As Integer = 10
 
     ''' <summary>
     ''' Writes the whole map to fichier, replacing any earlier file. The layers are written in this

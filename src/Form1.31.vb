@@ -7,7 +7,6 @@ Partial Public Class Form1
 
 #Region "Initialisation des variables"
 
-    Const decalage_lignes_parameters_files As Integer = 10
 
 #End Region ' Initialisation des variables
 

@@ -1,10 +1,6 @@
 Partial Public Class Form1
     Inherits Form
 
-    ''' <summary>
-    ''' This is both the legend step (10, 20 … 120) and the horizontal offset of node labels.
-    ''' </summary>
-    Const decalage_lignes_parameters_files As Integer = 10
 
     ''' <summary>
     ''' Writes the flow map of one tree to the file. Drawing order matters because SVG paints later

@@ -7,7 +7,6 @@ Imports System.Math
 Partial Public Class Form1
 	Inherits System.Windows.Forms.Form
 
-    Const decalage_lignes_parameters_files As Integer = 10
 
     ''' <summary>
     ''' SVG paints in file order, so the write order is the layering: red bands, grey bands, legend,

@@ -12,10 +12,6 @@ Partial Public Class Form1
 
     'Variables spécifiques à la création de la map de zooplan
 
-    ''' <summary>
-    ''' The value is both the step of the legend counter and the multiplier for its row spacing.
-    ''' </summary>
-    Const decalage_lignes_parameters_files As Integer = 10
     'Variables spécifiques à la création de la map de zooplan
 
 #End Region 'Déclaration des variables

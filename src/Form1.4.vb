@@ -20,18 +20,12 @@ Partial Public Class Form1
     ' for Batch file copy  
 
     ' Full file addresses in the different folders of the application
-    Public adresse_complete_reseau_geojson As String
-    Public adresse_complete_zones_geojson As String
 
     ' file  addresses in the different folders of the application
-    Public adresse_locale_reseau_geojson As String
-    Public adresse_locale_zones_geojson As String
 
     Private Const extension_csv As String = ".csv" ' file extension
 
     ' file names without extension
-    Public file_name_avec_extension_zones_geojson As String
-    Public file_name_avec_extension_noeuds_de_correspondance_geojson As String
 
     ' Run identifier and date
 
@@ -45,10 +39,6 @@ Partial Public Class Form1
     ''' Holds 40. It is used as the row that receives the line stipple code.
     ''' </summary>
     Private Const demi_largeur_trait_legende_40 As Integer = 40
-    ''' <summary>
-    ''' Holds 10. It is used as the row of the network file address.
-    ''' </summary>
-    Private Const decalage_lignes_parameters_files As Integer = 10
 
     ' array declaration with string type to store the parameters and inputs
 

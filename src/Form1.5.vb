@@ -8,11 +8,9 @@ Partial Public Class Form1
 
     Private Const nombre_max_de_reseaux_const As Integer = 24
     Private Const nombre_max_de_scenarios_const As Integer = 41
-    Private Const nbre_de_lignes_du_file_parameter As Integer = 312 + 68
     Private Const nbre_col_supp_du_tableau_links As Integer = 30
     Private Const demi_largeur_17 As Integer = 50
     Private Const longueur_ligne_de_separation_dans_les_tabs As Integer = 740
-    Private Const decalage_lignes_parameters_files As Integer = 10
     Private Const premiere_ligne_du_tab_scenarios As Integer = 27
     Private Const premiere_ligne_du_tab_vehicles As Integer = 172
     Private Const premiere_ligne_du_tab_link_categories As Integer = 224

@@ -7,15 +7,8 @@ Partial Public Class Form1
 #Region "Chantier Declaration variables"
 
     ' Variables déclarées afin de créer / tester les dossiers directory des résultats / output
-    Public adresse_complete_du_fichier_parameters_csv As String        ' Correspond à la réponse de utilisateur en plus du répertoire de base de l'application
-    Public adresse_locale_du_fichier_parameters_csv As String           ' Correspond à la réponse de utilisateur
 
     ' Variables déclarées Afin d'afficher la date et l'heure (dans display debug) et de calculer "écoulé" et "estimé"
-    ''' <summary>
-    ''' Every reader and writer of the parameters sheet uses this fixed size of 380 rows by 20
-    ''' columns.
-    ''' </summary>
-    Private Const nbre_de_lignes_du_file_parameter As Integer = 380
     Private Const extension_geojson As String = ".geojson"
 
     ' Variables déclarées liées aux paramétrages

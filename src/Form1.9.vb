@@ -3,7 +3,6 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Const decalage_lignes_parameters_files As Integer = 10
 
     ''' <summary>
     ''' Counts commas, semicolons and dots lying outside double quotes across the whole file. Each
