@@ -1,0 +1,26 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Class StartAndLoadTests
+    <Fact>
+    Public Sub Start_shows_the_window_and_builds_the_tab_panels()
+        ProgramSession.Run(
+            Sub(s)
+                Assert.True(s.Window.Visible)
+                Assert.Equal("Vers 1.408 mars 2026", s.Window.Controls.Find("Label_version", True)(0).Text)
+                Assert.True(s.Window.dynamicPanel_Parameters_Files_1.Controls.Count > 10)
+                Assert.True(s.Window.dynamicPanel_Curves_6.Controls.Count > 10)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Load_without_parameters_file_creates_an_empty_one_and_warns()
+        Dim folder = Path.Combine(Application.StartupPath, "_Q-Traf_parameters")
+        If Directory.Exists(folder) Then Directory.Delete(folder, True)
+        Dim session = ProgramSession.Run(Sub(s) s.Click("Button_Load_parameters"))
+        Assert.Equal(0L, New FileInfo(Path.Combine(folder, "parameters.csv")).Length)
+        Assert.Contains(session.Messages, Function(m) m.Contains("There is no ""parameters.csv"" file"))
+        Assert.Contains(session.Messages, Function(m) m.Contains("Some invalid parameters"))
+        Assert.False(session.Window.parameters_checked_and_ok_bool)
+        Directory.Delete(folder, True)
+    End Sub
+End Class
