@@ -33,7 +33,7 @@ Partial Public Class Form1
                 Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "Matrix n° " & CStr(row_veh_matrice_trips_i) & " de " & nom_horizon_mat_as_string(scenario_i) & " - " _
                                                                & type_input_trips_mode(row_veh_matrice_trips_i).name_as_string & " (" & prefixe_nom_fichier_matrice & "_" & nom_horizon_mat_as_string(scenario_i) & "_" _
                                                                & type_input_trips_mode(row_veh_matrice_trips_i).name_as_string & "_" & periode_hpm_hps_jo_as_string & ".geojson)")
-                file_name_avec_extension_matrix_geojson = adresse_complete_trip_matrices_folder & "\" & "_" & prefixe_nom_fichier_matrice & nom_horizon_mat_as_string(scenario_i) & "_" _
+                file_name_avec_extension_matrix_geojson = adresse_complete_trip_matrices_folder & "\" & prefixe_nom_fichier_matrice & "_" & nom_horizon_mat_as_string(scenario_i) & "_" _
                                                       & type_input_trips_mode(row_veh_matrice_trips_i).name_as_string & "_" & periode_hpm_hps_jo_as_string & extension_geojson
 
                 ' Row count is (zones + extra)² + 5 with 15 columns. For example, 10 zones and 2

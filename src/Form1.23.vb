@@ -444,11 +444,11 @@ Partial Public Class Form1
                     End If
 
                     'debit
-                    If debits_uvp_link(scenario_de_comparaison_pour_delta, 0, row_link_i) > seuil_affichage_des_variations_en_debit_min Or debits_uvp_link(scenario_de_comparaison_pour_delta, 0, row_link_i) > seuil_affichage_des_variations_en_debit_min Then
+                    If debits_uvp_link(scenario_de_comparaison_pour_delta, 0, row_link_i) > seuil_affichage_des_variations_en_debit_min Or debits_uvp_link(scenario_i, 0, row_link_i) > seuil_affichage_des_variations_en_debit_min Then
 
-                        ' For the text labels, the delta counts only where the comparison flow
-                        ' exceeds the minimum-flow threshold. Otherwise it is 0 and both labels
-                        ' are null.
+                        ' For the text labels, the delta counts only where the comparison or the
+                        ' current flow exceeds the minimum-flow threshold. Otherwise it is 0 and
+                        ' both labels are null.
                         pipo_double_2 = debits_uvp_link(scenario_i, 0, row_link_i) - debits_uvp_link(scenario_de_comparaison_pour_delta, 0, row_link_i)
                     Else
                         pipo_double_2 = 0
@@ -470,11 +470,11 @@ Partial Public Class Form1
                         ligne_as_string = ligne_as_string & "null"
                     End If
 
-                    If debits_uvp_link(scenario_de_comparaison_pour_delta, 0, row_link_i) > seuil_affichage_des_variations_en_debit_min Or debits_uvp_link(scenario_de_comparaison_pour_delta, 0, row_link_i) > seuil_affichage_des_variations_en_debit_min Then
+                    If (debits_uvp_link(scenario_de_comparaison_pour_delta, 0, row_link_i) > seuil_affichage_des_variations_en_debit_min Or debits_uvp_link(scenario_i, 0, row_link_i) > seuil_affichage_des_variations_en_debit_min) And debits_uvp_link(scenario_de_comparaison_pour_delta, 0, row_link_i) > 0 Then
 
                         ' Percentage change relative to the comparison flow: 800 to 1000 uvp gives
-                        ' 200 / 800 × 100 = 25, shown as "+ 25 %". The divisor is above the
-                        ' threshold, so it is non-zero when the threshold is zero or more.
+                        ' 200 / 800 × 100 = 25, shown as "+ 25 %". A flow new in this scenario
+                        ' has no comparison flow to divide by, and gets no percentage.
                         pipo_double_2 = debits_uvp_link(scenario_i, 0, row_link_i) - debits_uvp_link(scenario_de_comparaison_pour_delta, 0, row_link_i)
                         pipo_double_2 /= debits_uvp_link(scenario_de_comparaison_pour_delta, 0, row_link_i)
                         pipo_double_2 *= 100
