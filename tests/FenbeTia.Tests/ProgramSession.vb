@@ -55,3 +55,41 @@ Public Class ProgramSession
         Pump(200)
     End Sub
 End Class
+
+''' <summary>
+''' The program's root is the folder of the running executable (here the test host's); the example
+''' data set is laid there as the README says, and taken away after each test.
+''' </summary>
+Public Class ExampleRoot
+    Implements IDisposable
+    Public Shared ReadOnly Root As String = Application.StartupPath
+    Private Shared ReadOnly Source As String = Path.Combine(Path.GetDirectoryName(New Uri(GetType(ExampleRoot).Assembly.CodeBase).LocalPath), "example")
+
+    Public Sub New()
+        Dispose()
+        For Each file In Directory.GetFiles(Source, "*", SearchOption.AllDirectories)
+            Dim target = Path.Combine(Root, file.Substring(Source.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            IO.File.Copy(file, target, True)
+        Next
+    End Sub
+
+    Public Function PathOf(relativePath As String) As String
+        Return Path.Combine(Root, relativePath)
+    End Function
+
+    ' Rewrites one cell (row, column, from 1) of the example's parameters file.
+    Public Sub SetParameter(row As Integer, column As Integer, value As String)
+        Dim lines = IO.File.ReadAllLines(PathOf("_Q-Traf_parameters/parameters.csv"))
+        Dim cells = lines(row - 1).Split(","c)
+        cells(column - 1) = If(value = "", "", """" & value & """")
+        lines(row - 1) = String.Join(",", cells)
+        IO.File.WriteAllLines(PathOf("_Q-Traf_parameters/parameters.csv"), lines)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each folder In {"_Q-Traf_parameters", "_traffic_model_data", "_out_results"}
+            If Directory.Exists(PathOf(folder)) Then Directory.Delete(PathOf(folder), True)
+        Next
+    End Sub
+End Class

@@ -23,4 +23,19 @@ Public Class StartAndLoadTests
         Assert.False(session.Window.parameters_checked_and_ok_bool)
         Directory.Delete(folder, True)
     End Sub
+
+    <Fact>
+    Public Sub Load_reads_checks_and_shows_the_example_parameters()
+        Using data As New ExampleRoot()
+            Dim session = ProgramSession.Run(
+                Sub(s)
+                    s.Click("Button_Load_parameters")
+                    Assert.Equal("_traffic_model_data/links.geojson", s.Window.Controls.Find("Tab_control_010_002", True)(0).Text)
+                    Assert.Contains("Run number : 1", s.Window.Controls.Find("TextBox_text_log_AhAh", True)(0).Text)
+                End Sub)
+            Assert.Empty(session.Messages)
+            Assert.True(session.Window.parameters_checked_and_ok_bool)
+            Assert.Equal(2, session.Window.nbre_de_scenarios)
+        End Using
+    End Sub
 End Class
