@@ -550,12 +550,12 @@ Partial Public Class Form1
         End Function
 
         ''' <summary>
-        ''' Splits on '\' only: "C:\a\b.csv" gives "b.csv", and a path ending in '\' gives "".
+        ''' Splits on '\' and '/': "C:\a\b.csv" gives "b.csv", and a path ending in '\' gives "".
         ''' </summary>
         Public Function Recupere_le_nom_du_fichier_avec_extension_depuis_l_adresse_complete(ByVal nom_fichier_complet As String) As String
             nom_fichier_local = nom_fichier_complet
-            While nom_fichier_local.Contains("\")
-                position_du_separateur_de_dossier_dans_la_chaine = nom_fichier_local.IndexOf("\"c)
+            While nom_fichier_local.Contains("\") Or nom_fichier_local.Contains("/")
+                position_du_separateur_de_dossier_dans_la_chaine = nom_fichier_local.IndexOfAny({"\"c, "/"c})
                 nom_fichier_local = nom_fichier_local.Substring(position_du_separateur_de_dossier_dans_la_chaine + 1, nom_fichier_local.Length - (position_du_separateur_de_dossier_dans_la_chaine + 1))
             End While
             Recupere_le_nom_du_fichier_avec_extension_depuis_l_adresse_complete = nom_fichier_local
