@@ -410,7 +410,8 @@ Partial Public Class Form1
         Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "")
         Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "Diameter of the network between zones : " & CStr(diametre_du_reseau) & " links (shortest paths between x 1,5 et x 2,7)")
 
-
+        ' With no existing zone the diameter stays 0, so nb_max_loop is 0 too.
+        nb_max_loop = 3 * diametre_du_reseau
     End Sub
 
     Public Sub Declaration_Redim_des_variables_matrices_et_autres()

@@ -258,6 +258,7 @@ Partial Public Class Form1
         List_links_identiques()
         Calcul_et_affiche_le_temps_de_calcul_estime()  ' Entame le calcul du temps estimé
         Nombre_de_troncons_vers_et_depuis_noeuds() ' Compte le nombre de troncons entrant et sortant à chaque noeud
+        Calcul_de_la_dimension_brute_du_reseau_a_refaire() ' Diamètre brut du réseau entre zones, et nb_max_loop = 3 x diamètre
         ' This timestamp is taken after the node counts but before the parameter checks and
         ' connector association, so those steps count as data preparation, not loading.
         la_date_epoch_2_fin_chargement_des_donnees = Microsoft.VisualBasic.Timer
