@@ -5,6 +5,9 @@
 Public Class ProgramSession
     Public ReadOnly Messages As New List(Of String)
     Public Window As Form1
+    ' Given a window that the program opened, answers it (a dialog, a help window) and returns True;
+    ' the windows it leaves are closed.
+    Public Answer As Func(Of Form, Boolean) = Function(f) False
 
     Public Shared Function Run(body As Action(Of ProgramSession)) As ProgramSession
         Dim session As New ProgramSession()
@@ -20,6 +23,8 @@ Public Class ProgramSession
                     Pump(400)
                     body(session)
                     closer.Stop()
+                    session.Answer = Function(f) False
+                    session.CloseOtherForms()
                     session.Window.Close()
                 Catch ex As Exception
                     failure = ex
@@ -42,7 +47,7 @@ Public Class ProgramSession
 
     Private Sub CloseOtherForms()
         For Each open As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If open IsNot Window Then
+            If Not TypeOf open Is Form1 AndAlso Not Answer(open) Then
                 Dim textField = open.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                 Messages.Add(open.Text & " | " & If(textField Is Nothing, "", CStr(textField.GetValue(open))))
                 open.Close()
@@ -53,6 +58,32 @@ Public Class ProgramSession
     Public Sub Click(buttonName As String)
         CType(Window.Controls.Find(buttonName, True)(0), Button).PerformClick()
         Pump(200)
+    End Sub
+
+    Public Function Find(controlName As String) As Control
+        Return Window.Controls.Find(controlName, True)(0)
+    End Function
+
+    ' A click on a label (help labels, folder icons) or any control, through its Click handlers.
+    Public Shared Sub ClickOn(target As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {EventArgs.Empty})
+    End Sub
+
+    ' Answers the next file or folder dialog with a path, as a user choosing it and pressing Open or OK.
+    Public Sub ChooseInNextDialog(chosenPath As String)
+        Answer = Function(dialog)
+                     Dim owner = dialog.GetType().GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                     If owner Is Nothing Then Return False
+                     Answer = Function(f) False
+                     Dim picker = owner.GetValue(dialog)
+                     If TypeOf picker Is FolderBrowserDialog Then
+                         CType(picker, FolderBrowserDialog).SelectedPath = chosenPath
+                     Else
+                         dialog.Controls.OfType(Of ComboBox)().Last(Function(c) c.GetType() Is GetType(ComboBox)).Text = chosenPath
+                     End If
+                     dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open" Or b.Text = "OK").PerformClick()
+                     Return True
+                 End Function
     End Sub
 End Class
 
