@@ -21,7 +21,7 @@ Partial Public Class Form1
         Dim row_du_noeud_de_la_coord As New Dictionary(Of String, Integer)
         Dim cle_coord_as_string As String, x_str As String = "", y_str As String = ""
         Dim x_dble, y_dble, x_precedent_dble, y_precedent_dble, longueur_polyligne_dble, valeur_dble As Double
-        Dim row_du_noeud_trouve, id_categorie_int, row_category_connecteur, sens_du_connecteur, col_du_reseau, row_noeud_du_pole As Integer
+        Dim row_du_noeud_trouve, extremite_i, x_noeud_int, y_noeud_int, id_categorie_int, row_category_connecteur, sens_du_connecteur, col_du_reseau, row_noeud_du_pole As Integer
 
         Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "")
         Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "------------- (NETWORK) LINKS --------------------------------")
@@ -336,26 +336,24 @@ Partial Public Class Form1
             ' Noeuds : ends with equal metre-cut coordinates share a node. Only network nodes are
             ' searched, so an end lying on a zone point still gets its own network node. New
             ' nodes take the ids id_max_zone + 1, + 2, ...
-            cle_coord_as_string = coord_du_link_X1 & " " & coord_du_link_Y1
-            If Not row_du_noeud_de_la_coord.TryGetValue(cle_coord_as_string, row_du_noeud_trouve) Then
-                row_i_en_cours_noeud = row_i_en_cours_noeud + 1
-                provisoire_row_noeud_x_qgis(row_i_en_cours_noeud) = coord_du_link_X1
-                provisoire_row_noeud_y_qgis(row_i_en_cours_noeud) = coord_du_link_Y1
-                provisoire_id_noeud_du_noeud_row(row_i_en_cours_noeud) = id_max_zone + row_i_en_cours_noeud - row_max_zone
-                row_du_noeud_de_la_coord.Add(cle_coord_as_string, row_i_en_cours_noeud)
-                row_du_noeud_trouve = row_i_en_cours_noeud
-            End If
-            noeud_row_depart_du_row_link(row_link_i) = row_du_noeud_trouve
-            cle_coord_as_string = coord_du_link_X2 & " " & coord_du_link_Y2
-            If Not row_du_noeud_de_la_coord.TryGetValue(cle_coord_as_string, row_du_noeud_trouve) Then
-                row_i_en_cours_noeud = row_i_en_cours_noeud + 1
-                provisoire_row_noeud_x_qgis(row_i_en_cours_noeud) = coord_du_link_X2
-                provisoire_row_noeud_y_qgis(row_i_en_cours_noeud) = coord_du_link_Y2
-                provisoire_id_noeud_du_noeud_row(row_i_en_cours_noeud) = id_max_zone + row_i_en_cours_noeud - row_max_zone
-                row_du_noeud_de_la_coord.Add(cle_coord_as_string, row_i_en_cours_noeud)
-                row_du_noeud_trouve = row_i_en_cours_noeud
-            End If
-            noeud_row_arrivee_du_row_link(row_link_i) = row_du_noeud_trouve
+            For extremite_i = 1 To 2
+                x_noeud_int = If(extremite_i = 1, coord_du_link_X1, coord_du_link_X2)
+                y_noeud_int = If(extremite_i = 1, coord_du_link_Y1, coord_du_link_Y2)
+                cle_coord_as_string = x_noeud_int & " " & y_noeud_int
+                If Not row_du_noeud_de_la_coord.TryGetValue(cle_coord_as_string, row_du_noeud_trouve) Then
+                    row_i_en_cours_noeud = row_i_en_cours_noeud + 1
+                    provisoire_row_noeud_x_qgis(row_i_en_cours_noeud) = x_noeud_int
+                    provisoire_row_noeud_y_qgis(row_i_en_cours_noeud) = y_noeud_int
+                    provisoire_id_noeud_du_noeud_row(row_i_en_cours_noeud) = id_max_zone + row_i_en_cours_noeud - row_max_zone
+                    row_du_noeud_de_la_coord.Add(cle_coord_as_string, row_i_en_cours_noeud)
+                    row_du_noeud_trouve = row_i_en_cours_noeud
+                End If
+                If extremite_i = 1 Then
+                    noeud_row_depart_du_row_link(row_link_i) = row_du_noeud_trouve
+                Else
+                    noeud_row_arrivee_du_row_link(row_link_i) = row_du_noeud_trouve
+                End If
+            Next
         Next
 
         ' Counts must be present in every scenario. This runs before the access loops below,
