@@ -562,9 +562,9 @@ Partial Public Class Form1
         End Function
         Public Function Recupere_l_adresse_locale_du_fichier_avec_extension_depuis_l_adresse_complete(ByVal adresse_fichier_complete_local As String) As String
             ' The path must start with folder_de_l_application_et_folder_root & "\". Only that
-            ' length is skipped, the prefix itself is not compared, and a shorter path makes
-            ' Substring throw.
-            adresse_locale_local = adresse_fichier_complete_local.Substring((folder_de_l_application_et_folder_root & "\").Length)
+            ' length is skipped, the prefix itself is not compared; a shorter path (the "0" that a
+            ' cancelled folder picker stores) is returned as it is.
+            adresse_locale_local = If(adresse_fichier_complete_local.Length < (folder_de_l_application_et_folder_root & "\").Length, adresse_fichier_complete_local, adresse_fichier_complete_local.Substring((folder_de_l_application_et_folder_root & "\").Length))
             Recupere_l_adresse_locale_du_fichier_avec_extension_depuis_l_adresse_complete = adresse_locale_local
         End Function
         Public Function Recupere_le_nom_du_fichier_ss_extension_depuis_l_adresse_complete(ByVal nom_fichier_complet As String) As String

@@ -149,6 +149,21 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
+    Public Sub Cancel_in_the_matrices_folder_picker_keeps_the_window_and_stores_0_for_Load_to_report()
+        Using data As New ExampleRoot()
+            ProgramSession.Run(
+                Sub(s)
+                    s.Click("Button_Load_parameters")
+                    ' No answer is given, so the dialog is closed as by Cancel.
+                    ProgramSession.ClickOn(s.Window.dynamicPanel_Parameters_Files_1.Controls.OfType(Of Label)().Single(Function(l) l.Image IsNot Nothing AndAlso CInt(l.Tag) = 18))
+                    Assert.True(s.Window.Visible)
+                    Assert.Equal("0", s.Window.var_array_parameters_string(19, 2))
+                    Assert.Equal("0", s.Find("Tab_control_019_002").Text)
+                End Sub)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Credits_and_Notice_show_their_messages()
         Dim session = ProgramSession.Run(
             Sub(s)
