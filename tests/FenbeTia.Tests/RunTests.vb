@@ -52,7 +52,7 @@ Public Class RunTests
     Public Sub Run_on_the_example_writes_the_results_with_the_flows_computed_by_hand()
         Assert.Contains(run.Session.Messages, Function(m) m.Contains("Calculations completed"))
         Assert.True(File.Exists(Path.Combine(run.Results, "parameters_run_2.csv")))
-        Assert.Single(Directory.GetFiles(run.Results, "log_run_2_*.txt"))
+        Assert.DoesNotContain("Length max of path", File.ReadAllText(Directory.GetFiles(run.Results, "log_run_2_*.txt").Single()))
         Assert.True(File.Exists(Path.Combine(run.Results, "global_results", "general_results_run_2.csv")))
         Assert.Equal(Scenario1, run.Flows("car_Scen1_Net_Base_mat_2025_APH_run2.geojson"))
         ' Network 2 closes B-C (links 3, 4): 1<->2 traffic moves to B-E-C (links 7 to 10).
