@@ -247,29 +247,16 @@ a_bout_de_i:
         For row_link_i = 1 To row_max_link_dont_connecteurs
             debits_tv_link(scenario_i, 0, row_link_i) = coeff_a_dble * debits_tv_link(scenario_i, 0, row_link_i)
             debits_uvp_link(scenario_i, 0, row_link_i) = coeff_a_dble * debits_uvp_link(scenario_i, 0, row_link_i)
-            For row_veh_matrice_trips_i = 1 To row_max_matrices_trips_input_utilisees
-                If type_input_trips_mode(row_veh_matrice_trips_i).la_matrice_existe = True Then
-                    If le_fichier_matrice_existe(row_veh_matrice_trips_i) = True Then
-                        For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
-                            If sub_mode_parent_autorise_dans_la_matrice(row_veh_matrice_trips_i, type_sub_parent_i) = True Then
-                                debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, row_link_i) = coeff_a_dble * debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, row_link_i)
-                            End If
-                        Next
-                    End If
-                End If
+            ' Each array is scaled once per iteration; a sub-class that no matrix uses has 0 flow.
+            For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
+                debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, row_link_i) = coeff_a_dble * debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, row_link_i)
             Next
             If creer_les_fichiers_arbo_0_1_2 > 0 Then
                 For row_arbo_i = 1 To nombre_d_arbo
-                    For row_veh_matrice_trips_i = 1 To row_max_matrices_trips_input_utilisees
-                        If type_input_trips_mode(row_veh_matrice_trips_i).la_matrice_existe = True Then
-                            If le_fichier_matrice_existe(row_veh_matrice_trips_i) = True Then
-                                debits_tv_link(scenario_i, row_arbo_i, row_link_i) = coeff_a_dble * debits_tv_link(scenario_i, row_arbo_i, row_link_i)
-                                debits_uvp_link(scenario_i, row_arbo_i, row_link_i) = coeff_a_dble * debits_uvp_link(scenario_i, row_arbo_i, row_link_i)
-                                For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
-                                    debits_mode_veh_output_link(type_sub_parent_i, scenario_i, row_arbo_i, row_link_i) = coeff_a_dble * debits_mode_veh_output_link(type_sub_parent_i, scenario_i, row_arbo_i, row_link_i)
-                                Next
-                            End If
-                        End If
+                    debits_tv_link(scenario_i, row_arbo_i, row_link_i) = coeff_a_dble * debits_tv_link(scenario_i, row_arbo_i, row_link_i)
+                    debits_uvp_link(scenario_i, row_arbo_i, row_link_i) = coeff_a_dble * debits_uvp_link(scenario_i, row_arbo_i, row_link_i)
+                    For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
+                        debits_mode_veh_output_link(type_sub_parent_i, scenario_i, row_arbo_i, row_link_i) = coeff_a_dble * debits_mode_veh_output_link(type_sub_parent_i, scenario_i, row_arbo_i, row_link_i)
                     Next
                 Next
             End If

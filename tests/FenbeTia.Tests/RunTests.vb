@@ -92,8 +92,26 @@ Public Class RunOptionTests
             ' With_arbo is 1 on links 1 and 2.
             Assert.Equal({"arbo_Scen1_Net_Base_mat_2025_APH_run2_car_link_1.geojson", "arbo_Scen1_Net_Base_mat_2025_APH_run2_car_link_2.geojson"},
                          Directory.GetFiles(Path.Combine(run.Results, "arbo_links", "arbo_links_car"), "*Scen1*").Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+            ' The arbo layer of link 1 gives that link its own flow, cars and trucks.
+            Dim arboFlow = Function(mode As String) Regex.Match(File.ReadAllText(Path.Combine(run.Results, "arbo_links", "arbo_links_" & mode, $"arbo_Scen1_Net_Base_mat_2025_APH_run2_{mode}_link_1.geojson")), """row"": 1, ""Q"": (\d+)").Groups(1).Value
+            Assert.Equal(run.Flows("car_Scen1_Net_Base_mat_2025_APH_run2.geojson")(0), $"1: {arboFlow("car")} {arboFlow("truck")}")
             Dim calibrated = run.Data.PathOf("_traffic_model_data/matrices_csv/adjusted_matrix_csv/mat_2025_car_APH.csv")
             Assert.True(File.Exists(calibrated))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub A_third_trip_type_on_the_car_sub_class_keeps_the_classes_adding_up_to_all_vehicles()
+        Using run As New ExampleRun()
+            run.Start(Sub(d)
+                          d.SetParameter(208, 2, "carbus") : d.SetParameter(208, 3, "100") : d.SetParameter(208, 4, "1")
+                          File.Copy(d.PathOf("_traffic_model_data/matrices_csv/mat_2025_car_APH.csv"), d.PathOf("_traffic_model_data/matrices_csv/mat_2025_carbus_APH.csv"))
+                      End Sub)
+            Dim links = Regex.Matches(File.ReadAllText(Path.Combine(run.Results, "links_flows", "all_veh_Scen1_Net_Base_mat_2025_APH_run2.geojson")), """Flow_TV_all"": (\d+),.*?""Class_car"": (\d+), ""Class_truck"": (\d+)")
+            Assert.Equal(14, links.Count)
+            For Each link As Match In links
+                Assert.Equal(CInt(link.Groups(1).Value), CInt(link.Groups(2).Value) + CInt(link.Groups(3).Value))
+            Next
         End Using
     End Sub
 
