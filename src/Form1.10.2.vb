@@ -166,10 +166,9 @@ Partial Public Class Form1
                     For Me.row_zone_depart = 1 To Me.row_max_zone
                         If zone_existe_row(row_zone_depart) Then
                             For Me.row_zone_arrivee = 1 To Me.row_max_zone
-                                If zone_existe_row(row_zone_arrivee) Then
-                                    ' Diagonal pairs are checked here too. Since
-                                    ' existence_chemin_od is never True on the diagonal, any
-                                    ' intrazonal trips are reported as having no path. Every
+                                If zone_existe_row(row_zone_arrivee) AndAlso row_zone_depart <> row_zone_arrivee Then
+                                    ' Diagonal pairs are skipped, since existence_chemin_od is
+                                    ' never True on the diagonal. Every
                                     ' existing matrix is checked, whatever its type, against
                                     ' existence_chemin_od as last filled.
                                     If Not Me.existence_chemin_od(Me.scenario_i, row_zone_depart, row_zone_arrivee) Then
