@@ -52,7 +52,7 @@ Partial Public Class Form1
         multiple_col = 2
         cell_string = var_array_parameters_string(ligne_0_du_tab + 6, multiple_col)
         If Cell_pas_vide(cell_string) Then
-            If Not File.Exists(cell_string) Then
+            If Not File.Exists(folder_de_l_application_et_folder_root + "\" + cell_string) Then
                 Proc_warning_non_critical_without_termination("Invalid file " + cell_string)
                 parameters_checked_and_ok_bool = False
             End If
@@ -64,7 +64,7 @@ Partial Public Class Form1
         multiple_col = 2
         cell_string = var_array_parameters_string(ligne_0_du_tab + 8, multiple_col)
         If Cell_pas_vide(cell_string) Then
-            If Not File.Exists(cell_string) Then
+            If Not File.Exists(folder_de_l_application_et_folder_root + "\" + cell_string) Then
                 Proc_warning_non_critical_without_termination("Invalid file : " + cell_string)
                 parameters_checked_and_ok_bool = False
             End If
@@ -80,7 +80,7 @@ Partial Public Class Form1
         cell_string = var_array_parameters_string(ligne_0_du_tab + decalage_lignes_parameters_files, multiple_col)
         If Cell_pas_vide(cell_string) Then
             avec_pole_d_echange = True
-            If Not File.Exists(cell_string) Then
+            If Not File.Exists(folder_de_l_application_et_folder_root + "\" + cell_string) Then
                 Proc_warning_non_critical_without_termination("Invalid file : " + cell_string)
             End If
         Else
@@ -90,7 +90,7 @@ Partial Public Class Form1
         multiple_col = 2
         cell_string = var_array_parameters_string(ligne_0_du_tab + 15, multiple_col)
         If Cell_pas_vide(cell_string) Then
-            If Not System.IO.Directory.Exists(cell_string) Then
+            If Not System.IO.Directory.Exists(folder_de_l_application_et_folder_root + "\" + cell_string) Then
                 Proc_warning_non_critical_without_termination("Invalid folder : " + cell_string)
                 parameters_checked_and_ok_bool = False
             End If
@@ -102,7 +102,7 @@ Partial Public Class Form1
         multiple_col = 2
         cell_string = var_array_parameters_string(ligne_0_du_tab + 17, multiple_col)
         If Cell_pas_vide(cell_string) Then
-            If Not System.IO.Directory.Exists(cell_string) Then
+            If Not System.IO.Directory.Exists(folder_de_l_application_et_folder_root + "\" + cell_string) Then
                 Proc_warning_non_critical_without_termination("Invalid folder : " + cell_string)
                 parameters_checked_and_ok_bool = False
             End If
@@ -199,7 +199,7 @@ Partial Public Class Form1
             If var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col) <> "" Then
 
                 multiple_col = 3
-                If Cell_est_integer_entre_bornes_incluses(var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col), 0, decalage_lignes_parameters_files) = False Then
+                If Cell_pas_vide(var_array_parameters_string(ligne_0_du_tab + 7 + ligne, 2)) Then
 
                     multiple_col = 2
                     cell_string = var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col)
@@ -372,7 +372,7 @@ Partial Public Class Form1
 
             ' The format test lets "0" through as an integer in 0..2, so this numeric range test
             ' still rejects it: "0" gives 0 < 0.5 and warns, while "1,5" or "2" pass both tests.
-            If cell_string < 0.5 Or cell_string > 2 Then
+            If Recupere_un_double_decimal_a_partir_d_une_cell_string(cell_string) < 0.5 Or Recupere_un_double_decimal_a_partir_d_une_cell_string(cell_string) > 2 Then
                 Proc_warning_non_critical_without_termination("Invalid power value for the weight of each iteration in ""Calculation""")
                 parameters_checked_and_ok_bool = False
             End If

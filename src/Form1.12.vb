@@ -68,9 +68,8 @@ Partial Public Class Form1
         ReDim cout_total_de_l_iteration_double(Nbre_d_iterations_max)
 
         multiple_col = 2
-        ' CDbl has no empty-cell check here. The cell must hold a number in the current culture's
-        ' format, otherwise the conversion throws.
-        power_weight_of_i = CDbl(var_array_parameters_string(ligne_0_du_tab - 238 + 242, multiple_col))
+        ' Part 4 has checked the cell; a point or a comma is read as the decimal separator.
+        power_weight_of_i = Recupere_un_double_decimal_a_partir_d_une_cell_string(var_array_parameters_string(ligne_0_du_tab - 238 + 242, multiple_col))
 
         multiple_col = 2
         tps_en_s_de_parcours_min_d_un_troncon_a_vide = Function_recupere_integer_strict_positif_cell_line_col_du_param(ligne_0_du_tab - 238 + 244, multiple_col)
@@ -96,7 +95,7 @@ Partial Public Class Form1
         cout_correspondance_entre_VP_et_TC_en_MaP_2sens_indifferencie = Function_recupere_integer_strict_positif_cell_line_col_du_param(ligne_0_du_tab - 238 + 255, multiple_col)
 
         multiple_col = 2
-        ' The same rule as for power_weight_of_i applies: an empty or non-numeric cell makes CDbl
+        ' CDbl reads the cell in the current culture's format: an empty or non-numeric cell makes it
         ' throw.
         tolerance_cout_gen_parcours_troncon = CDbl(var_array_parameters_string(ligne_0_du_tab - 238 + 256, multiple_col))
 
