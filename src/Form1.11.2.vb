@@ -66,7 +66,7 @@ Partial Public Class Form1
                 ' leaving link.
                 If sub_mode_de_debut_du_trajet = 0 Then
                     For type_sub_parent_i = 1 To nbr_of_sub_parent_modes
-                        If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_TC Then
+                        If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_TC And sub_mode_parent_autorise_dans_la_matrice(num_veh_matrice_trips_i, type_sub_parent_i) Then
                             If link_ouvert_au_sub_parent(scenario_i, zone(row_zone_depart).row_troncon_partant, type_sub_parent_i) Then
                                 potentiel_du_row_noeud_depuis_O(noeud_row_de_la_zone_row_zone(row_zone_depart), type_sub_parent_i) = 0
                                 sub_mode_de_debut_du_trajet = type_sub_parent_i

@@ -519,12 +519,11 @@ Partial Public Class Form1
 
                 Next
 
-                ' If no VL sub-mode can leave the origin, a transit sub-mode whose link from the
-                ' origin is open becomes the start mode. This test checks the parent flag and the
-                ' open link, not sub_mode_parent_autorise_dans_la_matrice.
+                ' If no VL sub-mode can leave the origin, a transit sub-mode allowed in the matrix
+                ' whose link from the origin is open becomes the start mode.
                 If sub_mode_de_debut_du_trajet = 0 Then
                     For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
-                        If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_TC = True Then
+                        If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_TC = True AndAlso sub_mode_parent_autorise_dans_la_matrice(row_veh_matrice_trips_i, type_sub_parent_i) = True Then
                             'c'est un mode TC
                             If link_ouvert_au_sub_parent(scenario_i, zone(row_zone_depart).row_troncon_partant, type_sub_parent_i) = True Then
 
