@@ -316,7 +316,7 @@ Partial Public Class Form1
 
                         ' Only the upper bound is tested. When the test fails the trip type keeps
                         ' la_matrice_existe = True but gets no allowed modes and no type flags.
-                        If row_sub_parent_et_autorisation_1 > row_max_of_sub_parent_modes Or row_sub_parent_et_autorisation_2 > row_max_of_sub_parent_modes Then
+                        If row_sub_parent_et_autorisation_1 > row_max_of_sub_parent_modes OrElse row_sub_parent_et_autorisation_2 > row_max_of_sub_parent_modes OrElse type_sub_parent_link_autorization_veh(row_sub_parent_et_autorisation_1).row_parent > row_max_parent_type_modes OrElse type_sub_parent_link_autorization_veh(row_sub_parent_et_autorisation_2).row_parent > row_max_parent_type_modes Then
                             Proc_warning_non_critical_without_termination("There is a vehicle_trip_type without a valid vehicle_sub_parent_types_and_link_autorization")
                         Else
                             'In the sub_mode_parent_autorise_dans_la_matrice() 2nd dimension, the row index corresponds to sub_parent_types_and_link_autorization row
@@ -375,8 +375,8 @@ Partial Public Class Form1
         LinkIndex = 0
         ' Scans rows 228 to 278 (223 + 4 + 1..51). A blank id cell leaves NodeIndex at its
         ' previous value, so blank rows do not end the scan; it stops after the first id of 0 or
-        ' below, or after 51 rows. Ids 1 to 9 are counted here although the loop on 421 stores
-        ' only ids above 9.
+        ' below, or after 51 rows. Only ids above 9 are counted, as the loop on 421 stores only
+        ' those.
         Do
             LinkIndex += 1
 
@@ -385,7 +385,7 @@ Partial Public Class Form1
             If Cell_pas_vide(cell_string) Then
                 NodeIndex = CInt(cell_string)
 
-                If NodeIndex > 0 Then nbre_categories += 1
+                If NodeIndex > 9 Then nbre_categories += 1
                 If NodeIndex > id_max_categories Then id_max_categories = NodeIndex
             End If
         Loop While LinkIndex < nbre_max_category And NodeIndex > 0
