@@ -41,6 +41,7 @@ Partial Public Class Form1
                                 For row_link_de_calage = 1 To nombre_total_de_points_de_calage
                                     link_de_calage_flux_od(row_zone_depart, row_zone_arrivee, row_link_de_calage) = link_de_calage_flux_od(row_zone_depart, row_zone_arrivee, row_link_de_calage) - link_step1_iteration_de_calage_flux_od(step_affectation - 1, row_zone_depart, row_zone_arrivee, row_link_de_calage)
                                 Next
+                                Exit For
                             End If
                         Next
                     End If
@@ -150,6 +151,7 @@ Partial Public Class Form1
                                                 ' or +10/100 = +0.1, so the tested value is 90 or
                                                 ' 110.
                                                 valeur_a_troquer = Math.Sqrt(matrices_type_veh_input_calee(i, j))
+                                                If pipo_1 = 1 And valeur_a_troquer >= matrices_type_veh_input_calee(i, j) Then Continue For
                                                 If pipo_1 = 1 Then coeff_d_augmentation_de_l_OD_1 = (-1 * valeur_a_troquer) / matrices_type_veh_input_calee(i, j)
                                                 If pipo_1 = 2 Then coeff_d_augmentation_de_l_OD_1 = (valeur_a_troquer) / matrices_type_veh_input_calee(i, j)
                                                 nbre_pts_de_calage_concernes_par_l_OD_1 = 0
@@ -228,6 +230,7 @@ Partial Public Class Form1
                                                             ' coefficients 5/100 = 0.05 and 5/25 = 0.2.
                                                             valeur_a_troquer = Math.Sqrt(matrices_type_veh_input_calee(i, j))
                                                             If Math.Sqrt(matrices_type_veh_input_calee(k, l)) < valeur_a_troquer Then valeur_a_troquer = Math.Sqrt(matrices_type_veh_input_calee(k, l))
+                                                            If valeur_a_troquer >= matrices_type_veh_input_calee(k, l) Then Continue For
                                                             coeff_d_augmentation_de_l_OD_1 = (valeur_a_troquer) / matrices_type_veh_input_calee(i, j)
                                                             coeff_d_augmentation_de_l_OD_2 = (valeur_a_troquer) / matrices_type_veh_input_calee(k, l)
                                                             nbre_pts_de_calage_concernes_par_l_OD_1 = 0

@@ -110,6 +110,7 @@ Partial Public Class Form1
                                         ' gives a step of 10, a coefficient of -0.1 or +0.1, and a
                                         ' trial value of 90 or 110.
                                         valeur_a_troquer = Math.Sqrt(matrices_type_veh_input_calee(LinkIndex, ZoneIndex))
+                                        If TempOne = 1 And valeur_a_troquer >= matrices_type_veh_input_calee(LinkIndex, ZoneIndex) Then Continue For
 
                                         ' The first trial lowers the cell and the second raises
                                         ' it. If the lowering is kept, the raise is then tried
@@ -220,6 +221,7 @@ Partial Public Class Form1
                                                         If Math.Sqrt(matrices_type_veh_input_calee(k, L)) < valeur_a_troquer Then
                                                             valeur_a_troquer = Math.Sqrt(matrices_type_veh_input_calee(k, L))
                                                         End If
+                                                        If valeur_a_troquer >= matrices_type_veh_input_calee(k, L) Then Continue For
 
 
                                                         coeff_d_augmentation_de_l_OD_1 = valeur_a_troquer / matrices_type_veh_input_calee(LinkIndex, ZoneIndex)
