@@ -30,7 +30,7 @@ Partial Public Class Form1
         For row_zone_depart = 1 To row_max_zone
             If zone_existe_row(row_zone_depart) = True Then
                 For row_zone_arrivee = 1 To row_max_zone
-                    If zone_existe_row(row_zone_arrivee) = True Then
+                    If row_zone_depart <> row_zone_arrivee AndAlso zone_existe_row(row_zone_arrivee) = True Then
                         For num_veh_matrice_trips_i = 1 To nbr_of_matrices_trips_input_utilisees
                             If type_input_trips_mode(num_veh_matrice_trips_i).la_matrice_existe = True Then
                                 If step_affectation = 1 Then total_flux_matrice_restant_a_affecter_apres_l_iteration_pour_type_veh_input(num_veh_matrice_trips_i) = total_flux_matrice_restant_a_affecter_apres_l_iteration_pour_type_veh_input(num_veh_matrice_trips_i) + matrices_type_veh_input(num_veh_matrice_trips_i, row_zone_depart, row_zone_arrivee)
@@ -468,7 +468,7 @@ Partial Public Class Form1
         Next type_sub_parent_i
 
         'Calcul des IK : Indice de Kilométré parcouru----------------------------------------------------------------------------
-        If longueur_voies_reseau_en_km(scenario_i) > 0 Then IK_voie(scenario_i) = CInt(dist_totale_parcourue_en_km_TV(scenario_i) / (longueur_voies_reseau_en_km(scenario_i) / 1000))
+        If longueur_voies_reseau_en_km(scenario_i) > 0 Then IK_voie(scenario_i) = CInt(dist_totale_parcourue_en_km_TV(scenario_i) / longueur_voies_reseau_en_km(scenario_i))
 
         ' Vehicle-km travelled per km of lane. For example, 12000 over 40 gives 300; CInt rounds
         ' halves to even. When the length is 0, the division is skipped and the previous value is
