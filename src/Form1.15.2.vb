@@ -51,27 +51,35 @@ Partial Public Class Form1
             End If
 
 
-            ' One column is appended per sub-mode flagged parent_PL, then one per sub-mode flagged
-            ' parent_TC, in sub-mode order. The column count therefore depends on the sub-mode
-            ' table.
+            ' One column sums the sub-modes flagged parent_VL, then one sums the sub-modes flagged
+            ' parent_PL. Each sub-mode flow is rounded before summing, and non-positive flows are
+            ' left out.
+            pipo_int_2 = 0
+            For type_sub_parent_i = 1 To nbr_of_sub_parent_modes
+                If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_VL Then
+                    If debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, i) > 0 Then
+                        pipo_int_2 = pipo_int_2 + CInt(Math.Round(debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, i)))
+                    End If
+                End If
+            Next
+            If pipo_int_2 > 0 Then
+                ligne_as_string = ligne_as_string + ";" + CStr(pipo_int_2)
+            Else
+                ligne_as_string = ligne_as_string + ";" + ""
+            End If
+            pipo_int_2 = 0
             For type_sub_parent_i = 1 To nbr_of_sub_parent_modes
                 If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_PL Then
                     If debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, i) > 0 Then
-                        ligne_as_string = ligne_as_string + ";" + CStr(CInt(Math.Round(debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, i))))
-                    Else
-                        ligne_as_string = ligne_as_string + ";" + ""
+                        pipo_int_2 = pipo_int_2 + CInt(Math.Round(debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, i)))
                     End If
                 End If
             Next
-            For type_sub_parent_i = 1 To nbr_of_sub_parent_modes
-                If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_TC Then
-                    If debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, i) > 0 Then
-                        ligne_as_string = ligne_as_string + ";" + CStr(CInt(Math.Round(debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, i))))
-                    Else
-                        ligne_as_string = ligne_as_string + ";" + ""
-                    End If
-                End If
-            Next
+            If pipo_int_2 > 0 Then
+                ligne_as_string = ligne_as_string + ";" + CStr(pipo_int_2)
+            Else
+                ligne_as_string = ligne_as_string + ";" + ""
+            End If
 
 
             ' This column always reads the count stored for scenario 1 of link_2_suite, whatever
