@@ -117,12 +117,12 @@ Partial Public Class Form1
                             id_noeud_depart = array_du_fichier_txt_data_input(4 + ligne, 1)
                             ' Only ids that passed the node checks above are used. Rows and
                             ' columns of other ids stay at 0.
-                            If noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_depart) = True Then
+                            If id_noeud_depart <= num_id_noeud_max AndAlso noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_depart) = True Then
                                 row_zone_depart = Nodes(row_noeud_du_id_noeud(id_noeud_depart)).row_zone
                                 For colonne = 0 To row_max_zone + taille_supp_de_fichier_matrice - 5
                                     If Cell_pas_vide(array_du_fichier_txt_data_input(1, 4 + colonne)) = True Then
                                         id_noeud_arrivee = array_du_fichier_txt_data_input(1, 4 + colonne)
-                                        If noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_arrivee) = True Then
+                                        If id_noeud_arrivee <= num_id_noeud_max AndAlso noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_arrivee) = True Then
                                             row_zone_arrivee = Nodes(row_noeud_du_id_noeud(id_noeud_arrivee)).row_zone
 
                                             ' Intrazonal trips are skipped and stay 0, which is

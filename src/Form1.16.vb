@@ -126,11 +126,11 @@ Partial Public Class Form1
                             id_noeud_depart = CInt(array_du_fichier_txt_data_input(1 + ligne, 2))
                             ' Relies on the flags set by the first pass. Only ids confirmed there
                             ' as existing zone nodes are mapped to a zone row.
-                            If noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_depart) Then
+                            If id_noeud_depart <= num_id_noeud_max AndAlso noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_depart) Then
                                 row_zone_depart = Nodes(row_noeud_du_id_noeud(id_noeud_depart)).row_zone
                                 If Cell_pas_vide(array_du_fichier_txt_data_input(1 + ligne, 4)) Then
                                     id_noeud_arrivee = CInt(array_du_fichier_txt_data_input(1 + ligne, 4))
-                                    If noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_arrivee) Then
+                                    If id_noeud_arrivee <= num_id_noeud_max AndAlso noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_arrivee) Then
                                         row_zone_arrivee = Nodes(row_noeud_du_id_noeud(id_noeud_arrivee)).row_zone
                                         ' Intrazonal trips are never stored and stay at 0.
                                         If row_zone_depart <> row_zone_arrivee Then
