@@ -252,6 +252,7 @@ Partial Public Class Form1
 			System.IO.File.Delete(fichier)
 		End If
 		Dim objWriter_01 As New System.IO.StreamWriter(fichier)
+		Try
 
 		En_tete_du_fichier_svg_inkscape(objWriter_01, fichier)
 
@@ -460,7 +461,9 @@ Partial Public Class Form1
 		ligne_as_string = "</svg>"
 		objWriter_01.WriteLine(ligne_as_string)
 
-		objWriter_01.Close()
+		Finally
+			objWriter_01.Close()
+		End Try
 	End Sub
 
 End Class
