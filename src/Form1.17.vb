@@ -40,15 +40,19 @@ Partial Public Class Form1
                                 noeud_row_xx_atteint(row_i_noeud) = False
                             Next
 
-                            ' Reach flags are reset once per origin, not per destination, so later
-                            ' destinations continue from nodes already reached. A destination
-                            ' reached during an earlier search ends its loop after one pass with
-                            ' loop_i = 1. Zone rows double as node rows here.
+                            ' Reach flags are reset here and again for each destination, so every
+                            ' search starts from the origin alone and loop_i counts its own
+                            ' sweeps. Zone rows double as node rows here.
                             noeud_row_xx_atteint(row_zone_depart) = True
 
                             For row_zone_arrivee = 1 To row_max_zone
 
                                 If (row_zone_depart <> row_zone_arrivee) And (zone_existe_row(row_zone_arrivee) = True) Then
+
+                                    For row_i_noeud = 1 To row_max_noeud
+                                        noeud_row_xx_atteint(row_i_noeud) = False
+                                    Next
+                                    noeud_row_xx_atteint(row_zone_depart) = True
 
                                     loop_i = 0
 
