@@ -22,6 +22,7 @@ Partial Public Class Form1
         End If
 
         Dim objWriter = New System.IO.StreamWriter(fichier)
+        Try
 
         ' The header has to be written before any element so every line and text lands inside the
         ' svg written by it.
@@ -300,7 +301,9 @@ Partial Public Class Form1
         objWriter.WriteLine(ligne_as_string)
 
         'on referme
-        objWriter.Close()
+        Finally
+            objWriter.Close()
+        End Try
 
 
     End Sub
@@ -320,6 +323,7 @@ Partial Public Class Form1
         End If
 
         Dim objWriter = New System.IO.StreamWriter(fichier)
+        Try
         En_tete_du_fichier_svg_inkscape(objWriter, fichier)
 
         'tracé des troncons
@@ -601,7 +605,9 @@ Partial Public Class Form1
         objWriter.WriteLine(ligne_as_string)
 
         'on referme
-        objWriter.Close()
+        Finally
+            objWriter.Close()
+        End Try
 
 
     End Sub
