@@ -9,7 +9,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Writes an SVG map of the current scenario, scenario_i, using flows in uvp (index 0 of
     ''' debits_uvp_link). Any existing file at the path is replaced. The order is: header, legend,
-    ''' link strokes, flow labels, node circles. The tv routine below has the same layout, so a
+    ''' link strokes, flow labels, node circles, node numbers, zone labels. The tv routine below has the same layout, so a
     ''' change here must be mirrored there.
     ''' </summary>
     Public Sub Dessin_du_reseau_des_charges_et_cond_circ_uvp(ByVal fichier As String)
@@ -23,6 +23,7 @@ Partial Public Class Form1
             System.IO.File.Delete(fichier)
         End If
         Dim stream_writer_sortie As New System.IO.StreamWriter(fichier)
+        Try
 
         Call En_tete_du_fichier_svg_inkscape(stream_writer_sortie, fichier)
 
@@ -308,6 +309,7 @@ Partial Public Class Form1
                     ligne_as_string = ligne_as_string & " font-size=" & ControlChars.Quote & taille_texte_numero_noeud & "px"
                     ligne_as_string = ligne_as_string & ControlChars.Quote & ">"
                     ligne_as_string = ligne_as_string & CInt(id) & "</text>"
+                    stream_writer_sortie.WriteLine(ligne_as_string)
                 End If
             End If
         Next id
@@ -320,6 +322,7 @@ Partial Public Class Form1
                     ligne_as_string = ligne_as_string & " stroke=" & ControlChars.Quote & "grey" & ControlChars.Quote
                     ligne_as_string = ligne_as_string & " font-size=" & ControlChars.Quote & taille_texte & "px" & ControlChars.Quote & ">"
                     ligne_as_string = ligne_as_string & "Zone " & CStr(j) & "</text>"
+                    stream_writer_sortie.WriteLine(ligne_as_string)
 
                 End If
             End If
@@ -327,7 +330,9 @@ Partial Public Class Form1
 
         ligne_as_string = "</svg>"
         stream_writer_sortie.WriteLine(ligne_as_string)
-        stream_writer_sortie.Close()
+        Finally
+            stream_writer_sortie.Close()
+        End Try
 
     End Sub
 
@@ -345,6 +350,7 @@ Partial Public Class Form1
             System.IO.File.Delete(fichier)
         End If
         Dim stream_writer_sortie As New System.IO.StreamWriter(fichier)
+        Try
 
         Call En_tete_du_fichier_svg_inkscape(stream_writer_sortie, fichier)
 
@@ -580,6 +586,7 @@ Partial Public Class Form1
                     ligne_as_string = ligne_as_string & " font-size=" & ControlChars.Quote & taille_texte_numero_noeud & "px"
                     ligne_as_string = ligne_as_string & ControlChars.Quote & ">"
                     ligne_as_string = ligne_as_string & CInt(id) & "</text>"
+                    stream_writer_sortie.WriteLine(ligne_as_string)
                 End If
             End If
         Next id
@@ -592,6 +599,7 @@ Partial Public Class Form1
                     ligne_as_string = ligne_as_string & " stroke=" & ControlChars.Quote & "grey" & ControlChars.Quote
                     ligne_as_string = ligne_as_string & " font-size=" & ControlChars.Quote & taille_texte & "px" & ControlChars.Quote & ">"
                     ligne_as_string = ligne_as_string & "Zone " & CStr(j) & "</text>"
+                    stream_writer_sortie.WriteLine(ligne_as_string)
 
                 End If
             End If
@@ -599,7 +607,9 @@ Partial Public Class Form1
 
         ligne_as_string = "</svg>"
         stream_writer_sortie.WriteLine(ligne_as_string)
-        stream_writer_sortie.Close()
+        Finally
+            stream_writer_sortie.Close()
+        End Try
 
     End Sub
 
