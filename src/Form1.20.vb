@@ -109,7 +109,7 @@ Partial Public Class Form1
         Next
         ' A zero length leaves the index at its previous value. CInt rounds half to even and
         ' throws OverflowException if the ratio exceeds the Integer range.
-        If longueur_voies_reseau_en_km(scenario_i) > 0 Then IK_voie(scenario_i) = CInt(dist_totale_parcourue_en_km_TV(scenario_i) / (longueur_voies_reseau_en_km(scenario_i) / 1000.0#))
+        If longueur_voies_reseau_en_km(scenario_i) > 0 Then IK_voie(scenario_i) = CInt(dist_totale_parcourue_en_km_TV(scenario_i) / longueur_voies_reseau_en_km(scenario_i))
         If longueur_bandes_reseau_en_km(scenario_i) > 0 Then IK_bande(scenario_i) = CInt(dist_totale_parcourue_en_km_TV(scenario_i) / longueur_bandes_reseau_en_km(scenario_i))
     End Sub
 
