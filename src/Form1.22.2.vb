@@ -13,6 +13,7 @@ Partial Public Class Form1
             IO.File.Delete(fichier)
         End If
         Dim objWriter As New System.IO.StreamWriter(fichier)
+        Try
 
         En_tete_du_fichier_svg_inkscape(objWriter, fichier)
 
@@ -127,9 +128,13 @@ Partial Public Class Form1
                 End If
 
                 ' Saturation is in whole percent, truncated: load 850 on capacity 1000 gives 85,
-                ' coloured tomato. Capacity must be non-zero here.
+                ' coloured tomato. A zero capacity counts as fully saturated when loaded.
                 pipo_double_0 = 100 * debits_uvp_link(scenario_i, 0, i)
-                pipo_int_1 = CInt(Fix(pipo_double_0 / link_1_fixe(i).capacity))
+                If link_1_fixe(i).capacity <> 0 Then
+                    pipo_int_1 = CInt(Fix(pipo_double_0 / link_1_fixe(i).capacity))
+                Else
+                    pipo_int_1 = If(pipo_double_0 > 0, Integer.MaxValue, 0)
+                End If
 
                 couleur_trait = "gainsboro"
                 ' These are the same thresholds as the legend, so a link's colour matches the
@@ -370,7 +375,9 @@ Partial Public Class Form1
         objWriter.WriteLine(ligne_as_string)
 
         '-------------------------------
-        objWriter.Close()
+        Finally
+            objWriter.Close()
+        End Try
         '-------------------------------
 
     End Sub
