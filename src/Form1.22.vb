@@ -203,25 +203,29 @@ Partial Public Class Form1
                 ligne_as_string &= car_separateur_colonne_csv_output_files & ""
             End If
             '--VL------------------------------------------------------------------------------------------------
+            pipo_double_0 = 0
+            For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
+                If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_VL Then
+                    pipo_double_0 += debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, LinkIndex)
+                End If
+            Next
+            If pipo_double_0 > 0 Then
+                ligne_as_string &= car_separateur_colonne_csv_output_files & CInt(pipo_double_0)
+            Else
+                ligne_as_string &= car_separateur_colonne_csv_output_files & ""
+            End If
+            '--PL------------------------------------------------------------------------------------------------
+            pipo_double_0 = 0
             For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
                 If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_PL Then
-                    If debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, LinkIndex) > 0 Then
-                        ligne_as_string &= car_separateur_colonne_csv_output_files & CInt(debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, LinkIndex))
-                    Else
-                        ligne_as_string &= car_separateur_colonne_csv_output_files & ""
-                    End If
+                    pipo_double_0 += debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, LinkIndex)
                 End If
             Next
-            '--PL------------------------------------------------------------------------------------------------
-            For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
-                If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_TC Then
-                    If debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, LinkIndex) > 0 Then
-                        ligne_as_string &= car_separateur_colonne_csv_output_files & CInt(debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, LinkIndex))
-                    Else
-                        ligne_as_string &= car_separateur_colonne_csv_output_files & ""
-                    End If
-                End If
-            Next
+            If pipo_double_0 > 0 Then
+                ligne_as_string &= car_separateur_colonne_csv_output_files & CInt(pipo_double_0)
+            Else
+                ligne_as_string &= car_separateur_colonne_csv_output_files & ""
+            End If
             '-----------------------------------------------------------------------------------------------------
             If link_2_suite(1, LinkIndex).comptages_a_utiliser > 0 Then
                 ligne_as_string &= car_separateur_colonne_csv_output_files & link_2_suite(1, LinkIndex).comptages_a_utiliser
@@ -543,6 +547,7 @@ Partial Public Class Form1
             sw_local.WriteLine(Lignes_en_tete_geojson(nom_fic_local))
 
             nbre_d_enregistrements = 0
+            ligne_as_string = ""
             For row_link_i = 1 To row_max_link_dont_connecteurs
                 If link_1_fixe(row_link_i).est_connecteur_virtuel = False Then
                     ' Only links whose rounded flow is at least 1 appear. Halves round to even, so
