@@ -291,7 +291,7 @@ Partial Public Class Form1
                             End If
                             If sens = 3 Then
                                 If row_link_de_l_arbo(row_arbo_j) = zone(row_zone_depart).row_troncon_partant Then
-                                    valeur_int = CInt(debits_mode_veh_output_link(mon_sub_parent_veh_local, scenario_i, row_arbo_j, row_link_i))
+                                    valeur_int = valeur_int + CInt(debits_mode_veh_output_link(mon_sub_parent_veh_local, scenario_i, row_arbo_j, row_link_i))
                                 End If
                                 If row_link_de_l_arbo(row_arbo_j) = zone(row_zone_arrivee).row_troncon_arrivant Then
                                     valeur_int = valeur_int + CInt(debits_mode_veh_output_link(mon_sub_parent_veh_local, scenario_i, row_arbo_j, row_link_i))
@@ -332,7 +332,9 @@ Partial Public Class Form1
                     End If
                 Next row_link_i
                 ' Writes the last held feature, without a comma.
-                ecriture_fic.WriteLine(ligne_as_string)
+                If Not est_premiere_ligne Then
+                    ecriture_fic.WriteLine(ligne_as_string)
+                End If
                 ' These close the features array and the enclosing object left open after the
                 ' header lines.
                 ligne_as_string = "]"
@@ -567,9 +569,6 @@ Partial Public Class Form1
                     Next row_zone_arrivee
                     ligne_as_string = ligne_as_string & car_separateur_colonne_csv_output_files & CInt(pipotage_double_1)
 
-                Next scenario_i
-
-                For scenario_i = 1 To nbre_de_scenarios
                     pipotage_double_2 = 0
                     For row_zone_arrivee = 1 To row_max_zone
                         If zone_existe_row(row_zone_arrivee) Then
@@ -580,11 +579,8 @@ Partial Public Class Form1
                     Next row_zone_arrivee
                     ligne_as_string = ligne_as_string & car_separateur_colonne_csv_output_files & CInt(pipotage_double_2)
 
-                Next scenario_i
-
-                For scenario_i = 1 To nbre_de_scenarios
-                    ' The total uses the emitted and attracted sums as left by the two loops
-                    ' above.
+                    ' The total uses the emitted and attracted sums computed just above for
+                    ' this scenario.
                     pipotage_double_4 = pipotage_double_1 + pipotage_double_2
                     ligne_as_string = ligne_as_string & car_separateur_colonne_csv_output_files & CInt(pipotage_double_4)
 
