@@ -17,7 +17,7 @@ Partial Public Class Form1
 
 		' Any earlier drawing with this name is replaced.
 		If System.IO.File.Exists(fichier) Then System.IO.File.Delete(fichier)
-		Dim MonStreamWriter As New System.IO.StreamWriter(fichier)
+		Using MonStreamWriter As New System.IO.StreamWriter(fichier)
 
 		En_tete_du_fichier_svg_inkscape(MonStreamWriter, fichier)
 
@@ -214,6 +214,7 @@ Partial Public Class Form1
 		ligne_as_string = "</svg>"
 		MonStreamWriter.WriteLine(ligne_as_string)
 		MonStreamWriter.Close()
+		End Using
 
 	End Sub
 
@@ -226,7 +227,7 @@ Partial Public Class Form1
 
 
 		If System.IO.File.Exists(fichier) Then System.IO.File.Delete(fichier)
-		Dim MonStreamWriter As New System.IO.StreamWriter(fichier)
+		Using MonStreamWriter As New System.IO.StreamWriter(fichier)
 
 		En_tete_du_fichier_svg_inkscape(MonStreamWriter, fichier)
 
@@ -519,6 +520,7 @@ Partial Public Class Form1
 					& taille_texte_numero_noeud & "px"">"
 				ligne_as_string = ligne_as_string & id & ""
 				ligne_as_string = ligne_as_string & "</text>"
+				MonStreamWriter.WriteLine(ligne_as_string)
 			End If
 		Next
 
@@ -533,12 +535,14 @@ Partial Public Class Form1
 					& taille_texte & "px"">"
 				ligne_as_string = ligne_as_string & "Zone " & j & ""
 				ligne_as_string = ligne_as_string & "</text>"
+				MonStreamWriter.WriteLine(ligne_as_string)
 			End If
 		Next
 
 		ligne_as_string = "</svg>"
 		MonStreamWriter.WriteLine(ligne_as_string)
 		MonStreamWriter.Close()
+		End Using
 
 
 	End Sub
