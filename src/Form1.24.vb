@@ -68,7 +68,7 @@ Partial Public Class Form1
         Next row_zone_depart
         ' This writes the last feature, still held in ligne_as_string, without a trailing comma.
         ' The two lines after it close the features array and the object opened by the header.
-        fichier_writer.WriteLine(ligne_as_string)
+        If est_premiere_ligne = False Then fichier_writer.WriteLine(ligne_as_string)
         ligne_as_string = "]"
         fichier_writer.WriteLine(ligne_as_string)
         ligne_as_string = "}"
@@ -596,7 +596,7 @@ Partial Public Class Form1
 
         ReDim link_2_suite(1, 1)
         ReDim debits_mode_veh_output_link(1, 1, 1, 1)
-        ReDim debits_uvp_link(1, 1, 1)
+        ReDim debits_tv_link(1, 1, 1)
         ReDim debits_uvp_link(1, 1, 1)
 
 
