@@ -28,6 +28,7 @@ Partial Public Class Form1
         End If
 
         Dim monstream As New StreamWriter(fichier)
+        Try
 
         '------------------------------------------------------------
         ' Entête en dur avec la description de l'en-tête
@@ -437,7 +438,9 @@ Partial Public Class Form1
 
         ligne_as_string = "</svg>"
         monstream.WriteLine(ligne_as_string)
+        Finally
         monstream.Close()
+        End Try
 
     End Sub
 End Class
