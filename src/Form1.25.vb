@@ -121,7 +121,7 @@ Partial Public Class Form1
         If File.Exists(fichier) Then
             File.Delete(fichier)
         End If
-        Dim my_stream_writer As New StreamWriter(fichier)
+        Using my_stream_writer As New StreamWriter(fichier)
 
         En_tete_du_fichier_svg_inkscape(my_stream_writer, fichier)
 
@@ -336,6 +336,7 @@ Partial Public Class Form1
 
         ' Close flushes the buffered lines; the file is incomplete until this runs.
         my_stream_writer.Close()
+        End Using
 
     End Sub
 
