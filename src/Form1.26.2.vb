@@ -196,10 +196,10 @@ Partial Public Class Form1
                             couleur_trait = "orange"
 
 
-                            x1 = noeud(row_noeud_du_id_noeud(noeud_id_depart_du_row_link(i))).x_pour_affichage
-                            y1 = noeud(row_noeud_du_id_noeud(noeud_id_depart_du_row_link(i))).y_pour_affichage
-                            x2 = noeud(row_noeud_du_id_noeud(noeud_id_arrivee_du_row_link(i))).x_pour_affichage
-                            y2 = noeud(row_noeud_du_id_noeud(noeud_id_arrivee_du_row_link(i))).y_pour_affichage
+                            x1 = noeud(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_depart))).x_pour_affichage
+                            y1 = noeud(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_depart))).y_pour_affichage
+                            x2 = noeud(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_arrivee))).x_pour_affichage
+                            y2 = noeud(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_arrivee))).y_pour_affichage
                             '..............................
                             decalage_x = (-y2 + y1) ' /(2 Racine 2) * Racine 2 * demili largeur eme trait = décalage /2 * racine (y2-y1) ^2 + (x2-x1) ^2
                             decalage_y = (-x1 + x2) ' /(2 Racine 2) * Racine 2 * demili largeur eme trait = décalage /2 * racine (y2-y1) ^2 + (x2-x1) ^2
@@ -240,10 +240,10 @@ Partial Public Class Form1
                             '.............................
                             demi_largeur_trait_dbl = Abs(matrices_type_veh_input(1, row_zone_depart, row_zone_arrivee) * coeff_largeur_trait_troncons_dbl * 3) ' c'est a dire x trafic / x_veh_eq_par_trone_eq equivaut à * coeff_mult_largeur_trait car utilisation du pb_largeur_trait_picb_point
                             If demi_largeur_trait_dbl < 1 Then demi_largeur_trait_dbl = 1
-                            x1 = noeud(row_noeud_du_id_noeud(noeud_id_depart_du_row_link(i))).x_pour_affichage
-                            y1 = noeud(row_noeud_du_id_noeud(noeud_id_depart_du_row_link(i))).y_pour_affichage
-                            x2 = noeud(row_noeud_du_id_noeud(noeud_id_arrivee_du_row_link(i))).x_pour_affichage
-                            y2 = noeud(row_noeud_du_id_noeud(noeud_id_arrivee_du_row_link(i))).y_pour_affichage
+                            x1 = noeud(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_depart))).x_pour_affichage
+                            y1 = noeud(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_depart))).y_pour_affichage
+                            x2 = noeud(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_arrivee))).x_pour_affichage
+                            y2 = noeud(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_arrivee))).y_pour_affichage
                             coord_x = x1 + x2
                             coord_x = coord_x / 2
                             coord_y = y1 + y2
@@ -402,7 +402,7 @@ Partial Public Class Form1
         flux_texte_var_locale.WriteLine(ligne_as_string)
 
         '----------------------------------
-        ligne_as_string = " < defs"
+        ligne_as_string = "<defs"
         flux_texte_var_locale.WriteLine(ligne_as_string)
         ligne_as_string = "id = " & Chr(34) & "defs17364" & Chr(34) & " />"
         flux_texte_var_locale.WriteLine(ligne_as_string)
