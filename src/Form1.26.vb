@@ -24,6 +24,7 @@ Partial Public Class Form1
         End If
 
         Dim ecriture As New StreamWriter(fichier)
+        Try
         En_tete_du_fichier_svg_inkscape(ecriture, fichier)
 
         ' grille fine horizontale
@@ -245,7 +246,9 @@ Partial Public Class Form1
         ecriture.WriteLine(ligne_as_string)
         ' Close flushes the buffered writer. Without it the end of the file, including the closing
         ' tag, may never reach disk.
-        ecriture.Close()
+        Finally
+            ecriture.Close()
+        End Try
 
     End Sub
 
@@ -260,6 +263,7 @@ Partial Public Class Form1
         End If
 
         Dim ecriture As New StreamWriter(fichier)
+        Try
         En_tete_du_fichier_svg_inkscape(ecriture, fichier)
 
         ' tronçons
@@ -490,7 +494,9 @@ Partial Public Class Form1
 
         ligne_as_string = "</svg>"
         ecriture.WriteLine(ligne_as_string)
-        ecriture.Close()
+        Finally
+            ecriture.Close()
+        End Try
 
     End Sub
 
