@@ -149,6 +149,7 @@ Partial Public Class Form1
             delta_y = delta_y - noeud(noeud_row_depart_du_row_link(row_link_i)).y_pour_affichage
             ' The axis cases are handled apart because the quadrant tests below need both deltas
             ' to be non-zero.
+            angle_absolu_du_link = 0
             If delta_x = 0 Then
                 If delta_y > 0 Then
                     'pi/2
