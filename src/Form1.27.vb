@@ -66,6 +66,7 @@ Partial Public Class Form1
 
         '''Ouverture en écriture et vidage
         Dim fw As New StreamWriter(fichier)
+        Try
 
         ' Elements are written in paint order: link strokes, speed labels, node squares, node
         ' numbers, zone labels. In SVG later elements cover earlier ones, so moving a block
@@ -365,7 +366,9 @@ Partial Public Class Form1
         fw.WriteLine(ligne_as_string)
 
 
-        fw.Close()
+        Finally
+            fw.Close()
+        End Try
 
     End Sub
 
@@ -394,6 +397,7 @@ Partial Public Class Form1
 
         '''Ouverture en écriture et vidage
         Dim fw As New StreamWriter(fichier)
+        Try
 
         ' Same paint order as the empty-network map, so node squares and labels stay on top of the
         ' strokes.
@@ -669,7 +673,9 @@ Partial Public Class Form1
         fw.WriteLine(ligne_as_string)
 
 
-        fw.Close()
+        Finally
+            fw.Close()
+        End Try
 
     End Sub
 
