@@ -176,9 +176,11 @@ Partial Public Class Form1
                 longueur_du_troncon_dbl = decalage_x * decalage_x + decalage_y * decalage_y
                 longueur_du_troncon_dbl = Sqrt(longueur_du_troncon_dbl)
                 ' A link whose two nodes share the same display position has length 0 here, and
-                ' both offsets depend on dividing by it.
-                decalage_x = decalage_x / longueur_du_troncon_dbl * (demi_largeur_trait_dbl + 1)
-                decalage_y = decalage_y / longueur_du_troncon_dbl * (demi_largeur_trait_dbl + 1)
+                ' is drawn without an offset.
+                If longueur_du_troncon_dbl > 0 Then
+                    decalage_x = decalage_x / longueur_du_troncon_dbl * (demi_largeur_trait_dbl + 1)
+                    decalage_y = decalage_y / longueur_du_troncon_dbl * (demi_largeur_trait_dbl + 1)
+                End If
                 StartX = StartX + decalage_x
                 EndX = EndX + decalage_x
                 StartY = StartY + decalage_y
@@ -300,6 +302,7 @@ Partial Public Class Form1
                                 & """ stroke=""grey"" font-size=""" & taille_texte_numero_noeud & "px"">"
                 ligne_as_string = ligne_as_string & CStr(NodeIndex)
                 ligne_as_string = ligne_as_string & "</text>"
+                essai_wsr.WriteLine(ligne_as_string)
             End If
         Next
 
@@ -317,6 +320,7 @@ Partial Public Class Form1
                                 & """ stroke=""grey"" font-size=""" & taille_texte & "px"">"
                     ligne_as_string = ligne_as_string & "Zone " & ZoneIndex
                     ligne_as_string = ligne_as_string & "</text>"
+                    essai_wsr.WriteLine(ligne_as_string)
                 End If
             End If
         Next
@@ -469,8 +473,10 @@ Partial Public Class Form1
                 decalage_y = -StartX + EndX
                 longueur_du_troncon_dbl = decalage_x * decalage_x + decalage_y * decalage_y
                 longueur_du_troncon_dbl = Sqrt(longueur_du_troncon_dbl)
-                decalage_x = decalage_x / longueur_du_troncon_dbl * (demi_largeur_trait_dbl + 1)
-                decalage_y = decalage_y / longueur_du_troncon_dbl * (demi_largeur_trait_dbl + 1)
+                If longueur_du_troncon_dbl > 0 Then
+                    decalage_x = decalage_x / longueur_du_troncon_dbl * (demi_largeur_trait_dbl + 1)
+                    decalage_y = decalage_y / longueur_du_troncon_dbl * (demi_largeur_trait_dbl + 1)
+                End If
                 StartX = StartX + decalage_x
                 EndX = EndX + decalage_x
                 StartY = StartY + decalage_y
@@ -571,6 +577,7 @@ Partial Public Class Form1
                                 & """ stroke=""grey"" font-size=""" & taille_texte_numero_noeud & "px"">"
                 ligne_as_string = ligne_as_string & CStr(NodeIndex)
                 ligne_as_string = ligne_as_string & "</text>"
+                essai_wsr.WriteLine(ligne_as_string)
             End If
         Next
 
@@ -585,6 +592,7 @@ Partial Public Class Form1
                                 & """ stroke=""grey"" font-size=""" & taille_texte & "px"">"
                     ligne_as_string = ligne_as_string & "Zone " & ZoneIndex
                     ligne_as_string = ligne_as_string & "</text>"
+                    essai_wsr.WriteLine(ligne_as_string)
                 End If
             End If
         Next
