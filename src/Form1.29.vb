@@ -29,7 +29,7 @@ Partial Public Class Form1
             File.Delete(fichier)
         End If
 
-        Dim outfile As StreamWriter = New StreamWriter(fichier)
+        Using outfile As StreamWriter = New StreamWriter(fichier)
         En_tete_du_fichier_svg_inkscape(outfile, fichier)
 
         '--------------------------------------------------------------------------------------------------------------
@@ -132,6 +132,7 @@ Partial Public Class Form1
         ligne_as_string = "</svg>"
         outfile.WriteLine(ligne_as_string)
         outfile.Close()
+        End Using
 
     End Sub
 #End Region ' Dessin_svg_du_reseau_des_charges_en_rouge
@@ -148,7 +149,7 @@ Partial Public Class Form1
             File.Delete(fichier)
         End If
 
-        Dim outfile As StreamWriter = New StreamWriter(fichier)
+        Using outfile As StreamWriter = New StreamWriter(fichier)
 
         En_tete_du_fichier_svg_inkscape(outfile, fichier)
         '--------------------------------------------------------------------------------------------------------------
@@ -308,6 +309,7 @@ Partial Public Class Form1
         ligne_as_string = "</svg>"
         outfile.WriteLine(ligne_as_string)
         outfile.Close()
+        End Using
 
     End Sub
 #End Region ' Dessin_svg_des_charges_des_noeuds
