@@ -524,14 +524,14 @@ Partial Public Class Form1
             ' between the end of data preparation and the start of calculations. Example: 1 = 100,
             ' 3 = 130, 4 = 500, 6 = 620 gives 120 + 30 = 150 s, not 520 s. Math.Round rounds
             ' halves to even, so 2.5 s shows as 2.
-            Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "Total execution time (" & nbre_de_scenarios & " scenario(s)) : " & Math.Round(la_date_epoch_6_fin_creation_fichiers_qgis - la_date_epoch_4_debut_des_calculs + la_date_epoch_3_fin_preparation_des_donnees - la_date_epoch_1_depart_programme) & " second(s)")
-            Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    Data loading : " & (Math.Round(la_date_epoch_2_fin_chargement_des_donnees - la_date_epoch_1_depart_programme)) & " second(s)")
-            Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    Data checking and building : " & (Math.Round(la_date_epoch_3_fin_preparation_des_donnees - la_date_epoch_2_fin_chargement_des_donnees)) & " second(s)")
-            Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    Calculation time : " & (Math.Round(la_date_epoch_5_fin_des_calculs - la_date_epoch_4_debut_des_calculs)) & " second(s)")
+            Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "Total execution time (" & nbre_de_scenarios & " scenario(s)) : " & Math.Round(Secondes_ecoulees(la_date_epoch_4_debut_des_calculs, la_date_epoch_6_fin_creation_fichiers_qgis) + Secondes_ecoulees(la_date_epoch_1_depart_programme, la_date_epoch_3_fin_preparation_des_donnees)) & " second(s)")
+            Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    Data loading : " & (Math.Round(Secondes_ecoulees(la_date_epoch_1_depart_programme, la_date_epoch_2_fin_chargement_des_donnees))) & " second(s)")
+            Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    Data checking and building : " & (Math.Round(Secondes_ecoulees(la_date_epoch_2_fin_chargement_des_donnees, la_date_epoch_3_fin_preparation_des_donnees))) & " second(s)")
+            Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    Calculation time : " & (Math.Round(Secondes_ecoulees(la_date_epoch_4_debut_des_calculs, la_date_epoch_5_fin_des_calculs))) & " second(s)")
             If creer_tous_les_fichiers_svg_bool = True Then
-                Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    Writing .svg files : " & (Math.Round(la_date_epoch_6_fin_creation_fichiers_svg - la_date_epoch_5_fin_des_calculs)) & " second(s)")
+                Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    Writing .svg files : " & (Math.Round(Secondes_ecoulees(la_date_epoch_5_fin_des_calculs, la_date_epoch_6_fin_creation_fichiers_svg))) & " second(s)")
             End If
-            Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    Writing QGIS .geojson and .csv files : " & (Math.Round(la_date_epoch_6_fin_creation_fichiers_qgis - la_date_epoch_6_fin_creation_fichiers_svg)) & " second(s)")
+            Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    Writing QGIS .geojson and .csv files : " & (Math.Round(Secondes_ecoulees(la_date_epoch_6_fin_creation_fichiers_svg, la_date_epoch_6_fin_creation_fichiers_qgis))) & " second(s)")
 
             Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "________________________________________________________")
 
@@ -548,6 +548,13 @@ Partial Public Class Form1
         parameters_loaded_bool = False
 
     End Sub
+
+    ' Seconds between two DateAndTime.Timer readings, allowing for one pass through midnight.
+    Private Function Secondes_ecoulees(debut As Double, fin As Double) As Double
+        Dim ecart As Double = fin - debut
+        If ecart < 0 Then ecart += 86400
+        Return ecart
+    End Function
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button_credits.Click
         MsgBox("John Smith 2014-2025 - @maker.example", MsgBoxStyle.Information, "Designer Programmer")
