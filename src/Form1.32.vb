@@ -16,6 +16,7 @@ Partial Public Class Form1
             System.IO.File.Delete(fichier)
         End If
         Dim sw As New System.IO.StreamWriter(fichier)
+        Try
         ' ecriture de l'en tête
         En_tete_du_fichier_svg_inkscape(sw, fichier)
         ' déssiner les links en circulation 1 sens simple 
@@ -215,7 +216,9 @@ Partial Public Class Form1
         sw.WriteLine(ligne_as_string)
 
         'fermeture du fichier
+        Finally
         sw.Close()
+        End Try
 
 
     End Sub ' fin de dessin_svg_du_reseaU_et_de_l_arborescence
@@ -231,6 +234,7 @@ Partial Public Class Form1
             System.IO.File.Delete(fichier)
         End If
         Dim sw As New System.IO.StreamWriter(fichier)
+        Try
 
         ' ecriture de l'en tête
         En_tete_du_fichier_svg_inkscape(sw, fichier)
@@ -518,6 +522,7 @@ Partial Public Class Form1
                 ligne_as_string = ligne_as_string & """ stroke=""" & "grey" & """ font-size=""" & taille_texte_numero_noeud & "px"">"
                 ligne_as_string = ligne_as_string & NodeIndex
                 ligne_as_string = ligne_as_string & "</text>"
+                sw.WriteLine(ligne_as_string)
             End If
 
         Next NodeIndex
@@ -533,6 +538,7 @@ Partial Public Class Form1
                     ligne_as_string = ligne_as_string & """ stroke=""" & "grey" & """ font-size=""" & taille_texte & "px"">"
                     ligne_as_string = ligne_as_string & "Zone " & ZoneIndex
                     ligne_as_string = ligne_as_string & "</text>"
+                    sw.WriteLine(ligne_as_string)
 
                 End If
             End If
@@ -545,7 +551,9 @@ Partial Public Class Form1
         sw.WriteLine(ligne_as_string)
 
         'fermeture du fichier
+        Finally
         sw.Close()
+        End Try
 
     End Sub ' fin de dessin_svg_du_reseaU_charges
 
