@@ -24,7 +24,7 @@ Partial Public Class Form1
         End If
 
 
-        Dim sw As New System.IO.StreamWriter(fichier)
+        Using sw As New System.IO.StreamWriter(fichier)
 
         Call En_tete_du_fichier_svg_inkscape(sw, fichier)
 
@@ -446,6 +446,7 @@ Partial Public Class Form1
         ' Closing flushes the buffered output. Everything written before this point may not be in
         ' the file until this runs.
         sw.Close()
+        End Using
 
     End Sub
 
