@@ -42,7 +42,7 @@ Partial Public Class Form1
         End If
 
         ' StreamWriter writes UTF-8 by default, which matches the encoding declared in the header.
-        Dim flux_texte = New StreamWriter(fichier)
+        Using flux_texte As New StreamWriter(fichier)
 
         ' The header leaves the <svg> element open. Everything written after it lands inside that
         ' element until "</svg>" is written at the end.
@@ -190,10 +190,10 @@ Partial Public Class Form1
                                 demi_largeur_trait_dbl = 1
                             End If
                             couleur_trait = "orange"
-                            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                            StartX = Nodes(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_depart))).x_pour_affichage
+                            StartY = Nodes(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_depart))).y_pour_affichage
+                            EndX = Nodes(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_arrivee))).x_pour_affichage
+                            EndY = Nodes(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_arrivee))).y_pour_affichage
                             decalage_x = -EndY + StartY
                             decalage_y = -StartX + EndX
                             longueur_du_troncon_dbl = decalage_x * decalage_x + decalage_y * decalage_y
@@ -227,10 +227,10 @@ Partial Public Class Form1
                             If demi_largeur_trait_dbl < 1 Then
                                 demi_largeur_trait_dbl = 1
                             End If
-                            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                            StartX = Nodes(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_depart))).x_pour_affichage
+                            StartY = Nodes(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_depart))).y_pour_affichage
+                            EndX = Nodes(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_arrivee))).x_pour_affichage
+                            EndY = Nodes(row_noeud_du_id_noeud(noeud_id_de_la_zone_row_zone(row_zone_arrivee))).y_pour_affichage
                             coord_x = StartX + EndX
                             coord_x = coord_x / 2
                             coord_y = StartY + EndY
@@ -300,6 +300,7 @@ Partial Public Class Form1
 
         'fermer le flux
         flux_texte.Close()
+        End Using
     End Sub
 
     Sub En_tete_du_fichier_svg_inkscape(ByVal flux_texte_var_locale As StreamWriter, ByVal mon_fich_var_locale As String)
@@ -359,7 +360,7 @@ Partial Public Class Form1
         flux_texte_var_locale.WriteLine(ligne_as_string)
         ligne_as_string = "</metadata>"
         flux_texte_var_locale.WriteLine(ligne_as_string)
-        ligne_as_string = " < defs"
+        ligne_as_string = "<defs"
         flux_texte_var_locale.WriteLine(ligne_as_string)
         ligne_as_string = "id = ""defs17364"" />"
         flux_texte_var_locale.WriteLine(ligne_as_string)
@@ -426,7 +427,7 @@ Partial Public Class Form1
 
     Sub Identifie_les_noeuds_de_construction_ne_sert_plus()
         'Initialiser à 0, les nombres de branches des différents carrefours
-        For scenario_i = 1 To nbre_de_scenarios
+        For scenario_i = 0 To nbre_de_scenarios
             For row_i_noeud = 1 To row_max_noeud
                 nombre_de_branches_du_carrefour(row_i_noeud, scenario_i) = 0
             Next
