@@ -203,8 +203,10 @@ Partial Public Class Form1
                 ' digits behind it: "12345" with exponent -1 becomes "1.2345" with exponent 3.
                 exponent = exponent + mantissa_str.Length
                 mantissa_str = premier_caractere_de_la_chaine & computer_system_decimal_separator & mantissa_str
+            Else
+                mantissa_str = mantissa_str & computer_system_decimal_separator
             End If
-            'A ce stade la mantissa a un seul chiffre non nul suivi ou non d'un separateur et de decimales
+            'A ce stade la mantissa a un seul chiffre non nul suivi d'un separateur et ou non de decimales
             If mantissa_str.Length > nbre_chiffres + 1 Then mantissa_str = mantissa_str.Substring(0, nbre_chiffres + 1)
             While mantissa_str.Length < nbre_chiffres + 1
                 mantissa_str = Ajoute_un_char_a_la_fin(mantissa_str, "0")
@@ -271,8 +273,8 @@ Partial Public Class Form1
                     Next
                 End If
             End If
-            If tempo_bool = True Then If CInt(my_local_string) < borne_inf_locale Then tempo_bool = False
-            If tempo_bool = True Then If CInt(my_local_string) > borne_sup_locale Then tempo_bool = False
+            If tempo_bool = True Then If CLng(my_local_string) < borne_inf_locale Then tempo_bool = False
+            If tempo_bool = True Then If CLng(my_local_string) > borne_sup_locale Then tempo_bool = False
             Cell_est_integer_entre_bornes_incluses = tempo_bool
         End Function
         ''' <summary>
@@ -288,14 +290,14 @@ Partial Public Class Form1
             Cell_non_vide_est_un_integer = tempo_bool
         End Function
         ''' <summary>
-        ''' Rejects "", more than 12 characters, exactly "0", and any non-digit, so "+5" and "-5"
+        ''' Rejects "", more than 12 characters, only zeros, and any non-digit, so "+5" and "-5"
         ''' are refused. The loop consumes only the ByVal copy.
         ''' </summary>
         Public Function Cell_est_integer_strictement_positif(ByVal my_local_string As String) As Boolean
             Dim tempo_bool As Boolean = True
             If tempo_bool = True Then If my_local_string = "" Then tempo_bool = False
             If tempo_bool = True Then If my_local_string.Length > 12 Then tempo_bool = False
-            If tempo_bool = True Then If my_local_string = "0" Then tempo_bool = False
+            If tempo_bool = True Then If my_local_string.TrimStart("0"c) = "" Then tempo_bool = False
             If tempo_bool = True Then
                 If my_local_string.Length > 0 Then
                     'on teste que lentier saisi ne contient que des chiffres
@@ -339,8 +341,8 @@ Partial Public Class Form1
                 If my_local_string.Length > 0 Then
                     nombre_de_points_ds_la_chaine = my_local_string.Length - my_local_string.Replace(".", "").Length
                     nombre_de_virgules_ds_la_chaine = my_local_string.Length - my_local_string.Replace(",", "").Length
-                    ' Either exactly one point, or exactly one comma and no point.
-                    If nombre_de_points_ds_la_chaine = 1 Or (nombre_de_virgules_ds_la_chaine = 1 And (nombre_de_points_ds_la_chaine + nombre_de_virgules_ds_la_chaine) = 1) Then
+                    ' Either exactly one point and no comma, or exactly one comma and no point.
+                    If (nombre_de_points_ds_la_chaine + nombre_de_virgules_ds_la_chaine) = 1 Then
                         my_local_string = my_local_string.Replace(".", "")
                         my_local_string = my_local_string.Replace(",", "")
                     Else
@@ -370,7 +372,7 @@ Partial Public Class Form1
             Function_recupere_integer_strict_positif_cell_line_col_du_txt_tableau = 0
             ' On an empty or rejected cell the warning is raised and 0 is returned.
             If Cell_pas_vide(array_du_fichier_txt_data_input(mon_num_de_ligne_local, mon_num_de_colonne_local)) Then
-                If Cell_est_integer_strictement_positif(array_du_fichier_txt_data_input(mon_num_de_ligne_local, mon_num_de_colonne_local)) Then
+                If Cell_est_integer_entre_bornes_incluses(array_du_fichier_txt_data_input(mon_num_de_ligne_local, mon_num_de_colonne_local), 1, Integer.MaxValue) Then
                     Function_recupere_integer_strict_positif_cell_line_col_du_txt_tableau = CInt(array_du_fichier_txt_data_input(mon_num_de_ligne_local, mon_num_de_colonne_local))
                 Else
                     Proc_warning_non_critical_without_termination("Line " & mon_num_de_ligne_local & " in " & adresse_complete_du_fichier_csv & " - Required a positive integer value")
@@ -385,7 +387,7 @@ Partial Public Class Form1
             Function_recupere_integer_strict_positif_cell_line_col_du_param = 0
             ' Same rule for the parameter table; the message names only the line.
             If Cell_pas_vide(var_array_parameters_string(mon_num_de_ligne_local, mon_num_de_colonne_local)) Then
-                If Cell_est_integer_strictement_positif(var_array_parameters_string(mon_num_de_ligne_local, mon_num_de_colonne_local)) Then
+                If Cell_est_integer_entre_bornes_incluses(var_array_parameters_string(mon_num_de_ligne_local, mon_num_de_colonne_local), 1, Integer.MaxValue) Then
                     Function_recupere_integer_strict_positif_cell_line_col_du_param = CInt(var_array_parameters_string(mon_num_de_ligne_local, mon_num_de_colonne_local))
                 Else
                     Proc_warning_non_critical_without_termination("Line " & mon_num_de_ligne_local & " in parameters - Required a positive integer value")
@@ -428,7 +430,7 @@ Partial Public Class Form1
                         If potentiel_du_row_noeud_depuis_O(noeud_row_depart_du_row_link(row_link_i), 1) < cout_gen_trajet_max Then
                             If potentiel_du_row_noeud_depuis_O(noeud_row_arrivee_du_row_link(row_link_i), 1) < cout_gen_trajet_max Then
                                 If cout_generalise_troncon_ds_trafic(row_link_i) <= tolerance_cout_gen_parcours_troncon + potentiel_du_row_noeud_depuis_O(noeud_row_arrivee_du_row_link(row_link_i), 1) - potentiel_du_row_noeud_depuis_O(noeud_row_depart_du_row_link(row_link_i), 1) Then
-                                    If cout_generalise_troncon_ds_trafic(row_link_i) + tolerance_cout_gen_parcours_troncon <= potentiel_du_row_noeud_depuis_O(noeud_row_arrivee_du_row_link(row_link_i), 1) - potentiel_du_row_noeud_depuis_O(noeud_row_depart_du_row_link(row_link_i), 1) Then
+                                    If cout_generalise_troncon_ds_trafic(row_link_i) + tolerance_cout_gen_parcours_troncon >= potentiel_du_row_noeud_depuis_O(noeud_row_arrivee_du_row_link(row_link_i), 1) - potentiel_du_row_noeud_depuis_O(noeud_row_depart_du_row_link(row_link_i), 1) Then
                                         Fonction_row_noeud_precedent_du_chemin_le_plus_court_ne_sert_pas_ne_marche_que_pour_VL = noeud_row_depart_du_row_link(row_link_i)
                                     End If
                                 End If
