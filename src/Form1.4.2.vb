@@ -453,7 +453,7 @@ Partial Public Class Form1
 
 
     ''' <summary>
-    ''' Scans links whose noeud_id_arrivee_du_row_link equals the argument. It returns the start
+    ''' Scans links whose noeud_row_arrivee_du_row_link equals the argument. It returns the start
     ''' node of the last one that is open to traffic, has both ends reached and passes the cost test
     ''' below, or 0 when none does. Only column 1 of the potentials is read.
     ''' </summary>
@@ -462,7 +462,7 @@ Partial Public Class Form1
         Fonction_row_noeud_precedent_du_chemin_le_plus_court_ne_sert_pas_ne_marche_que_pour_VL = 0
         For row_link_i = 1 To row_max_link
 
-            If noeud_id_arrivee_du_row_link(row_link_i) = row_noeud_x_arrivee Then
+            If noeud_row_arrivee_du_row_link(row_link_i) = row_noeud_x_arrivee Then
 
 
                 'faux car ds l'analyse de generation le antecedent n'est pas toujours un predecesseur du sucessesseur, aucune consequence sur la simulation (c'est juste la facon dont l'analyse est realisee qui implique ce pb(qui est pas grave tant que pas implique pas dans la phase suivante)
@@ -471,11 +471,11 @@ Partial Public Class Form1
                     ' test zone_dest_atteinte uses.
                     If potentiel_du_row_noeud_depuis_O(noeud_row_depart_du_row_link(row_link_i), 1) < cout_gen_trajet_max Then
                         If potentiel_du_row_noeud_depuis_O(noeud_row_arrivee_du_row_link(row_link_i), 1) < cout_gen_trajet_max Then
-                            ' Together with the next test, a link is kept only when its cost plus
-                            ' the tolerance is no more than the potential rise from its start node
+                            ' Together with the next test, a link is kept only when its cost is
+                            ' within the tolerance of the potential rise from its start node
                             ' to its end node.
                             If cout_generalise_troncon_ds_trafic(row_link_i) <= tolerance_cout_gen_parcours_troncon + potentiel_du_row_noeud_depuis_O(noeud_row_arrivee_du_row_link(row_link_i), 1) - potentiel_du_row_noeud_depuis_O(noeud_row_depart_du_row_link(row_link_i), 1) Then
-                                If cout_generalise_troncon_ds_trafic(row_link_i) + tolerance_cout_gen_parcours_troncon <= (potentiel_du_row_noeud_depuis_O(noeud_row_arrivee_du_row_link(row_link_i), 1) - potentiel_du_row_noeud_depuis_O(noeud_row_depart_du_row_link(row_link_i), 1)) Then
+                                If cout_generalise_troncon_ds_trafic(row_link_i) + tolerance_cout_gen_parcours_troncon >= (potentiel_du_row_noeud_depuis_O(noeud_row_arrivee_du_row_link(row_link_i), 1) - potentiel_du_row_noeud_depuis_O(noeud_row_depart_du_row_link(row_link_i), 1)) Then
                                     Fonction_row_noeud_precedent_du_chemin_le_plus_court_ne_sert_pas_ne_marche_que_pour_VL = noeud_row_depart_du_row_link(row_link_i)
                                 End If
                             End If
