@@ -467,10 +467,13 @@ Partial Public Class Form1
             If myFolderBrowser.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 adresse_complete_trip_matrices_folder = myFolderBrowser.SelectedPath
             Else
-                adresse_complete_trip_matrices_folder = 0
+                ' keep the configured folder when the dialog is cancelled
+                myFolderBrowser.Dispose()
+                Exit Sub
             End If
         Catch
-            adresse_complete_trip_matrices_folder = 0
+            myFolderBrowser.Dispose()
+            Exit Sub
         End Try
 
         ' disposer des ressources inutiles
@@ -502,10 +505,13 @@ Partial Public Class Form1
             If myFolderBrowser.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 adresse_complete_results_folder = myFolderBrowser.SelectedPath
             Else
-                adresse_complete_results_folder = 0
+                ' keep the configured folder when the dialog is cancelled
+                myFolderBrowser.Dispose()
+                Exit Sub
             End If
         Catch
-            adresse_complete_results_folder = 0
+            myFolderBrowser.Dispose()
+            Exit Sub
         End Try
 
         ' disposer des ressources inutiles

@@ -149,7 +149,7 @@ Public Class WindowJobsTests
     End Sub
 
     <Fact>
-    Public Sub Cancel_in_the_matrices_folder_picker_keeps_the_window_and_stores_0_for_Load_to_report()
+    Public Sub Cancel_in_the_matrices_folder_picker_keeps_the_window_and_the_configured_folder()
         Using data As New ExampleRoot()
             ProgramSession.Run(
                 Sub(s)
@@ -157,8 +157,8 @@ Public Class WindowJobsTests
                     ' No answer is given, so the dialog is closed as by Cancel.
                     ProgramSession.ClickOn(s.Window.dynamicPanel_Parameters_Files_1.Controls.OfType(Of Label)().Single(Function(l) l.Image IsNot Nothing AndAlso CInt(l.Tag) = 18))
                     Assert.True(s.Window.Visible)
-                    Assert.Equal("0", s.Window.var_array_parameters_string(19, 2))
-                    Assert.Equal("0", s.Find("Tab_control_019_002").Text)
+                    Assert.Equal("_traffic_model_data/matrices_csv", s.Window.var_array_parameters_string(19, 2))
+                    Assert.Equal("_traffic_model_data/matrices_csv", s.Find("Tab_control_019_002").Text)
                 End Sub)
         End Using
     End Sub
