@@ -71,10 +71,9 @@ Partial Public Class Form1
         Next
         nbr_of_parent_type_modes = 0
         For type_parent_mode_i = 1 To nbre_max_de_parent_types_modes
-            ' The count looks at column 2. The fill loop below looks at column column_lang. The
-            ' two columns must be filled on the same rows, or the fill index overruns the array
-            ' sized by this count.
-            If Cell_pas_vide(contenu_du_fichier_txt_csv_en_tableau(1 + type_parent_mode_i, colonne + 1)) Then
+            ' The count looks at column column_lang, the same column as the fill loop below, so
+            ' the fill index stays within the array sized by this count.
+            If Cell_pas_vide(contenu_du_fichier_txt_csv_en_tableau(1 + type_parent_mode_i, column_lang)) Then
                 nbr_of_parent_type_modes += 1
             End If
         Next
@@ -261,6 +260,7 @@ Partial Public Class Form1
         Next
 
         num_veh_matrice_trips_i = 0
+        num_matrice_a_caler = 0
         For ligne = 1 To 16
             ' This must use the same rows as the count above, so that num_veh_matrice_trips_i
             ' stays within type_input_trips_mode.
@@ -350,7 +350,6 @@ Partial Public Class Form1
                         End If
                     End If
 
-                    num_matrice_a_caler = 0
                     ' Column 8 equal to 1 marks this matrix, by its packed position, for
                     ' calibration.
                     cell_string = contenu_du_fichier_txt_csv_en_tableau(1 + ligne, colonne + 7)
@@ -404,8 +403,11 @@ Partial Public Class Form1
         End If
 
         creer_tous_les_fichiers_svg_bool = False
-        If CInt(contenu_du_fichier_txt_csv_en_tableau(27, colonne)) = 1 Then
-            creer_tous_les_fichiers_svg_bool = True
+        cell_string = contenu_du_fichier_txt_csv_en_tableau(27, colonne)
+        If Cell_pas_vide(cell_string) Then
+            If CInt(cell_string) = 1 Then
+                creer_tous_les_fichiers_svg_bool = True
+            End If
         End If
 
         ' Row 30: periods 1 to 4 select the texts at column_folder_text 96 to 99. Any other value
