@@ -38,7 +38,7 @@ Partial Public Class Form1
             cell_string = contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 1)
             If Cell_pas_vide(cell_string) Then
                 id = CInt(cell_string)
-                If id > 0 Then
+                If id > 9 Then
                     nbre_categories = nbre_categories + 1
                 End If
             End If
@@ -263,12 +263,14 @@ Partial Public Class Form1
         '--------------------------------------------------------------------
         id_max_zone = 0
 
-        ' Zones are read from consecutive rows 2 to row_max_zone + 1, while the count above takes
-        ' every filled column-2 cell up to nbre_max_de_noeuds. Zone rows must therefore be
-        ' contiguous from row 2, or a slot keeps id 0 and the last filled row is not read.
+        ' Zones are read from the filled column-2 rows in file order, the same rows the count
+        ' above takes up to nbre_max_de_noeuds, so blank rows between zone rows are skipped.
+        ligne_en_cours = 1
         For row_i_zone = 1 To row_max_zone
 
-            ligne_en_cours = row_i_zone + 1
+            Do
+                ligne_en_cours = ligne_en_cours + 1
+            Loop Until Cell_pas_vide(contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 2))
 
             ' Row read only when column 2 holds a zone id, the same test used to count
             ' row_max_zone.
@@ -451,11 +453,14 @@ Partial Public Class Form1
         '   Lecture des ids utilises de tous les Points de correspondance
         '----------------------------------------------------------------
         id_max_pole_d_echange = 0
-        ' Same contiguity rule as for zones: rows 2 to row_max_pole_correspondance + 1 are read.
-        ' Column 2 is converted with CInt without the positivity test used in the count.
+        ' Only the rows taken by the count are read: a filled column 2 holding a strictly
+        ' positive integer id, in file order.
+        ligne_en_cours = 1
         For row_i_pole_correspondance = 1 To row_max_pole_correspondance
 
-            ligne_en_cours = row_i_pole_correspondance + 1
+            Do
+                ligne_en_cours = ligne_en_cours + 1
+            Loop Until Cell_pas_vide(contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 2)) AndAlso Cell_est_integer_strictement_positif(contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 2))
 
             If Cell_pas_vide(contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 2)) Then          ' cellule remplie sur la colonne de Id of Pole d echange
                 pole_d_echange(row_i_pole_correspondance).id_pole_d_echange = CInt(contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 2))
