@@ -441,9 +441,9 @@ Partial Public Class Form1
         For i = 177 To 182
             ui_cell(i, 1).label_txt_a_afficher = i - 176
         Next
-        ' The first part ends without vbCrLf, so the appended example continues on the same line.
+        ' The first part ends with vbCrLf, so the appended example starts on a new line.
         ui_cell(187, 1).label_txt_a_afficher = "Id autorisations define open or closed links / zones." & vbCrLf & _
-            """Ids"" must be specified in the network s field (""Net_01"" and following) of the geojson file / QGis layer"
+            """Ids"" must be specified in the network s field (""Net_01"" and following) of the geojson file / QGis layer" & vbCrLf
         ' += appends to the text assigned just above, so these two statements must stay in this
         ' order.
         ui_cell(187, 1).label_txt_a_afficher += "For example, ""124"" means ""Link/zone open to subclasses 1,2 and 4""" & vbCrLf & "(hence the Id autorisation can only be a digit between 1 and 9)"
