@@ -270,7 +270,7 @@ Partial Public Class Form1
             ligne_en_cours = numero_de_row_ordre_du_link + 1
             If Cell_pas_vide(contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 2)) Then
                 ' Rows whose ID is not positive keep the default values set above.
-                If CInt(contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 2)) > 0 Then   ' on ne garde que les positifs
+                If Cell_est_integer_strictement_positif(contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 2)) AndAlso CInt(contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 2)) > 0 Then   ' on ne garde que les positifs
                     link_1_fixe(numero_de_row_ordre_du_link).row_du_link = numero_de_row_ordre_du_link
                     link_1_fixe(numero_de_row_ordre_du_link).id_qgis_link = Function_recupere_integer_strict_positif_cell_line_col(ligne_en_cours, 2)
                     link_1_fixe(numero_de_row_ordre_du_link).link_wkt_troncon_str = contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 1)
@@ -404,7 +404,7 @@ Partial Public Class Form1
                     End If
                 End If
             Else
-                Proc_warning_non_critical_without_termination(CStr(i))
+                Proc_warning_non_critical_without_termination("The line " & ligne_en_cours & " of the file " & nom_du_fichier_csv_sans_l_extension & " ne contient pas d ID de link")
             End If
         Next
 
@@ -691,7 +691,7 @@ Partial Public Class Form1
         ' the second runs back. IDs and link rows advance in the same order as when the connector
         ' rows were created, so link_1_fixe rows, IDs and node maps line up.
         For row_i_zone = 1 To row_max_zone
-            ligne_en_cours = row_max_des_links_hors_connecteurs + 2 - 1 + row_i_zone
+            ligne_en_cours = row_max_des_links_hors_connecteurs + 2 * row_i_zone
             id_qgis_du_link_en_cours = id_qgis_du_link_en_cours + 1
             row_troncon_en_cours = row_troncon_en_cours + 1
             contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 1) = "MULTILINESTRING ((" & zone(row_i_zone).x_qgis & " " _
@@ -718,7 +718,7 @@ Partial Public Class Form1
                 Next
                 link_2_suite(scenario_i, row_troncon_en_cours).est_ouvert_a_la_circulation_des_veh_VL_PL = zone_scenario_est_ouverte_a_la_circulation_des_veh_VL_PL(scenario_i, link_1_fixe(row_troncon_en_cours).row_zone_connectee)
             Next
-            ligne_en_cours = row_max_des_links_hors_connecteurs + 2 - 1 + row_i_zone + 1
+            ligne_en_cours = row_max_des_links_hors_connecteurs + 2 * row_i_zone + 1
             id_qgis_du_link_en_cours = id_qgis_du_link_en_cours + 1
             row_troncon_en_cours = row_troncon_en_cours + 1
             contenu_du_fichier_txt_csv_en_tableau(ligne_en_cours, 1) = "MULTILINESTRING ((" & noeud(Function_le_row_du_noeud_reseau_le_plus_proche_du_noeud_zone(row_i_zone)).x_qgis _
@@ -831,11 +831,24 @@ Partial Public Class Form1
         For row_link_i = 1 To row_max_link
             ' The straight-line length can only be computed now, once both end nodes exist.
             link_1_fixe(row_link_i).longueur_a_vol_d_oiseau_en_m = Fonction_distance_en_m_entre_deux_row_noeuds(noeud_row_depart_du_row_link(row_link_i), noeud_row_arrivee_du_row_link(row_link_i))
+            ' A link whose length cell was not valid takes the corrected straight-line length, and
+            ' its free-flow time is computed again from it.
+            If link_1_fixe(row_link_i).longueur_reelle_en_m = 0 And link_1_fixe(row_link_i).row_du_link > 0 Then
+                link_1_fixe(row_link_i).longueur_reelle_en_m = coeff_correcteur_longueur_link_a_vol_d_oiseau * link_1_fixe(row_link_i).longueur_a_vol_d_oiseau_en_m
+                If link_1_fixe(row_link_i).vitesse_en_ms_a_vide > 0 Then
+                    pipo_double_1 = link_1_fixe(row_link_i).longueur_reelle_en_m
+                    pipo_double_1 = pipo_double_1 / link_1_fixe(row_link_i).vitesse_en_ms_a_vide
+                    link_1_fixe(row_link_i).tps_s_parcours_a_vide = pipo_double_1
+                    If link_1_fixe(row_link_i).tps_s_parcours_a_vide < tps_en_s_de_parcours_min_d_un_troncon_a_vide Then
+                        link_1_fixe(row_link_i).tps_s_parcours_a_vide = tps_en_s_de_parcours_min_d_un_troncon_a_vide
+                    End If
+                End If
+            End If
         Next
 
         ' Cherche les noeuds superposes
-        For row_link_i = 1 To row_max_noeud
-            For row_link_k = 1 To row_max_noeud
+        For row_link_i = 1 To row_max_link
+            For row_link_k = 1 To row_max_link
                 If noeud_row_depart_du_row_link(row_link_i) <> noeud_row_arrivee_du_row_link(row_link_k) Then
                     pipotage_double_1 = noeud(noeud_row_arrivee_du_row_link(row_link_k)).x_qgis _
                                         - noeud(noeud_row_depart_du_row_link(row_link_i)).x_qgis
