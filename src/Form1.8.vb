@@ -395,7 +395,7 @@ Partial Public Class Form1
             semicolonCount = 0
             pointCount = 0
             lineCount = 0
-            Do Until reader_do.Peek = -1 Or ligne = nbr_max_de_lignes_local2
+            Do Until reader_do.Peek = -1 Or lineCount = nbr_max_de_lignes_local2
                 Ligne_en_cours_as_string = reader_do.ReadLine()
                 ' Splitting on one character gives one more piece than there are occurrences, so
                 ' "a,b,c" splits into 3 pieces and adds 2 to commaCount.
