@@ -92,13 +92,13 @@ Partial Public Class Form1
                             id_noeud_depart = CInt(contenu_du_fichier_txt_csv_en_tableau(4 + ligne, 2))
                             ' One flag array serves both header lists, so an id accepted as an
                             ' origin or as a destination is accepted in both roles.
-                            If noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_depart) = True Then
+                            If id_noeud_depart <= num_id_noeud_max AndAlso noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_depart) = True Then
                                 row_zone_depart = noeud(row_noeud_du_id_noeud(id_noeud_depart)).row_zone
                                 ' on remplit romantiquement les valeurs des cases :
                                 For colonne = 0 To row_max_zone + taille_supp_de_fichier_matrice - 5
                                     If Cell_pas_vide(contenu_du_fichier_txt_csv_en_tableau(2, 4 + colonne)) = True Then
                                         id_noeud_arrivee = CInt(contenu_du_fichier_txt_csv_en_tableau(2, 4 + colonne))
-                                        If noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_arrivee) = True Then
+                                        If id_noeud_arrivee <= num_id_noeud_max AndAlso noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud_arrivee) = True Then
                                             row_zone_arrivee = noeud(row_noeud_du_id_noeud(id_noeud_arrivee)).row_zone
                                             ' Trips within a zone are never loaded and stay at
                                             ' 0.0.
