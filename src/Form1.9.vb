@@ -36,23 +36,24 @@ Partial Public Class Form1
         Next ma_ligne_en_cours
     End Sub
     Public Sub Recupere_la_date_actuelle()
+        Dim maintenant As Date = Date.Now
         ' This gives the last two digits of the year while the year lies between 2010 and 2099.
-        annee_as_string = CStr(Date.Now.Year - 2000)
-        month_as_string = CStr(Date.Now.Month)
+        annee_as_string = CStr(maintenant.Year - 2000)
+        month_as_string = CStr(maintenant.Month)
         ' Parts below 10 get a leading zero so each one has two digits, e.g. month 3 becomes "03".
-        If Date.Now.Month < decalage_lignes_parameters_files Then
+        If maintenant.Month < decalage_lignes_parameters_files Then
             month_as_string = "0" & month_as_string
         End If
-        day_as_string = CStr(Date.Now.Day)
-        If Date.Now.Day < decalage_lignes_parameters_files Then
+        day_as_string = CStr(maintenant.Day)
+        If maintenant.Day < decalage_lignes_parameters_files Then
             day_as_string = "0" & day_as_string
         End If
-        hour_as_string = CStr(Date.Now.Hour)
-        If Date.Now.Hour < decalage_lignes_parameters_files Then
+        hour_as_string = CStr(maintenant.Hour)
+        If maintenant.Hour < decalage_lignes_parameters_files Then
             hour_as_string = "0" & hour_as_string
         End If
-        min_as_string = CStr(Date.Now.Minute)
-        If Date.Now.Minute < decalage_lignes_parameters_files Then
+        min_as_string = CStr(maintenant.Minute)
+        If maintenant.Minute < decalage_lignes_parameters_files Then
             min_as_string = "0" & min_as_string
         End If
         ' Builds names in the pattern yyMMdd_HHhmm. The two shorter forms drop the minutes, then
@@ -105,7 +106,7 @@ Partial Public Class Form1
         If File.Exists(nom_fichier_geojson_adresse_complete_local) Then
             le_fichier_existe = True
             nombre_de_colonnes_du_fichier = 0
-            Dim file_as_csv_file As New System.IO.StreamReader(nom_fichier_geojson_adresse_complete_local)
+            Using file_as_csv_file As New System.IO.StreamReader(nom_fichier_geojson_adresse_complete_local)
             ligne = 0
             nombre_de_lignes_data_du_fichier_geojson = 0
             ' ligne counts every physical line read, headers included, and reading stops after
@@ -167,10 +168,10 @@ Partial Public Class Form1
                             Do
                                 nbre_car = nbre_car + 1
                                 If reste_de_la_ligne.Substring(nbre_car, 1) = ControlChars.Quote Then quote_est_ouverte = Not quote_est_ouverte
-                            Loop Until (quote_est_ouverte = False And reste_de_la_ligne.Substring(nbre_car, 1) = ",") Or nbre_car = reste_de_la_ligne.Length
+                            Loop Until (quote_est_ouverte = False And reste_de_la_ligne.Substring(nbre_car, 1) = ",") Or nbre_car = reste_de_la_ligne.Length - 1
                             cellule_string = reste_de_la_ligne.Substring(0, nbre_car)
                             reste_de_la_ligne = reste_de_la_ligne.Remove(0, nbre_car + 1)
-                            array_du_fichier_txt_data_input(ligne - 5, colonne) = cellule_string
+                            array_du_fichier_txt_data_input(nombre_de_lignes_data_du_fichier_geojson, colonne) = cellule_string
                         Loop Until reste_de_la_ligne.Length = 0 Or colonne = nbr_de_colonnes_local2
                         If quote_est_ouverte Then MsgBox("Line " & CStr(ligne) & " of file " & nom_fichier_geojson_adresse_complete_local & " : Quotes opened and not closed", MsgBoxStyle.Information)
                         ' Keeps the widest row seen, which becomes the column count of the file.
@@ -178,7 +179,7 @@ Partial Public Class Form1
                     End If
                 End If
             Loop
-            file_as_csv_file.Close()
+            End Using
             ' A cell of at least two characters that starts and ends with a quote loses both, e.g.
             ' "id" becomes id. A lone quote character is left as it is.
             For ligne = 1 To nbr_de_lignes_local2
@@ -235,7 +236,7 @@ Partial Public Class Form1
             le_fichier_existe = True
             nombre_de_lignes_du_fichier_csv = 0
             nombre_de_colonnes_du_fichier = 0
-            Dim file_as_csv_file As New StreamReader(nom_fichier_csv_adresse_complete_local)
+            Using file_as_csv_file As New StreamReader(nom_fichier_csv_adresse_complete_local)
             ligne = 0
             Do Until file_as_csv_file.Peek = -1 Or ligne = nbr_de_lignes_local2
                 ligne += 1
@@ -258,7 +259,7 @@ Partial Public Class Form1
                         Do
                             nbre_car = nbre_car + 1
                             If reste_tempo_de_la_ligne.Substring(nbre_car, 1) = ControlChars.Quote Then quote_est_ouverte = Not quote_est_ouverte
-                        Loop Until (quote_est_ouverte = False And reste_tempo_de_la_ligne.Substring(nbre_car, 1) = car_separateur_colonne_csv_input_files) Or nbre_car = reste_tempo_de_la_ligne.Length
+                        Loop Until (quote_est_ouverte = False And reste_tempo_de_la_ligne.Substring(nbre_car, 1) = car_separateur_colonne_csv_input_files) Or nbre_car = reste_tempo_de_la_ligne.Length - 1
                         cellule_string = reste_tempo_de_la_ligne.Substring(0, nbre_car)
                         reste_tempo_de_la_ligne = reste_tempo_de_la_ligne.Remove(0, nbre_car + 1)
                         array_du_fichier_txt_data_input(ligne, colonne) = cellule_string
@@ -269,7 +270,7 @@ Partial Public Class Form1
             Loop
             ' This counts lines read, including empty ones, capped at nbr_de_lignes_local2.
             nombre_de_lignes_du_fichier_csv = ligne
-            file_as_csv_file.Close()
+            End Using
             For ligne = 1 To nbr_de_lignes_local2
                 For colonne = 1 To nbr_de_colonnes_local2
                     cell_string = array_du_fichier_txt_data_input(ligne, colonne)
