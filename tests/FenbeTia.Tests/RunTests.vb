@@ -53,7 +53,11 @@ Public Class RunTests
         Assert.Contains(run.Session.Messages, Function(m) m.Contains("Calculations completed"))
         Assert.True(File.Exists(Path.Combine(run.Results, "parameters_run_2.csv")))
         Assert.DoesNotContain("Length max of path", File.ReadAllText(Directory.GetFiles(run.Results, "log_run_2_*.txt").Single()))
-        Assert.True(File.Exists(Path.Combine(run.Results, "global_results", "general_results_run_2.csv")))
+        ' Lanes and bands have the same length here, so both indexes are the same km per km.
+        Dim general = File.ReadAllLines(Path.Combine(run.Results, "global_results", "general_results_run_2.csv"))
+        Assert.Equal(general.Single(Function(l) l.StartsWith("IK_bande")).Substring(8), general.Single(Function(l) l.StartsWith("IK_voie")).Substring(7))
+        ' The counts layer gives link 1 all vehicles, cars, trucks, its count and the gap.
+        Assert.EndsWith(",1,210,180,30,200,10,", File.ReadAllLines(Directory.GetFiles(Path.Combine(run.Results, "links_flows"), "*_count_base.csv").Single())(1))
         Assert.Equal(Scenario1, run.Flows("car_Scen1_Net_Base_mat_2025_APH_run2.geojson"))
         ' Network 2 closes B-C (links 3, 4): 1<->2 traffic moves to B-E-C (links 7 to 10).
         Assert.Equal({"1: 180 30", "2: 180 30", "3: null null", "4: null null", "5: 150 30", "6: 140 30", "7: 160 25", "8: 150 25", "9: 130 25", "10: 120 25"},
@@ -77,7 +81,28 @@ Public Class RunOptionTests
     <Fact>
     Public Sub GeoJSON_matrices_give_the_same_flows_as_the_CSV_ones()
         Using run As New ExampleRun()
-            run.Start(Sub(d) d.SetParameter(19, 2, "_traffic_model_data/matrices_geojson"))
+            run.Start(Sub(d)
+                          d.SetParameter(19, 2, "_traffic_model_data/matrices_geojson")
+                          ' A zone that the network lacks, with an id above its highest node id.
+                          Dim matrix = d.PathOf("_traffic_model_data/matrices_geojson/mat_2025_car_APH.geojson")
+                          Dim lines = File.ReadAllLines(matrix).ToList()
+                          lines.Insert(5, lines(5).Replace("""zone_O"": 1,", """zone_O"": 99,"))
+                          File.WriteAllLines(matrix, lines)
+                      End Sub)
+            Assert.Equal(RunTests.Scenario1, run.Flows("car_Scen1_Net_Base_mat_2025_APH_run2.geojson"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub A_matrix_zone_missing_from_the_network_is_reported_and_its_trips_left_out()
+        Using run As New ExampleRun()
+            run.Start(Sub(d)
+                          Dim matrix = d.PathOf("_traffic_model_data/matrices_csv/mat_2025_car_APH.csv")
+                          Dim lines = File.ReadAllLines(matrix).Select(Function(l, i) l & If(i = 0, ",99", If(i = 1, ",Z99", ",5"))).ToList()
+                          lines.Add("99,Z99,,5,5,5,5,0")
+                          File.WriteAllLines(matrix, lines)
+                      End Sub)
+            Assert.Contains("Origin(s) : " & vbCrLf & "99 ", File.ReadAllText(Directory.GetFiles(run.Results, "log_run_2_*.txt").Single()))
             Assert.Equal(RunTests.Scenario1, run.Flows("car_Scen1_Net_Base_mat_2025_APH_run2.geojson"))
         End Using
     End Sub

@@ -38,4 +38,20 @@ Public Class StartAndLoadTests
             Assert.Equal(2, session.Window.nbre_de_scenarios)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Load_reads_a_comma_decimal_and_reports_a_sub_class_coefficient_that_is_no_number()
+        Using data As New ExampleRoot()
+            data.SetParameter(283, 2, "1,5")
+            Dim session = ProgramSession.Run(Sub(s) s.Click("Button_Load_parameters"))
+            Assert.Empty(session.Messages)
+            Assert.Equal(1.5, session.Window.power_weight_of_i)
+        End Using
+        Using data As New ExampleRoot()
+            data.SetParameter(192, 6, "one")
+            Dim session = ProgramSession.Run(Sub(s) s.Click("Button_Load_parameters"))
+            Assert.Contains(session.Messages, Function(m) m.Contains("Invalid coeff pce in Sub Class Vehicle"))
+            Assert.False(session.Window.parameters_checked_and_ok_bool)
+        End Using
+    End Sub
 End Class
