@@ -145,9 +145,9 @@ Partial Public Class Form1
         ' One row per scenario, rows 130 to 170 (26 + 103 + 1 up to 26 + 103 + 41). Column 2 is
         ' the active flag, column 3 the comparison flag, column 4 the network number and column 5
         ' the matrix number.
-        For Counter = 1 To nombre_max_de_scenarios_const
+        For m = 1 To nombre_max_de_scenarios_const
             multiple_col = 2
-            cell_string = var_array_parameters_string(ligne_0_du_tab + 103 + Counter, multiple_col)
+            cell_string = var_array_parameters_string(ligne_0_du_tab + 103 + m, multiple_col)
             If cell_string = "" Or cell_string = "0" Or cell_string = "1" Then
 
             Else
@@ -155,7 +155,7 @@ Partial Public Class Form1
                 parameters_checked_and_ok_bool = False
             End If
             multiple_col = 4
-            cell_string = var_array_parameters_string(ligne_0_du_tab + 103 + Counter, multiple_col)
+            cell_string = var_array_parameters_string(ligne_0_du_tab + 103 + m, multiple_col)
             ' The network number must stay within 1..nombre_max_de_reseaux_const, i.e. 1..24;
             ' empty means not set and is accepted.
             If cell_string = "" Or Cell_est_integer_entre_bornes_incluses(cell_string, 1, nombre_max_de_reseaux_const) Then
@@ -165,7 +165,7 @@ Partial Public Class Form1
                 parameters_checked_and_ok_bool = False
             End If
             multiple_col = 5
-            cell_string = var_array_parameters_string(ligne_0_du_tab + 103 + Counter, multiple_col)
+            cell_string = var_array_parameters_string(ligne_0_du_tab + 103 + m, multiple_col)
             If cell_string = "" Or Cell_est_integer_entre_bornes_incluses(cell_string, 1, 42) Then
 
             Else
@@ -173,14 +173,14 @@ Partial Public Class Form1
                 parameters_checked_and_ok_bool = False
             End If
             multiple_col = 3
-            cell_string = var_array_parameters_string(ligne_0_du_tab + 103 + Counter, multiple_col)
+            cell_string = var_array_parameters_string(ligne_0_du_tab + 103 + m, multiple_col)
             If cell_string = "" Or cell_string = "0" Or cell_string = "1" Then
 
             Else
                 Proc_warning_non_critical_without_termination("Invalid Comparison Scenario Choice in the ""Scenarios"" Tab")
                 parameters_checked_and_ok_bool = False
             End If
-        Next Counter
+        Next m
 
         ligne_0_du_tab = 171
         For type_parent_mode_i = 1 To 6
@@ -286,12 +286,12 @@ Partial Public Class Form1
         ' when its Id in column 2 is a positive integer, so rows with a blank or zero Id are
         ' skipped entirely.
         ligne_0_du_tab = 223
-        For LinkIndex = 1 To demi_largeur_17
+        For i = 1 To demi_largeur_17
             multiple_col = 2
-            cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+            cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
             If Cell_est_integer_strictement_positif(cell_string) Then
                 multiple_col = 3
-                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                 ' Only curve Ids 1 to 3 are accepted.
                 If Cell_est_integer_entre_bornes_incluses(cell_string, 1, 3) Then
 
@@ -300,7 +300,7 @@ Partial Public Class Form1
                     parameters_checked_and_ok_bool = False
                 End If
                 multiple_col = 4
-                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                 ' Speed and both capacities must be positive integers; a decimal value is
                 ' rejected.
                 If Cell_est_integer_strictement_positif(cell_string) Then
@@ -310,7 +310,7 @@ Partial Public Class Form1
                     parameters_checked_and_ok_bool = False
                 End If
                 multiple_col = 5
-                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                 If Cell_est_integer_strictement_positif(cell_string) Then
 
                 Else
@@ -318,7 +318,7 @@ Partial Public Class Form1
                     parameters_checked_and_ok_bool = False
                 End If
                 multiple_col = 6
-                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                 If Cell_est_integer_strictement_positif(cell_string) Then
 
                 Else
@@ -327,7 +327,7 @@ Partial Public Class Form1
                 End If
 
                 multiple_col = 11
-                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                 ' The three cost factors in columns 11 to 13 may be left empty; when filled they
                 ' must be positive integers.
                 If cell_string = "" Or Cell_est_integer_strictement_positif(cell_string) Then
@@ -337,7 +337,7 @@ Partial Public Class Form1
                     parameters_checked_and_ok_bool = False
                 End If
                 multiple_col = 12
-                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                 If cell_string = "" Or Cell_est_integer_strictement_positif(cell_string) Then
 
                 Else
@@ -345,7 +345,7 @@ Partial Public Class Form1
                     parameters_checked_and_ok_bool = False
                 End If
                 multiple_col = 13
-                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                 If cell_string = "" Or Cell_est_integer_strictement_positif(cell_string) Then
 
                 Else
@@ -353,7 +353,7 @@ Partial Public Class Form1
                     parameters_checked_and_ok_bool = False
                 End If
             End If
-        Next LinkIndex
+        Next i
 
         ' Calculation block: iterations at row 282 (1..200), weight power at 283, minimum link
         ' travel time at 285 (1..20 s), then rows 287, 288, 291, 293, 296, 297 and 298.

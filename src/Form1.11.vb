@@ -33,14 +33,14 @@ Partial Public Class Form1
         End If
 
         nbre_de_scenarios = 0
-        For Counter = 1 To nombre_max_de_scenarios_const
+        For m = 1 To nombre_max_de_scenarios_const
             multiple_col = 2
             ' Scenario rows are 130 to 170 (26 - 7 + 110 + 1..41); a 1 in column 2 selects the
             ' row. This count sizes the arrays below, so the test must match the one in the
             ' filling loop.
-            If Cell_pas_vide(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + Counter, multiple_col)) Then
+            If Cell_pas_vide(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + m, multiple_col)) Then
                 multiple_col = 2
-                If CInt(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + Counter, multiple_col)) = 1 Then nbre_de_scenarios += 1
+                If CInt(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + m, multiple_col)) = 1 Then nbre_de_scenarios += 1
             End If
         Next
 
@@ -53,23 +53,23 @@ Partial Public Class Form1
 
         scenario_de_comparaison_pour_delta = 0
         scenario_i = 0
-        For Counter = 1 To nombre_max_de_scenarios_const
+        For m = 1 To nombre_max_de_scenarios_const
             multiple_col = 2
-            If Cell_pas_vide(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + Counter, multiple_col)) Then
+            If Cell_pas_vide(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + m, multiple_col)) Then
                 multiple_col = 2
-                If CInt(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + Counter, multiple_col)) = 1 Then
+                If CInt(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + m, multiple_col)) = 1 Then
                     scenario_i += 1
                     multiple_col = 4
                     ' Columns 4 and 5 are read without a blank test, so every selected row must
                     ' hold integers there, or CInt throws.
-                    reseau_num(scenario_i) = CInt(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + Counter, multiple_col)) ' num du reseau du scenario
+                    reseau_num(scenario_i) = CInt(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + m, multiple_col)) ' num du reseau du scenario
                     multiple_col = 5
-                    matrice_numero_du_scenar(scenario_i) = CInt(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + Counter, multiple_col)) ' num de la mat mis par l'utilisateur (horizon)
+                    matrice_numero_du_scenar(scenario_i) = CInt(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + m, multiple_col)) ' num de la mat mis par l'utilisateur (horizon)
 
                     multiple_col = 3
-                    If Cell_pas_vide(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + Counter, multiple_col)) Then
+                    If Cell_pas_vide(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + m, multiple_col)) Then
                         multiple_col = 3
-                        If CInt(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + Counter, multiple_col)) = 1 Then
+                        If CInt(var_array_parameters_string(ligne_0_du_tab - 7 + 110 + m, multiple_col)) = 1 Then
                             ' When several selected rows have 1 in column 3, the last one becomes
                             ' the comparison scenario; 0 means none.
                             scenario_de_comparaison_pour_delta = scenario_i
@@ -372,23 +372,23 @@ Partial Public Class Form1
         nbre_categories = 0
         id_max_categories = 0
 
-        LinkIndex = 0
-        ' Scans rows 228 to 278 (223 + 4 + 1..51). A blank id cell leaves NodeIndex at its
+        i = 0
+        ' Scans rows 228 to 278 (223 + 4 + 1..51). A blank id cell leaves id at its
         ' previous value, so blank rows do not end the scan; it stops after the first id of 0 or
         ' below, or after 51 rows. Only ids above 9 are counted, as the loop on 421 stores only
         ' those.
         Do
-            LinkIndex += 1
+            i += 1
 
             multiple_col = 2
-            cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+            cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
             If Cell_pas_vide(cell_string) Then
-                NodeIndex = CInt(cell_string)
+                id = CInt(cell_string)
 
-                If NodeIndex > 9 Then nbre_categories += 1
-                If NodeIndex > id_max_categories Then id_max_categories = NodeIndex
+                If id > 9 Then nbre_categories += 1
+                If id > id_max_categories Then id_max_categories = id
             End If
-        Loop While LinkIndex < nbre_max_category And NodeIndex > 0
+        Loop While i < nbre_max_category And id > 0
 
         row_max_category = nbre_categories
         ReDim categorie_troncons(row_max_category)
@@ -409,33 +409,33 @@ Partial Public Class Form1
             categorie_troncons(row_category).type_function_q_v = 0
         Next
 
-        For LinkIndex = 1 To id_max_categories
-            row_de_la_id_category(LinkIndex) = 0
+        For i = 1 To id_max_categories
+            row_de_la_id_category(i) = 0
         Next
 
         row_category = 0
         ' This pass reads all 51 rows, while the count on 386 stops at the first id of 0 or below,
         ' so the table must keep its categories in one block; an id above 9 after such a row has
         ' no slot in categorie_troncons.
-        For LinkIndex = 1 To nbre_max_category
+        For i = 1 To nbre_max_category
             multiple_col = 2
-            cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+            cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
             If Cell_pas_vide(cell_string) Then
-                NodeIndex = CInt(cell_string)
+                id = CInt(cell_string)
 
-                If NodeIndex > 0 Then
-                    If NodeIndex > 9 Then
+                If id > 0 Then
+                    If id > 9 Then
                         row_category += 1
                         multiple_col = 2
-                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                         categorie_troncons(row_category).id = CInt(cell_string)
 
                         multiple_col = 3
-                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                         If Cell_pas_vide(cell_string) Then categorie_troncons(row_category).id_curve = CInt(cell_string)
 
                         multiple_col = 4
-                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                         ' A blank speed cell keeps pipa_dble from the previous category, so that
                         ' category reuses the last speed read.
                         If Cell_pas_vide(cell_string) Then pipa_dble = CDbl(cell_string)
@@ -450,18 +450,18 @@ Partial Public Class Form1
                         End If
 
                         multiple_col = 5
-                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                         If Cell_pas_vide(cell_string) Then categorie_troncons(row_category).capacity_heure = CInt(cell_string)
 
                         multiple_col = 6
-                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                         If Cell_pas_vide(cell_string) Then categorie_troncons(row_category).capacity_jour = CInt(cell_string)
 
                         ' The constant serves as a column number here: column 10 holds the
                         ' priority. Only the exact lower-case "major" (2) and "minor" (1) are
                         ' recognized; anything else leaves 0.
                         multiple_col = decalage_lignes_parameters_files
-                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                         If Cell_pas_vide(cell_string) Then
                             If cell_string = "major" Then categorie_troncons(row_category).priority = 2
                             If cell_string = "minor" Then categorie_troncons(row_category).priority = 1
@@ -470,21 +470,21 @@ Partial Public Class Form1
                         ' Cost factors are in hundredths and a blank means 100, i.e. a factor of
                         ' 1.0; 150 would mean 1.5.
                         multiple_col = 11
-                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                         If Cell_pas_vide(cell_string) Then
                             categorie_troncons(row_category).category_cost_factor_x100_VL = CInt(cell_string)
                         Else
                             categorie_troncons(row_category).category_cost_factor_x100_VL = 100
                         End If
                         multiple_col = 12
-                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                         If Cell_pas_vide(cell_string) Then
                             categorie_troncons(row_category).category_cost_factor_x100_PL = CInt(cell_string)
                         Else
                             categorie_troncons(row_category).category_cost_factor_x100_PL = 100
                         End If
                         multiple_col = 13
-                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + LinkIndex, multiple_col)
+                        cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                         If Cell_pas_vide(cell_string) Then
                             categorie_troncons(row_category).category_cost_factor_x100_TC = CInt(cell_string)
                         Else

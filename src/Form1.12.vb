@@ -230,17 +230,17 @@ Partial Public Class Form1
         For ligne_en_cours = 1 To nombre_de_lignes_data_du_fichier_geojson - 1
             If array_du_fichier_txt_data_input(ligne_en_cours, num_col_zones_geojson_id_zone_QGis) = "" Then
                 intervertion_realisee = False
-                LinkIndex = 0
+                i = 0
                 Do
-                    LinkIndex = LinkIndex + 1
-                    If array_du_fichier_txt_data_input(ligne_en_cours + LinkIndex, num_col_zones_geojson_id_zone_QGis) <> "" Then
+                    i = i + 1
+                    If array_du_fichier_txt_data_input(ligne_en_cours + i, num_col_zones_geojson_id_zone_QGis) <> "" Then
                         For colonne = 1 To nombre_de_colonnes_max_des_fichiers_reseaux_nodes_geojson
-                            array_du_fichier_txt_data_input(ligne_en_cours, colonne) = array_du_fichier_txt_data_input(ligne_en_cours + LinkIndex, colonne)
-                            array_du_fichier_txt_data_input(ligne_en_cours + LinkIndex, colonne) = ""
+                            array_du_fichier_txt_data_input(ligne_en_cours, colonne) = array_du_fichier_txt_data_input(ligne_en_cours + i, colonne)
+                            array_du_fichier_txt_data_input(ligne_en_cours + i, colonne) = ""
                         Next
                         intervertion_realisee = True
                     End If
-                Loop Until intervertion_realisee Or ligne_en_cours + LinkIndex = nombre_de_lignes_data_du_fichier_geojson
+                Loop Until intervertion_realisee Or ligne_en_cours + i = nombre_de_lignes_data_du_fichier_geojson
             End If
         Next
 
@@ -347,8 +347,8 @@ Partial Public Class Form1
 
         ' An entry of 0 means that no zone has this Id.
         ReDim row_zone_du_id_zone(id_max_zone)
-        For NodeIndex = 1 To id_max_zone
-            row_zone_du_id_zone(NodeIndex) = 0
+        For id = 1 To id_max_zone
+            row_zone_du_id_zone(id) = 0
         Next
         For row_i_zone = 1 To row_max_zone
             ' Ids must be non-negative integers no greater than id_max_zone, because they index

@@ -150,22 +150,22 @@ Partial Public Class Form1
             If array_du_fichier_txt_data_input(ligne_en_cours, num_col_geojson_num_correspondance_QGis) = "" Then
 
                 intervertion_realisee = False
-                LinkIndex = 0
+                i = 0
 
                 ' Searches downward from the empty row and stops at the first row with an Id or at
                 ' the last data row; if none is found, the row stays empty.
                 Do
-                    LinkIndex = LinkIndex + 1
+                    i = i + 1
 
-                    If array_du_fichier_txt_data_input(ligne_en_cours + LinkIndex, num_col_geojson_num_correspondance_QGis) <> "" Then
+                    If array_du_fichier_txt_data_input(ligne_en_cours + i, num_col_geojson_num_correspondance_QGis) <> "" Then
                         For colonne = 1 To nombre_de_colonnes_max_des_fichiers_reseaux_nodes_geojson
-                            array_du_fichier_txt_data_input(ligne_en_cours, colonne) = array_du_fichier_txt_data_input(ligne_en_cours + LinkIndex, colonne)
-                            array_du_fichier_txt_data_input(ligne_en_cours + LinkIndex, colonne) = ""
+                            array_du_fichier_txt_data_input(ligne_en_cours, colonne) = array_du_fichier_txt_data_input(ligne_en_cours + i, colonne)
+                            array_du_fichier_txt_data_input(ligne_en_cours + i, colonne) = ""
                         Next colonne
                         intervertion_realisee = True
                     End If
 
-                Loop While (Not intervertion_realisee) And ligne_en_cours + LinkIndex <> nombre_de_lignes_data_du_fichier_geojson
+                Loop While (Not intervertion_realisee) And ligne_en_cours + i <> nombre_de_lignes_data_du_fichier_geojson
 
             End If
 

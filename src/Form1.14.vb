@@ -18,9 +18,9 @@ Partial Public Class Form1
 
         ReDim liste_des_20_links_0_1(20)
         ReDim liste_des_20_links_1_2(20)
-        For LinkIndex = 1 To 20
-            liste_des_20_links_0_1(LinkIndex) = 0
-            liste_des_20_links_1_2(LinkIndex) = 0
+        For i = 1 To 20
+            liste_des_20_links_0_1(i) = 0
+            liste_des_20_links_1_2(i) = 0
         Next
 
         For row_link_i = 1 To row_max_des_links_hors_connecteurs
@@ -79,15 +79,15 @@ Partial Public Class Form1
             If nbre_links_0_1_m > 0 Then
                 If nbre_links_0_1_m >= 20 Then
                     Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, "First 20 links less than 1 meter apart : ")
-                    For LinkIndex = 1 To 20
-                        Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_0_1(LinkIndex)))
+                    For i = 1 To 20
+                        Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_0_1(i)))
                     Next
                     Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "")
 
                 Else
                     Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, CStr(nbre_links_0_1_m) & " links less than 1 meter apart : ")
-                    For LinkIndex = 1 To nbre_links_0_1_m
-                        Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_0_1(LinkIndex)))
+                    For i = 1 To nbre_links_0_1_m
+                        Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_0_1(i)))
                     Next
                     Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "")
 
@@ -96,14 +96,14 @@ Partial Public Class Form1
             If nbre_links_1_2_m > 0 Then
                 If nbre_links_1_2_m >= 20 Then
                     Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, "First 20 links separated by 1 to 2 meters : ")
-                    For LinkIndex = 1 To 20
-                        Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_1_2(LinkIndex)))
+                    For i = 1 To 20
+                        Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_1_2(i)))
                     Next
                     Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "")
                 Else
                     Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, CStr(nbre_links_1_2_m) & " links separated by 1 to 2 meters : ")
-                    For LinkIndex = 1 To nbre_links_1_2_m
-                        Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_1_2(LinkIndex)))
+                    For i = 1 To nbre_links_1_2_m
+                        Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_1_2(i)))
                     Next
                     Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "")
 
@@ -116,8 +116,8 @@ Partial Public Class Form1
         nbre_links_identiques = 0
 
         ReDim liste_des_50_links_identiques(nbre_max_category - 1)
-        For LinkIndex = 1 To demi_largeur_17
-            liste_des_50_links_identiques(LinkIndex) = 0
+        For i = 1 To demi_largeur_17
+            liste_des_50_links_identiques(i) = 0
         Next
         ' The inner loop starts at row_link_i + 1, so each unordered pair is tested once and the
         ' id stored is the lower row of the pair.
@@ -155,8 +155,8 @@ Partial Public Class Form1
             Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "WARNING - " & CStr(nbre_links_identiques) & " duplicate links :")
             Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "  (note that all the coordinates are truncated to the meter)")
             If nbre_links_identiques >= demi_largeur_17 Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "First 50 duplicate links : ")
-            For LinkIndex = 1 To demi_largeur_17
-                If LinkIndex <= nbre_links_identiques Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_50_links_identiques(LinkIndex)))
+            For i = 1 To demi_largeur_17
+                If i <= nbre_links_identiques Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_50_links_identiques(i)))
             Next
         End If
         ' The list is shrunk once it has been reported.
@@ -171,14 +171,14 @@ Partial Public Class Form1
         Dim liste_des_20_links_avec_noeud_a_5_links() As Integer
         ReDim nbre_links_du_noeud_arrivee_link(row_max_des_links_hors_connecteurs)
 
-        For LinkIndex = 0 To 6
-            nbre_de_link_depuis_5_links(LinkIndex) = 0
+        For i = 0 To 6
+            nbre_de_link_depuis_5_links(i) = 0
         Next
         ReDim liste_des_20_links_6_ou_5(20)
         ReDim liste_des_20_links_avec_noeud_a_5_links(20)
-        For LinkIndex = 1 To 20
-            liste_des_20_links_6_ou_5(LinkIndex) = 0
-            liste_des_20_links_avec_noeud_a_5_links(LinkIndex) = 0
+        For i = 1 To 20
+            liste_des_20_links_6_ou_5(i) = 0
+            liste_des_20_links_avec_noeud_a_5_links(i) = 0
         Next
 
         For row_link_i = 1 To row_max_des_links_hors_connecteurs
@@ -216,15 +216,15 @@ Partial Public Class Form1
             If nbre_de_link_depuis_5_links(5) > 0 Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "    " & CStr(nbre_de_link_depuis_5_links(5)) & " links connected to 5 links")
             If nbre_de_link_depuis_5_links(6) > 0 Then
                 Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, "Links connected to 6 or more links : ")
-                For LinkIndex = 1 To 20
-                    If LinkIndex <= nbre_de_link_depuis_5_links(6) Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_6_ou_5(LinkIndex)))
+                For i = 1 To 20
+                    If i <= nbre_de_link_depuis_5_links(6) Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_6_ou_5(i)))
                 Next
                 Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "")
             End If
             If nbre_de_link_depuis_5_links(5) > 0 Then
                 Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, "links connected to 5 links : ")
-                For LinkIndex = 1 To 20
-                    If LinkIndex <= nbre_de_link_depuis_5_links(5) Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_avec_noeud_a_5_links(LinkIndex)))
+                For i = 1 To 20
+                    If i <= nbre_de_link_depuis_5_links(5) Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_20_links_avec_noeud_a_5_links(i)))
                 Next
             End If
         End If
@@ -259,8 +259,8 @@ Partial Public Class Form1
         ReDim row_troncons_arrivants_au_row_noeud(row_max_noeud, nbre_max_de_troncons_arrivants_a_un_noeud)
 
         For row_i_noeud = 1 To row_max_noeud
-            For LinkIndex = 1 To nbre_max_de_troncons_arrivants_a_un_noeud
-                row_troncons_arrivants_au_row_noeud(row_i_noeud, LinkIndex) = 0
+            For i = 1 To nbre_max_de_troncons_arrivants_a_un_noeud
+                row_troncons_arrivants_au_row_noeud(row_i_noeud, i) = 0
             Next
         Next
 
@@ -268,11 +268,11 @@ Partial Public Class Form1
         ' last arriving link stay 0. Example: links 4 and 9 arriving, with a maximum of 3, give 0,
         ' 4, 9, 0.
         For row_i_noeud = 1 To row_max_noeud
-            LinkIndex = 0
+            i = 0
             For row_link_i = 1 To row_max_link_dont_connecteurs
                 If noeud_row_arrivee_du_row_link(row_link_i) = row_i_noeud Then
-                    LinkIndex = LinkIndex + 1
-                    row_troncons_arrivants_au_row_noeud(row_i_noeud, LinkIndex) = row_link_i
+                    i = i + 1
+                    row_troncons_arrivants_au_row_noeud(row_i_noeud, i) = row_link_i
                 End If
             Next
         Next
@@ -389,10 +389,10 @@ Partial Public Class Form1
                     ' same sweep, so one sweep may advance more than one link. loop_i also counts
                     ' the final sweep that changes nothing. Example: a chain of three links in row
                     ' order is fully marked in sweep 1, and sweep 2 ends the loop with loop_i = 2.
-                    For LinkIndex = 1 To row_max_link_dont_connecteurs
-                        If noeud_deja_atteint(noeud_row_depart_du_row_link(LinkIndex)) Then
-                            If Not noeud_deja_atteint(noeud_row_arrivee_du_row_link(LinkIndex)) Then
-                                noeud_deja_atteint(noeud_row_arrivee_du_row_link(LinkIndex)) = True
+                    For i = 1 To row_max_link_dont_connecteurs
+                        If noeud_deja_atteint(noeud_row_depart_du_row_link(i)) Then
+                            If Not noeud_deja_atteint(noeud_row_arrivee_du_row_link(i)) Then
+                                noeud_deja_atteint(noeud_row_arrivee_du_row_link(i)) = True
                                 aucun_cout_acces_noeud_modifie = False
                             End If
                         End If

@@ -61,8 +61,8 @@ Partial Public Class Form1
 
                     ' Flags are cleared for each matrix so that zones accepted for one file do not
                     ' count for the next.
-                    For NodeId = 1 To num_id_noeud_max
-                        noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(NodeId) = False
+                    For id_noeud = 1 To num_id_noeud_max
+                        noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud) = False
                     Next
 
                     Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "Matrix Zones missing from the network :")

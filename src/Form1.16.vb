@@ -77,9 +77,9 @@ Partial Public Class Form1
                 If le_fichier_matrice_existe(row_veh_matrice_trips_i) Then
                     ' Cleared for each matrix, so zones confirmed by an earlier matrix do not
                     ' count for this one.
-                    For NodeId = 1 To num_id_noeud_max
-                        noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(NodeId) = False
-                    Next NodeId
+                    For id_noeud = 1 To num_id_noeud_max
+                        noeud_de_la_matrice_existe_dans_la_liste_des_noeuds_generateurs(id_noeud) = False
+                    Next id_noeud
                     '--------------------------------------
                     Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, "    Matrix Zone(s) missing from the network : Origin(s) : ")
                     nombre_de_destinations_de_la_matrice_csv(row_veh_matrice_trips_i) = 0

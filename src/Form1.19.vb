@@ -100,26 +100,26 @@ Partial Public Class Form1
 
 
                         'a) Augmentation du flux de chaque OD
-                        For LinkIndex = 1 To row_max_zone
-                            For ZoneIndex = 1 To row_max_zone
-                                If LinkIndex <> ZoneIndex And matrices_type_veh_input_calee(LinkIndex, ZoneIndex) > 0 Then
-                                    '#### for TempOne = 1 to 2 ==> teste de la diminution du flux sur un OD (TempOne = 1) et de l'augmentation de celui-çi (TempOne = 2)
-                                    For TempOne = 1 To 2
+                        For i = 1 To row_max_zone
+                            For j = 1 To row_max_zone
+                                If i <> j And matrices_type_veh_input_calee(i, j) > 0 Then
+                                    '#### for pipo1 = 1 to 2 ==> teste de la diminution du flux sur un OD (pipo1 = 1) et de l'augmentation de celui-çi (pipo1 = 2)
+                                    For pipo1 = 1 To 2
                                         ' The step size is the square root of the cell, so large
                                         ' cells move by a smaller fraction. For example, 100 trips
                                         ' gives a step of 10, a coefficient of -0.1 or +0.1, and a
                                         ' trial value of 90 or 110.
-                                        valeur_a_troquer = Math.Sqrt(matrices_type_veh_input_calee(LinkIndex, ZoneIndex))
-                                        If TempOne = 1 And valeur_a_troquer >= matrices_type_veh_input_calee(LinkIndex, ZoneIndex) Then Continue For
+                                        valeur_a_troquer = Math.Sqrt(matrices_type_veh_input_calee(i, j))
+                                        If pipo1 = 1 And valeur_a_troquer >= matrices_type_veh_input_calee(i, j) Then Continue For
 
                                         ' The first trial lowers the cell and the second raises
                                         ' it. If the lowering is kept, the raise is then tried
                                         ' from the new, lower value.
-                                        If TempOne = 1 Then
-                                            coeff_d_augmentation_de_l_OD_1 = -1 * valeur_a_troquer / matrices_type_veh_input_calee(LinkIndex, ZoneIndex)
+                                        If pipo1 = 1 Then
+                                            coeff_d_augmentation_de_l_OD_1 = -1 * valeur_a_troquer / matrices_type_veh_input_calee(i, j)
                                         End If
-                                        If TempOne = 2 Then
-                                            coeff_d_augmentation_de_l_OD_1 = valeur_a_troquer / matrices_type_veh_input_calee(LinkIndex, ZoneIndex)
+                                        If pipo1 = 2 Then
+                                            coeff_d_augmentation_de_l_OD_1 = valeur_a_troquer / matrices_type_veh_input_calee(i, j)
                                         End If
                                         nbre_pts_de_calage_concernes_par_l_OD_1 = 0
                                         somme_des_ecarts_au_carre_avant = 0
@@ -133,7 +133,7 @@ Partial Public Class Form1
                                             ' points neither help nor block the change.
                                             If link_2_suite(1, row_link_du_point_de_calage(row_point_de_calage)).comptages_a_utiliser > 0 Then
                                                 If link_de_calage_flux_tot(row_point_de_calage) > 0 Then
-                                                    If link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) > 0 Then
+                                                    If link_de_calage_flux_od(i, j, row_point_de_calage) > 0 Then
                                                         nbre_pts_de_calage_concernes_par_l_OD_1 += 1
                                                         ecart_avant = link_2_suite(1, row_link_du_point_de_calage(row_point_de_calage)).comptages_a_utiliser - link_de_calage_flux_tot(row_point_de_calage)
                                                         somme_des_ecarts_au_carre_avant = somme_des_ecarts_au_carre_avant + ecart_avant * ecart_avant
@@ -141,7 +141,7 @@ Partial Public Class Form1
 
                                                         ' The predicted total assumes the OD's share on the
                                                         ' link scales in proportion to the OD flow.
-                                                        pipotage_double_2 = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage)
+                                                        pipotage_double_2 = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(i, j, row_point_de_calage)
                                                         ecart_apres = link_2_suite(1, row_link_du_point_de_calage(row_point_de_calage)).comptages_a_utiliser - pipotage_double_2
                                                         somme_des_ecarts_au_carre_apres = somme_des_ecarts_au_carre_apres + ecart_apres * ecart_apres
 
@@ -169,19 +169,19 @@ Partial Public Class Form1
                                           (iteration_nbre_points_de_calage = 5 And nbre_pts_de_calage_ameliores > 5)) Then
 
 
-                                            matrices_type_veh_input_calee(LinkIndex, ZoneIndex) = matrices_type_veh_input_calee(LinkIndex, ZoneIndex) * (1 + coeff_d_augmentation_de_l_OD_1)
+                                            matrices_type_veh_input_calee(i, j) = matrices_type_veh_input_calee(i, j) * (1 + coeff_d_augmentation_de_l_OD_1)
 
                                             For row_point_de_calage = 1 To nombre_total_de_links_de_calage
                                                 If link_2_suite(1, row_link_du_point_de_calage(row_point_de_calage)).comptages_a_utiliser > 0 Then
                                                     If link_de_calage_flux_tot(row_point_de_calage) > 0 Then
-                                                        If link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) > 0 Then
+                                                        If link_de_calage_flux_od(i, j, row_point_de_calage) > 0 Then
 
                                                             ' The total must be updated before the share is
                                                             ' scaled on the next line, because it adds the
                                                             ' change computed from the unscaled share. Swapping
                                                             ' these two lines would apply the change twice.
-                                                            link_de_calage_flux_tot(row_point_de_calage) = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage)
-                                                            link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) = link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) * (1 + coeff_d_augmentation_de_l_OD_1)
+                                                            link_de_calage_flux_tot(row_point_de_calage) = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(i, j, row_point_de_calage)
+                                                            link_de_calage_flux_od(i, j, row_point_de_calage) = link_de_calage_flux_od(i, j, row_point_de_calage) * (1 + coeff_d_augmentation_de_l_OD_1)
                                                         End If
                                                     End If
                                                 End If
@@ -200,16 +200,16 @@ Partial Public Class Form1
                     Loop Until iteration_nbre_points_de_calage < 1
 
                     '*** test if flows is improved if we increase the OD flows of i,j divided by k,l
-                    For LinkIndex = 1 To row_max_zone
-                        For ZoneIndex = 1 To row_max_zone
-                            If LinkIndex <> ZoneIndex And matrices_type_veh_input_calee(LinkIndex, ZoneIndex) > 0 Then
+                    For i = 1 To row_max_zone
+                        For j = 1 To row_max_zone
+                            If i <> j And matrices_type_veh_input_calee(i, j) > 0 Then
                                 For k = 1 To row_max_zone
                                     For L = 1 To row_max_zone
 
                                         If k <> L Then
                                             If matrices_type_veh_input_calee(k, L) > 0 Then
-                                                If LinkIndex <> k Then
-                                                    If ZoneIndex <> L Then
+                                                If i <> k Then
+                                                    If j <> L Then
 
                                                         ' The amount moved is the square root of the smaller
                                                         ' of the two cells. For example, with 100 and 25 the
@@ -217,14 +217,14 @@ Partial Public Class Form1
                                                         ' (coefficient 0.05) and the second falls to 20
                                                         ' (coefficient 0.2). This moves trips from k,L to
                                                         ' i,j.
-                                                        valeur_a_troquer = Math.Sqrt(matrices_type_veh_input_calee(LinkIndex, ZoneIndex))
+                                                        valeur_a_troquer = Math.Sqrt(matrices_type_veh_input_calee(i, j))
                                                         If Math.Sqrt(matrices_type_veh_input_calee(k, L)) < valeur_a_troquer Then
                                                             valeur_a_troquer = Math.Sqrt(matrices_type_veh_input_calee(k, L))
                                                         End If
                                                         If valeur_a_troquer >= matrices_type_veh_input_calee(k, L) Then Continue For
 
 
-                                                        coeff_d_augmentation_de_l_OD_1 = valeur_a_troquer / matrices_type_veh_input_calee(LinkIndex, ZoneIndex)
+                                                        coeff_d_augmentation_de_l_OD_1 = valeur_a_troquer / matrices_type_veh_input_calee(i, j)
                                                         coeff_d_augmentation_de_l_OD_2 = valeur_a_troquer / matrices_type_veh_input_calee(k, L)
 
                                                         nbre_pts_de_calage_concernes_par_l_OD_1 = 0
@@ -232,7 +232,7 @@ Partial Public Class Form1
                                                         tous_pts_de_calage_ameliore = True
                                                         nbre_pts_de_calage_ameliores = 0
 
-                                                        matrices_type_veh_input_calee_de_test_OD_1 = matrices_type_veh_input_calee(LinkIndex, ZoneIndex) * (1 + (valeur_a_troquer / matrices_type_veh_input_calee(LinkIndex, ZoneIndex)))
+                                                        matrices_type_veh_input_calee_de_test_OD_1 = matrices_type_veh_input_calee(i, j) * (1 + (valeur_a_troquer / matrices_type_veh_input_calee(i, j)))
                                                         matrices_type_veh_input_calee_de_test_OD_2 = matrices_type_veh_input_calee(k, L) * (1 - (valeur_a_troquer / matrices_type_veh_input_calee(k, L)))
 
                                                         For row_point_de_calage = 1 To nombre_total_de_links_de_calage
@@ -241,10 +241,10 @@ Partial Public Class Form1
                                                                     ' Three separate cases: the point carries only i,j,
                                                                     ' only k,L, or both. A point carrying neither pair
                                                                     ' is not counted.
-                                                                    If link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) > 0 And link_de_calage_flux_od(k, L, row_point_de_calage) = 0 Then
+                                                                    If link_de_calage_flux_od(i, j, row_point_de_calage) > 0 And link_de_calage_flux_od(k, L, row_point_de_calage) = 0 Then
                                                                         nbre_pts_de_calage_concernes_par_l_OD_1 += 1
                                                                         ecart_avant = link_2_suite(1, row_link_du_point_de_calage(row_point_de_calage)).comptages_a_utiliser - link_de_calage_flux_tot(row_point_de_calage)
-                                                                        pipotage_double_2 = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage)
+                                                                        pipotage_double_2 = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(i, j, row_point_de_calage)
                                                                         ecart_apres = link_2_suite(1, row_link_du_point_de_calage(row_point_de_calage)).comptages_a_utiliser - pipotage_double_2
 
                                                                         If (ecart_apres * ecart_apres) > (ecart_avant * ecart_avant) Then
@@ -255,7 +255,7 @@ Partial Public Class Form1
 
                                                                     End If
 
-                                                                    If link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) = 0 And link_de_calage_flux_od(k, L, row_point_de_calage) > 0 Then
+                                                                    If link_de_calage_flux_od(i, j, row_point_de_calage) = 0 And link_de_calage_flux_od(k, L, row_point_de_calage) > 0 Then
 
                                                                         nbre_pts_de_calage_concernes_par_l_OD_2 += 1
                                                                         ecart_avant = link_2_suite(1, row_link_du_point_de_calage(row_point_de_calage)).comptages_a_utiliser - link_de_calage_flux_tot(row_point_de_calage)
@@ -272,11 +272,11 @@ Partial Public Class Form1
                                                                     ' When a point carries both pairs, the gain on i,j
                                                                     ' and the loss on k,L are combined before comparing
                                                                     ' the gaps.
-                                                                    If link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) > 0 And link_de_calage_flux_od(k, L, row_point_de_calage) > 0 Then
+                                                                    If link_de_calage_flux_od(i, j, row_point_de_calage) > 0 And link_de_calage_flux_od(k, L, row_point_de_calage) > 0 Then
 
                                                                         nbre_pts_de_calage_concernes_par_l_OD_1 += 1
                                                                         ecart_avant = link_2_suite(1, row_link_du_point_de_calage(row_point_de_calage)).comptages_a_utiliser - link_de_calage_flux_tot(row_point_de_calage)
-                                                                        pipotage_double_2 = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage)
+                                                                        pipotage_double_2 = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(i, j, row_point_de_calage)
                                                                         pipotage_double_2 -= coeff_d_augmentation_de_l_OD_2 * link_de_calage_flux_od(k, L, row_point_de_calage)
 
                                                                         ecart_apres = link_2_suite(1, row_link_du_point_de_calage(row_point_de_calage)).comptages_a_utiliser - pipotage_double_2
@@ -297,7 +297,7 @@ Partial Public Class Form1
                                                         If tous_pts_de_calage_ameliore = True And nbre_pts_de_calage_ameliores > 2 Then
 
 
-                                                            matrices_type_veh_input_calee(LinkIndex, ZoneIndex) = matrices_type_veh_input_calee_de_test_OD_1
+                                                            matrices_type_veh_input_calee(i, j) = matrices_type_veh_input_calee_de_test_OD_1
                                                             matrices_type_veh_input_calee(k, L) = matrices_type_veh_input_calee_de_test_OD_2
 
                                                             For row_point_de_calage = 1 To nombre_total_de_links_de_calage
@@ -307,26 +307,26 @@ Partial Public Class Form1
                                                                         ' branches runs. Scaling a share leaves a zero share
                                                                         ' at zero, and a positive i,j share stays positive,
                                                                         ' so the later tests still see the same case.
-                                                                        If link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) > 0 And link_de_calage_flux_od(k, L, row_point_de_calage) = 0 Then
-                                                                            link_de_calage_flux_tot(row_point_de_calage) = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage)
-                                                                            link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) = link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) * (1 + coeff_d_augmentation_de_l_OD_1)
+                                                                        If link_de_calage_flux_od(i, j, row_point_de_calage) > 0 And link_de_calage_flux_od(k, L, row_point_de_calage) = 0 Then
+                                                                            link_de_calage_flux_tot(row_point_de_calage) = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(i, j, row_point_de_calage)
+                                                                            link_de_calage_flux_od(i, j, row_point_de_calage) = link_de_calage_flux_od(i, j, row_point_de_calage) * (1 + coeff_d_augmentation_de_l_OD_1)
                                                                         End If
 
-                                                                        If link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) = 0 And link_de_calage_flux_od(k, L, row_point_de_calage) > 0 Then
+                                                                        If link_de_calage_flux_od(i, j, row_point_de_calage) = 0 And link_de_calage_flux_od(k, L, row_point_de_calage) > 0 Then
 
                                                                             link_de_calage_flux_tot(row_point_de_calage) = link_de_calage_flux_tot(row_point_de_calage) - coeff_d_augmentation_de_l_OD_2 * link_de_calage_flux_od(k, L, row_point_de_calage)
                                                                             link_de_calage_flux_od(k, L, row_point_de_calage) = link_de_calage_flux_od(k, L, row_point_de_calage) * (1 - coeff_d_augmentation_de_l_OD_2)
                                                                         End If
 
-                                                                        If link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) > 0 And link_de_calage_flux_od(k, L, row_point_de_calage) > 0 Then
+                                                                        If link_de_calage_flux_od(i, j, row_point_de_calage) > 0 And link_de_calage_flux_od(k, L, row_point_de_calage) > 0 Then
 
                                                                             ' Both totals are adjusted from the shares before
                                                                             ' those shares are rescaled on the lines below. This
                                                                             ' follows the same order as the single-OD update.
-                                                                            link_de_calage_flux_tot(row_point_de_calage) = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage)
+                                                                            link_de_calage_flux_tot(row_point_de_calage) = link_de_calage_flux_tot(row_point_de_calage) + coeff_d_augmentation_de_l_OD_1 * link_de_calage_flux_od(i, j, row_point_de_calage)
                                                                             link_de_calage_flux_tot(row_point_de_calage) = link_de_calage_flux_tot(row_point_de_calage) - coeff_d_augmentation_de_l_OD_2 * link_de_calage_flux_od(k, L, row_point_de_calage)
 
-                                                                            link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) = link_de_calage_flux_od(LinkIndex, ZoneIndex, row_point_de_calage) * (1 + coeff_d_augmentation_de_l_OD_1)
+                                                                            link_de_calage_flux_od(i, j, row_point_de_calage) = link_de_calage_flux_od(i, j, row_point_de_calage) * (1 + coeff_d_augmentation_de_l_OD_1)
                                                                             link_de_calage_flux_od(k, L, row_point_de_calage) = link_de_calage_flux_od(k, L, row_point_de_calage) * (1 - coeff_d_augmentation_de_l_OD_2)
                                                                         End If
                                                                     End If

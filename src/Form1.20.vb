@@ -17,12 +17,12 @@ Partial Public Class Form1
     ''' false receive nothing.
     ''' </summary>
     Sub Mise_a_jour_charge_des_noeuds()
-        For LinkIndex = 1 To row_max_link_dont_connecteurs 'Calcul uvp au noeud
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+        For i = 1 To row_max_link_dont_connecteurs 'Calcul uvp au noeud
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
                 For row_i_noeud = 1 To row_max_noeud
                     If Nodes(row_i_noeud).noeud_existe Then
-                        If row_i_noeud = noeud_row_arrivee_du_row_link(LinkIndex) Then
-                            charge_row_noeud(row_i_noeud, scenario_i) = charge_row_noeud(row_i_noeud, scenario_i) + debits_uvp_link(scenario_i, 0, LinkIndex)
+                        If row_i_noeud = noeud_row_arrivee_du_row_link(i) Then
+                            charge_row_noeud(row_i_noeud, scenario_i) = charge_row_noeud(row_i_noeud, scenario_i) + debits_uvp_link(scenario_i, 0, i)
                         End If
                     End If
                 Next

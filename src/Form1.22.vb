@@ -138,12 +138,12 @@ Partial Public Class Form1
 
         '1-----------
         ligne_as_string = car_separateur_colonne_csv_output_files & car_separateur_colonne_csv_output_files
-        ' LinkIndex counts zones here. The header gets three leading empty fields and each data
+        ' i counts zones here. The header gets three leading empty fields and each data
         ' row gets the node id plus two empty fields, so values begin in the fourth column in both
         ' and stay aligned.
-        For LinkIndex = 1 To row_max_zone
-            If zone_existe_row(LinkIndex) = True Then
-                ligne_as_string &= car_separateur_colonne_csv_output_files & noeud_id_de_la_zone_row_zone(LinkIndex)
+        For i = 1 To row_max_zone
+            If zone_existe_row(i) = True Then
+                ligne_as_string &= car_separateur_colonne_csv_output_files & noeud_id_de_la_zone_row_zone(i)
             End If
         Next
         sw_local.WriteLine(ligne_as_string)
@@ -193,12 +193,12 @@ Partial Public Class Form1
         ligne_as_string &= car_separateur_colonne_csv_output_files & "comp_plus"
         sw_local.WriteLine(ligne_as_string)
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
-            ligne_as_string = link_1_fixe(LinkIndex).link_wkt_troncon_str_sans_data
-            ligne_as_string &= car_separateur_colonne_csv_output_files & link_1_fixe(LinkIndex).id_link
+        For i = 1 To row_max_link_dont_connecteurs
+            ligne_as_string = link_1_fixe(i).link_wkt_troncon_str_sans_data
+            ligne_as_string &= car_separateur_colonne_csv_output_files & link_1_fixe(i).id_link
             '--TV------------------------------------------------------------------------------------------------
-            If debits_tv_link(scenario_i, 0, LinkIndex) > 0 Then
-                ligne_as_string &= car_separateur_colonne_csv_output_files & CInt(debits_tv_link(scenario_i, 0, LinkIndex))
+            If debits_tv_link(scenario_i, 0, i) > 0 Then
+                ligne_as_string &= car_separateur_colonne_csv_output_files & CInt(debits_tv_link(scenario_i, 0, i))
             Else
                 ligne_as_string &= car_separateur_colonne_csv_output_files & ""
             End If
@@ -206,7 +206,7 @@ Partial Public Class Form1
             pipo_double_0 = 0
             For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
                 If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_VL Then
-                    pipo_double_0 += debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, LinkIndex)
+                    pipo_double_0 += debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, i)
                 End If
             Next
             If pipo_double_0 > 0 Then
@@ -218,7 +218,7 @@ Partial Public Class Form1
             pipo_double_0 = 0
             For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
                 If type_sub_parent_link_autorization_veh(type_sub_parent_i).parent_PL Then
-                    pipo_double_0 += debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, LinkIndex)
+                    pipo_double_0 += debits_mode_veh_output_link(type_sub_parent_i, scenario_i, 0, i)
                 End If
             Next
             If pipo_double_0 > 0 Then
@@ -227,15 +227,15 @@ Partial Public Class Form1
                 ligne_as_string &= car_separateur_colonne_csv_output_files & ""
             End If
             '-----------------------------------------------------------------------------------------------------
-            If link_2_suite(1, LinkIndex).comptages_a_utiliser > 0 Then
-                ligne_as_string &= car_separateur_colonne_csv_output_files & link_2_suite(1, LinkIndex).comptages_a_utiliser
+            If link_2_suite(1, i).comptages_a_utiliser > 0 Then
+                ligne_as_string &= car_separateur_colonne_csv_output_files & link_2_suite(1, i).comptages_a_utiliser
             Else
                 ligne_as_string &= car_separateur_colonne_csv_output_files & ""
             End If
             '--comp minus------------------------------------------------------------------------------------------------
-            If link_2_suite(1, LinkIndex).comptages_a_utiliser > 0 Then
-                pipotage_double_4 = link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser
-                pipotage_double_4 -= debits_tv_link(scenario_i, 0, LinkIndex)
+            If link_2_suite(1, i).comptages_a_utiliser > 0 Then
+                pipotage_double_4 = link_2_suite(scenario_i, i).comptages_a_utiliser
+                pipotage_double_4 -= debits_tv_link(scenario_i, 0, i)
                 If pipotage_double_4 < 0 Then
                     pipotage_double_4 = -1 * pipotage_double_4
                     ligne_as_string &= car_separateur_colonne_csv_output_files & Math.Round(pipotage_double_4)
@@ -244,9 +244,9 @@ Partial Public Class Form1
                 End If
             End If
             '--comp plus-------------------------------------------------------------------------------------------------
-            If link_2_suite(1, LinkIndex).comptages_a_utiliser > 0 Then
-                pipotage_double_4 = link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser
-                pipotage_double_4 -= debits_tv_link(scenario_i, 0, LinkIndex)
+            If link_2_suite(1, i).comptages_a_utiliser > 0 Then
+                pipotage_double_4 = link_2_suite(scenario_i, i).comptages_a_utiliser
+                pipotage_double_4 -= debits_tv_link(scenario_i, 0, i)
                 If pipotage_double_4 > 0 Then
                     ligne_as_string &= car_separateur_colonne_csv_output_files & Math.Round(pipotage_double_4)
                 Else

@@ -24,10 +24,10 @@ Partial Public Class Form1
 
     Public Sub Calcul_base_largeur_traits_pour_svg()
         capacite_max_link = 0
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
-            If Not (link_1_fixe(LinkIndex).est_connecteur_virtuel) Then
-                If link_1_fixe(LinkIndex).capacity > capacite_max_link Then
-                    capacite_max_link = link_1_fixe(LinkIndex).capacity
+        For i = 1 To row_max_link_dont_connecteurs
+            If Not (link_1_fixe(i).est_connecteur_virtuel) Then
+                If link_1_fixe(i).capacity > capacite_max_link Then
+                    capacite_max_link = link_1_fixe(i).capacity
                 End If
             End If
         Next
@@ -57,20 +57,20 @@ Partial Public Class Form1
                 loop_max = loop_i
             End If
 
-            For LinkIndex = 1 To row_max_link_dont_connecteurs
-                If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            For i = 1 To row_max_link_dont_connecteurs
+                If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
                     ' A cost of 0 means "not yet reached", so only the chosen node or nodes
                     ' already given a time can spread it; links entering the chosen node are
                     ' skipped so it stays at 0.
-                    If (cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_depart_du_row_link(LinkIndex)) > 0.0D _
-                            Or noeud_row_depart_du_row_link(LinkIndex) = noeud_isochrone) _
-                            AndAlso noeud_row_arrivee_du_row_link(LinkIndex) <> noeud_isochrone _
-                            AndAlso link_2_suite(scenario_i, LinkIndex).tps_parcours_en_charge_en_s > 0.0D Then
-                        pipo_double_0 = cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_depart_du_row_link(LinkIndex))
-                        pipo_double_0 += link_2_suite(scenario_i, LinkIndex).tps_parcours_en_charge_en_s
-                        If cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_arrivee_du_row_link(LinkIndex)) = 0.0 _
-                                Or cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_arrivee_du_row_link(LinkIndex)) > pipo_double_0 Then
-                            cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_arrivee_du_row_link(LinkIndex)) = pipo_double_0
+                    If (cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_depart_du_row_link(i)) > 0.0D _
+                            Or noeud_row_depart_du_row_link(i) = noeud_isochrone) _
+                            AndAlso noeud_row_arrivee_du_row_link(i) <> noeud_isochrone _
+                            AndAlso link_2_suite(scenario_i, i).tps_parcours_en_charge_en_s > 0.0D Then
+                        pipo_double_0 = cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_depart_du_row_link(i))
+                        pipo_double_0 += link_2_suite(scenario_i, i).tps_parcours_en_charge_en_s
+                        If cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_arrivee_du_row_link(i)) = 0.0 _
+                                Or cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_arrivee_du_row_link(i)) > pipo_double_0 Then
+                            cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_arrivee_du_row_link(i)) = pipo_double_0
                         End If
                     End If
                 End If
@@ -86,22 +86,22 @@ Partial Public Class Form1
             If loop_max < loop_i Then
                 loop_max = loop_i
             End If
-            For LinkIndex = 1 To row_max_link_dont_connecteurs
-                If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            For i = 1 To row_max_link_dont_connecteurs
+                If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
                     ' The backward pass stores negative times, the time needed to reach the chosen
                     ' node, and relaxes from each link's arrival end back to its departure end.
-                    If (cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_arrivee_du_row_link(LinkIndex)) < 0.0D _
-                            Or noeud_row_arrivee_du_row_link(LinkIndex) = noeud_isochrone) _
-                            AndAlso noeud_row_depart_du_row_link(LinkIndex) <> noeud_isochrone _
-                            AndAlso link_2_suite(scenario_i, LinkIndex).tps_parcours_en_charge_en_s > 0.0D Then
-                        pipo_double_0 = cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_arrivee_du_row_link(LinkIndex))
-                        pipo_double_0 -= link_2_suite(scenario_i, LinkIndex).tps_parcours_en_charge_en_s
+                    If (cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_arrivee_du_row_link(i)) < 0.0D _
+                            Or noeud_row_arrivee_du_row_link(i) = noeud_isochrone) _
+                            AndAlso noeud_row_depart_du_row_link(i) <> noeud_isochrone _
+                            AndAlso link_2_suite(scenario_i, i).tps_parcours_en_charge_en_s > 0.0D Then
+                        pipo_double_0 = cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_arrivee_du_row_link(i))
+                        pipo_double_0 -= link_2_suite(scenario_i, i).tps_parcours_en_charge_en_s
                         ' A node with a positive forward time keeps it, because a negative
                         ' candidate is never larger; only nodes still at 0 after the forward pass,
                         ' or already negative, take a backward value.
-                        If cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_depart_du_row_link(LinkIndex)) = 0.0D _
-                                Or cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_depart_du_row_link(LinkIndex)) < pipo_double_0 Then
-                            cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_depart_du_row_link(LinkIndex)) = pipo_double_0
+                        If cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_depart_du_row_link(i)) = 0.0D _
+                                Or cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_depart_du_row_link(i)) < pipo_double_0 Then
+                            cout_tps_pour_isochrone_atteinte_du_row_noeud(noeud_row_depart_du_row_link(i)) = pipo_double_0
                         End If
                     End If
                 End If
@@ -165,9 +165,9 @@ Partial Public Class Form1
 
         ' SVG paints in file order: the grid, then links, category labels, node squares over link
         ' ends, node numbers over squares, and zone labels last.
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
-            If Not (link_1_fixe(LinkIndex).est_connecteur_virtuel) Then
-                pippox_double = link_1_fixe(LinkIndex).capacity * coeff_largeur_trait_troncons_dbl
+        For i = 1 To row_max_link_dont_connecteurs
+            If Not (link_1_fixe(i).est_connecteur_virtuel) Then
+                pippox_double = link_1_fixe(i).capacity * coeff_largeur_trait_troncons_dbl
             Else
                 ' Virtual connectors ignore capacity and always get width 20.
                 pippox_double = 20.0D
@@ -182,16 +182,16 @@ Partial Public Class Form1
             End If
 
             couleur_trait = "black"
-            If Not link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            If Not link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
                 couleur_trait = "orange"
             End If
 
             ' These lookups go from row to id and back to row, so id_noeud and
             ' row_noeud_du_id_noeud must agree.
-            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
             ' Rotating the link direction by 90 degrees gives a sideways offset, so the two
             ' directions between the same nodes are drawn side by side instead of on top of each
@@ -220,10 +220,10 @@ Partial Public Class Form1
 
         taille_texte = decalage_lignes_parameters_files
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
-            If Not (link_1_fixe(LinkIndex).est_connecteur_virtuel) Then
-                pippox_double = link_1_fixe(LinkIndex).capacity * coeff_largeur_trait_troncons_dbl
+            If Not (link_1_fixe(i).est_connecteur_virtuel) Then
+                pippox_double = link_1_fixe(i).capacity * coeff_largeur_trait_troncons_dbl
             Else
                 pippox_double = 20.0D
             End If
@@ -235,10 +235,10 @@ Partial Public Class Form1
                 demi_largeur_trait_dbl = 1
             End If
 
-            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
             coord_x = StartX + EndX : coord_x /= 2
             coord_y = StartY + EndY : coord_y /= 2
@@ -262,34 +262,34 @@ Partial Public Class Form1
             coord_y += 2 * decalage_y : coord_y = Truncate(coord_y)
 
             ligne_as_string = "<text x=""" & CInt(Fix(coord_x)) & """ y=""" & CInt(Fix(coord_y)) & """ stroke=""red"" font-size=""" & taille_texte & "px"">"
-            ligne_as_string &= link_1_fixe(LinkIndex).row_category & "</text>"
+            ligne_as_string &= link_1_fixe(i).row_category & "</text>"
             my_stream_writer.WriteLine(ligne_as_string)
 
         Next
 
         'NUMEROS DE NOEUDS
-        For NodeIndex = 1 To num_id_noeud_max
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe Then
+        For id = 1 To num_id_noeud_max
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe Then
 
                 demi_largeur_du_noeud = 5
 
                 couleur_du_noeud = "grey"
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "feux" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "feux" Then
                     couleur_du_noeud = "red"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "gira" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "gira" Then
                     couleur_du_noeud = "black"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "prio" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "prio" Then
                     couleur_du_noeud = "lime"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "rien" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "rien" Then
                     couleur_du_noeud = "silver"
                 End If
 
                 ' This test comes last, so zone colouring overrides any intersection type.
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone Then
+                If Nodes(row_noeud_du_id_noeud(id)).est_une_zone Then
                     couleur_du_noeud = "fuchsia"
                 End If
 
@@ -298,18 +298,18 @@ Partial Public Class Form1
                 demi_largeur_du_noeud = coeff_taille_noeud / 10 * demi_largeur_du_noeud
 
                 ligne_as_string = "<rect " & "width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud _
-                    & """ x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage - demi_largeur_du_noeud _
+                    & """ x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage - demi_largeur_du_noeud _
                     & """ fill=""" & couleur_du_noeud & """" & "/>"
                 my_stream_writer.WriteLine(ligne_as_string)
 
             End If
         Next
 
-        For NodeIndex = 1 To num_id_noeud_max
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe Then
-                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage + 4 & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage + 8 _
+        For id = 1 To num_id_noeud_max
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe Then
+                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + 4 & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 8 _
                                   & """ stroke=""black"" font-size=""" & CInt(taille_texte_numero_noeud / 3) & "px"">"
-                ligne_as_string = ligne_as_string & NodeIndex & "</text>"
+                ligne_as_string = ligne_as_string & id & "</text>"
                 my_stream_writer.WriteLine(ligne_as_string)
             End If
         Next
@@ -317,13 +317,13 @@ Partial Public Class Form1
         ' The font size below is CInt(50 / 3) = 17 px.
         taille_texte = demi_largeur_17
 
-        For ZoneIndex = 1 To row_max_zone
-            If zone_existe_row(ZoneIndex) Then
-                If noeud_id_de_la_zone_row_zone(ZoneIndex) > 0 Then
-                    NodeId = noeud_id_de_la_zone_row_zone(ZoneIndex)
-                    ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(NodeId)).x_pour_affichage + 15 & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeId)).y_pour_affichage + 8 _
+        For j = 1 To row_max_zone
+            If zone_existe_row(j) Then
+                If noeud_id_de_la_zone_row_zone(j) > 0 Then
+                    id_noeud = noeud_id_de_la_zone_row_zone(j)
+                    ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 15 & """ y=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 8 _
                                     & """ stroke=""black"" font-size=""" & CInt(taille_texte / 3) & "px"">"
-                    ligne_as_string = ligne_as_string & "Zone " & ZoneIndex & "</text>"
+                    ligne_as_string = ligne_as_string & "Zone " & j & "</text>"
                     my_stream_writer.WriteLine(ligne_as_string)
                 End If
             End If

@@ -76,28 +76,28 @@ Partial Public Class Form1
         Loop While abscisse_ligne <= cadre_reseau_x2_positif
 
         ' tronçons
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
             ' Links with a priority other than 1 or 2 keep these defaults.
             demi_largeur_trait_dbl = 15
             couleur_trait = "grey"
-            If link_2_suite(scenario_i, LinkIndex).priority = 2 Then
+            If link_2_suite(scenario_i, i).priority = 2 Then
                 demi_largeur_trait_dbl = 20
             End If
-            If link_2_suite(scenario_i, LinkIndex).priority = 1 Then
+            If link_2_suite(scenario_i, i).priority = 1 Then
                 demi_largeur_trait_dbl = 15
             End If
             ' Applied last so a closed link is always orange and 15 wide, whatever its priority.
-            If Not link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            If Not link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
                 couleur_trait = "orange"
                 demi_largeur_trait_dbl = 15
             End If
 
             ' The endpoint goes from link row to node row, to that node's id, and back through the
             ' id-to-row table.
-            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
             ' Perpendicular to the link, turned to its right in SVG coordinates (y grows
             ' downward), so A→B and B→A fall on opposite sides of the centreline instead of
@@ -133,22 +133,22 @@ Partial Public Class Form1
         taille_texte = 20
         ' Half widths are recomputed with the same rules as the stroke loop so each label sits
         ' just beside its own stroke.
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
             demi_largeur_trait_dbl = 15
-            If link_2_suite(scenario_i, LinkIndex).priority = 2 Then
+            If link_2_suite(scenario_i, i).priority = 2 Then
                 demi_largeur_trait_dbl = 20
             End If
-            If link_2_suite(scenario_i, LinkIndex).priority = 1 Then
+            If link_2_suite(scenario_i, i).priority = 1 Then
                 demi_largeur_trait_dbl = 15
             End If
-            If Not link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            If Not link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
                 demi_largeur_trait_dbl = 15
             End If
 
-            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
             coord_x = StartX + EndX
             coord_x /= 2
@@ -170,39 +170,39 @@ Partial Public Class Form1
             coord_y = Fix(coord_y + 2 * decalage_y)
 
             ligne_as_string = "<text x=""" & CInt(Fix(coord_x)) & """ y=""" & CInt(Fix(coord_y)) & """ stroke=""red"" font-size=""" & taille_texte & "px"">"
-            ligne_as_string = ligne_as_string & link_1_fixe(LinkIndex).row_category
+            ligne_as_string = ligne_as_string & link_1_fixe(i).row_category
             ligne_as_string = ligne_as_string & "</text>"
             ecriture.WriteLine(ligne_as_string)
         Next
 
         ' noeuds
-        For NodeIndex = 1 To num_id_noeud_max
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe Then
+        For id = 1 To num_id_noeud_max
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe Then
                 demi_largeur_du_noeud = 7
                 couleur_du_noeud = "grey"
                 ' Later tests override earlier ones: a zone node beats a node under construction,
                 ' which beats the intersection type. Other types stay grey, half width 7.
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "feux" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "feux" Then
                     demi_largeur_du_noeud = 10
                     couleur_du_noeud = "red"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "gira" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "gira" Then
                     demi_largeur_du_noeud = 5
                     couleur_du_noeud = "black"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "prio" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "prio" Then
                     demi_largeur_du_noeud = 8
                     couleur_du_noeud = "lime"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "rien" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "rien" Then
                     demi_largeur_du_noeud = 3
                     couleur_du_noeud = "silver"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).de_construction Then
+                If Nodes(row_noeud_du_id_noeud(id)).de_construction Then
                     demi_largeur_du_noeud = 8
                     couleur_du_noeud = "orange"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone Then
+                If Nodes(row_noeud_du_id_noeud(id)).est_une_zone Then
                     demi_largeur_du_noeud = 12
                     couleur_du_noeud = "fuchsia"
                 End If
@@ -213,16 +213,16 @@ Partial Public Class Form1
 
                 ' x and y are the top-left corner, so the square of side 2*half width is centred
                 ' on the node.
-                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
+                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
                 ecriture.WriteLine(ligne_as_string)
             End If
         Next
 
         ' numéros des noeuds
-        For NodeIndex = 1 To num_id_noeud_max
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe Then
-                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage + 10 & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage + 20 & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
-                ligne_as_string = ligne_as_string & NodeIndex
+        For id = 1 To num_id_noeud_max
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe Then
+                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + 10 & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
+                ligne_as_string = ligne_as_string & id
                 ligne_as_string = ligne_as_string & "</text>"
                 ecriture.WriteLine(ligne_as_string)
             End If
@@ -230,13 +230,13 @@ Partial Public Class Form1
 
         ' zones
         taille_texte = 50
-        For ZoneIndex = 1 To row_max_zone
+        For j = 1 To row_max_zone
             ' Zone rows that don't exist, or have node id 0 or below, get no label. The name sits
             ' 50 px right of its node.
-            If zone_existe_row(ZoneIndex) AndAlso noeud_id_de_la_zone_row_zone(ZoneIndex) > 0 Then
-                NodeId = noeud_id_de_la_zone_row_zone(ZoneIndex)
-                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(NodeId)).x_pour_affichage + 50 & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeId)).y_pour_affichage + 20 & """ stroke=""black"" font-size=""" & taille_texte & "px"">"
-                ligne_as_string = ligne_as_string & "Zone " & ZoneIndex
+            If zone_existe_row(j) AndAlso noeud_id_de_la_zone_row_zone(j) > 0 Then
+                id_noeud = noeud_id_de_la_zone_row_zone(j)
+                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 50 & """ y=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 & """ stroke=""black"" font-size=""" & taille_texte & "px"">"
+                ligne_as_string = ligne_as_string & "Zone " & j
                 ligne_as_string = ligne_as_string & "</text>"
                 ecriture.WriteLine(ligne_as_string)
             End If
@@ -267,12 +267,12 @@ Partial Public Class Form1
         En_tete_du_fichier_svg_inkscape(ecriture, fichier)
 
         ' tronçons
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
             ' Real links are drawn in proportion to capacity. Virtual connectors get a fixed half
             ' width of 20, whatever their capacity. Example: capacity 1800 with coefficient 0.01
             ' gives half width 18 and a 36 px stroke.
-            If Not link_1_fixe(LinkIndex).est_connecteur_virtuel Then
-                pippox_double = link_1_fixe(LinkIndex).capacity * coeff_largeur_trait_troncons_dbl
+            If Not link_1_fixe(i).est_connecteur_virtuel Then
+                pippox_double = link_1_fixe(i).capacity * coeff_largeur_trait_troncons_dbl
             Else
                 pippox_double = 20
             End If
@@ -286,8 +286,8 @@ Partial Public Class Form1
             ' Closed links, and open ones whose category matches no branch below (0 or less), stay
             ' gainsboro.
             couleur_trait = "gainsboro"
-            pipo_int_1 = link_1_fixe(LinkIndex).row_category
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            pipo_int_1 = link_1_fixe(i).row_category
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
                 If pipo_int_1 = 1 Then
                     couleur_trait = "black"
                 ElseIf pipo_int_1 = 2 Then
@@ -359,10 +359,10 @@ Partial Public Class Form1
                 End If
             End If
 
-            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
             ' Same right-hand perpendicular offset as in the other drawing, using the
             ' capacity-based half width.
@@ -389,12 +389,12 @@ Partial Public Class Form1
 
         ' catégories des tronçons
         taille_texte = 60
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
             ' Only open links with a positive category get a label. The half width is recomputed
             ' as for the stroke so the label clears it.
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL AndAlso link_1_fixe(LinkIndex).row_category > 0 Then
-                If Not link_1_fixe(LinkIndex).est_connecteur_virtuel Then
-                    pippox_double = link_1_fixe(LinkIndex).capacity * coeff_largeur_trait_troncons_dbl
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL AndAlso link_1_fixe(i).row_category > 0 Then
+                If Not link_1_fixe(i).est_connecteur_virtuel Then
+                    pippox_double = link_1_fixe(i).capacity * coeff_largeur_trait_troncons_dbl
                 Else
                     pippox_double = 20
                 End If
@@ -403,12 +403,12 @@ Partial Public Class Form1
                     demi_largeur_trait_dbl = 1
                 End If
 
-                pipo_int_2 = link_1_fixe(LinkIndex).row_category
+                pipo_int_2 = link_1_fixe(i).row_category
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 coord_x = StartX + EndX
                 coord_x /= 2
@@ -437,44 +437,44 @@ Partial Public Class Form1
         Next
 
         ' noeuds
-        For NodeIndex = 1 To num_id_noeud_max
+        For id = 1 To num_id_noeud_max
             ' Unlike the other drawing, sizes here are not scaled by coeff_taille_noeud and
             ' construction nodes are not marked. A zone node still overrides the intersection
             ' type.
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe Then
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe Then
                 demi_largeur_du_noeud = 7
                 couleur_du_noeud = "grey"
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "feux" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "feux" Then
                     demi_largeur_du_noeud = 8
                     couleur_du_noeud = "red"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "gira" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "gira" Then
                     demi_largeur_du_noeud = 5
                     couleur_du_noeud = "black"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "prio" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "prio" Then
                     demi_largeur_du_noeud = 8
                     couleur_du_noeud = "lime"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "rien" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "rien" Then
                     demi_largeur_du_noeud = 3
                     couleur_du_noeud = "silver"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone Then
+                If Nodes(row_noeud_du_id_noeud(id)).est_une_zone Then
                     demi_largeur_du_noeud = 12
                     couleur_du_noeud = "fuchsia"
                 End If
 
-                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
+                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
                 ecriture.WriteLine(ligne_as_string)
             End If
         Next
 
         ' numéros des noeuds
-        For NodeIndex = 1 To num_id_noeud_max
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe Then
-                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage + 10 & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage + 20 & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
-                ligne_as_string = ligne_as_string & NodeIndex
+        For id = 1 To num_id_noeud_max
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe Then
+                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + 10 & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
+                ligne_as_string = ligne_as_string & id
                 ligne_as_string = ligne_as_string & "</text>"
                 ecriture.WriteLine(ligne_as_string)
             End If
@@ -482,11 +482,11 @@ Partial Public Class Form1
 
         ' zones
         taille_texte = 50
-        For ZoneIndex = 1 To row_max_zone
-            If zone_existe_row(ZoneIndex) AndAlso noeud_id_de_la_zone_row_zone(ZoneIndex) > 0 Then
-                NodeId = noeud_id_de_la_zone_row_zone(ZoneIndex)
-                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(NodeId)).x_pour_affichage + 50 & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeId)).y_pour_affichage + 20 & """ stroke=""black"" font-size=""" & taille_texte & "px"">"
-                ligne_as_string = ligne_as_string & "Zone " & ZoneIndex
+        For j = 1 To row_max_zone
+            If zone_existe_row(j) AndAlso noeud_id_de_la_zone_row_zone(j) > 0 Then
+                id_noeud = noeud_id_de_la_zone_row_zone(j)
+                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 50 & """ y=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 & """ stroke=""black"" font-size=""" & taille_texte & "px"">"
+                ligne_as_string = ligne_as_string & "Zone " & j
                 ligne_as_string = ligne_as_string & "</text>"
                 ecriture.WriteLine(ligne_as_string)
             End If

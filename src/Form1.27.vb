@@ -80,11 +80,11 @@ Partial Public Class Form1
 
         '''''''Dessin des traits normaux''''''''''''''''''''''''''''''''
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
-            If link_1_fixe(LinkIndex).est_connecteur_virtuel = False Then
+            If link_1_fixe(i).est_connecteur_virtuel = False Then
 
-                pippox_double = (link_1_fixe(LinkIndex).capacity * coeff_largeur_trait_troncons_dbl)
+                pippox_double = (link_1_fixe(i).capacity * coeff_largeur_trait_troncons_dbl)
 
 
             Else   'Si connecteur
@@ -106,11 +106,11 @@ Partial Public Class Form1
             couleur_trait = "gainsboro"
             ' Metres per second times 3.6 is km/h, and CInt rounds to nearest with halves to even.
             ' Example: 13.9 m/s gives 50.04, which is shown as 50 and coloured orange.
-            pipo_int_1 = CInt(link_1_fixe(LinkIndex).vitesse_en_ms_a_vide * 3.6)
+            pipo_int_1 = CInt(link_1_fixe(i).vitesse_en_ms_a_vide * 3.6)
 
             ' Closed links and connectors keep gainsboro whatever their speed. Bands are 10 km/h
             ' wide up to 80, then 80 to 99, 100 to 119, and 120 and up.
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL = True AndAlso link_1_fixe(LinkIndex).est_connecteur_virtuel = False Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL = True AndAlso link_1_fixe(i).est_connecteur_virtuel = False Then
 
 
                 If pipo_int_1 < 10 Then
@@ -142,10 +142,10 @@ Partial Public Class Form1
             ' Each end row is turned into its node id and looked up again through
             ' row_noeud_du_id_noeud, so that table must map every link end id to a row with
             ' display coordinates.
-            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
             'la position du point de la node reste le centre de tous les traits arrivant a la meme node
             'Vecteur orthogonle VO de x=-y2+y1  et y=-x1+x2
@@ -197,16 +197,16 @@ Partial Public Class Form1
         taille_texte = demi_largeur_19
 
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
             ' Labels only open links with a positive empty speed. Connectors are not excluded
             ' here, so an open connector gets a label too.
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL = True AndAlso link_1_fixe(LinkIndex).vitesse_en_ms_a_vide > 0 Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL = True AndAlso link_1_fixe(i).vitesse_en_ms_a_vide > 0 Then
 
-                If link_1_fixe(LinkIndex).est_connecteur_virtuel = False Then
+                If link_1_fixe(i).est_connecteur_virtuel = False Then
 
 
-                    pippox_double = (link_1_fixe(LinkIndex).capacity * coeff_largeur_trait_troncons_dbl)
+                    pippox_double = (link_1_fixe(i).capacity * coeff_largeur_trait_troncons_dbl)
 
 
                 Else   'Si connecteur
@@ -220,13 +220,13 @@ Partial Public Class Form1
                     demi_largeur_trait_dbl = 1.0
                 End If
 
-                pipo_int_2 = CInt(link_1_fixe(LinkIndex).vitesse_en_ms_a_vide * 3.6)
+                pipo_int_2 = CInt(link_1_fixe(i).vitesse_en_ms_a_vide * 3.6)
 
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 ' Label anchor starts at the midpoint of the unshifted link.
                 coord_x = StartX + EndX
@@ -271,10 +271,10 @@ Partial Public Class Form1
         '''Noeuds
 
 
-        For NodeIndex = 1 To num_id_noeud_max
+        For id = 1 To num_id_noeud_max
             ' Loops over every id up to num_id_noeud_max, so row_noeud_du_id_noeud needs an entry
             ' for each of them. Unused ids are skipped through noeud_existe.
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe = True Then
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
 
                 ' Default for any type not matched below. The checks run in order and the zone
                 ' check comes last, so a zone node is always a 24 px fuchsia square whatever its
@@ -282,35 +282,35 @@ Partial Public Class Form1
                 demi_largeur_du_noeud = 7
                 couleur_du_noeud = "grey"  'rien
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "feux" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "feux" Then
                     demi_largeur_du_noeud = 8
                     couleur_du_noeud = "red"
                 End If
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "gira" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "gira" Then
                     demi_largeur_du_noeud = 5
                     couleur_du_noeud = "black"
                 End If
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "prio" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "prio" Then
                     demi_largeur_du_noeud = 8
                     couleur_du_noeud = "lime"
                 End If
 
                 'Voir si rien et Sinon
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "rien" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "rien" Then
                     demi_largeur_du_noeud = 3
                     couleur_du_noeud = "silver"
                 End If
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone = True Then
+                If Nodes(row_noeud_du_id_noeud(id)).est_une_zone = True Then
                     demi_largeur_du_noeud = 12
                     couleur_du_noeud = "fuchsia"
                 End If
 
                 ' x and y are shifted by the half-width so the square is centred on the node.
                 ' Example: a zone at x 110 gives x 98 and width 24.
-                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
+                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
                 'NC410 = <rect width="20" height="20" x="110" y="170" fill="yellow"/>  dansle sens x puis y
                 fw.WriteLine(ligne_as_string)
             End If
@@ -318,15 +318,15 @@ Partial Public Class Form1
 
 
         'Les numéros des node apres pour ne pas être masqués
-        For NodeIndex = 1 To num_id_noeud_max
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe = True Then
+        For id = 1 To num_id_noeud_max
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
 
                 ' decalage_lignes_parameters_files is used here only as a 10 px x offset. The
                 ' number sits 10 right of and 20 below the node centre. The font size comes from
                 ' taille_texte_numero_noeud, which this method never sets.
-                ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage + decalage_lignes_parameters_files) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
-                ' NodeIndex is the node id, not its row.
-                ligne_as_string &= NodeIndex
+                ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + decalage_lignes_parameters_files) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
+                ' id is the node id, not its row.
+                ligne_as_string &= id
                 ligne_as_string &= "</text>"
 
                 fw.WriteLine(ligne_as_string)
@@ -338,18 +338,18 @@ Partial Public Class Form1
         '''ECriture des Zones
         taille_texte = demi_largeur_17  ''''Utilisé également plus loin, optimisé
 
-        For ZoneIndex = 1 To row_max_zone
-            If zone_existe_row(ZoneIndex) = True Then
+        For j = 1 To row_max_zone
+            If zone_existe_row(j) = True Then
 
                 ' Zone rows whose node id is zero or less get no label. The label is offset 50
                 ' right and 20 down, and its font size is also 50, both taken from
                 ' demi_largeur_17.
-                If noeud_id_de_la_zone_row_zone(ZoneIndex) > 0 Then
-                    NodeId = noeud_id_de_la_zone_row_zone(ZoneIndex)
+                If noeud_id_de_la_zone_row_zone(j) > 0 Then
+                    id_noeud = noeud_id_de_la_zone_row_zone(j)
 
-                    ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(NodeId)).x_pour_affichage + demi_largeur_17) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(NodeId)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & CInt(taille_texte) & "px"">"
+                    ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & CInt(taille_texte) & "px"">"
 
-                    ligne_as_string &= "Zone " & CType(ZoneIndex, String)
+                    ligne_as_string &= "Zone " & CType(j, String)
                     ligne_as_string &= "</text>"
 
                     'cette fois sans le '$' car c'est du svg
@@ -410,11 +410,11 @@ Partial Public Class Form1
 
         '''''''Dessin des traits normaux''''''''''''''''''''''''''''''''
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
-            If link_1_fixe(LinkIndex).est_connecteur_virtuel = False Then
+            If link_1_fixe(i).est_connecteur_virtuel = False Then
 
-                pippox_double = (link_1_fixe(LinkIndex).capacity * coeff_largeur_trait_troncons_dbl)
+                pippox_double = (link_1_fixe(i).capacity * coeff_largeur_trait_troncons_dbl)
 
 
             Else   'Si connecteur
@@ -435,11 +435,11 @@ Partial Public Class Form1
             couleur_trait = "gainsboro"
             ' Colour comes from the loaded speed of this scenario, not the empty speed. It is
             ' converted to km/h and rounded by CInt.
-            pipo_int_1 = CInt(link_2_suite(scenario_i, LinkIndex).vitesse_en_ms_en_charge * 3.6)
+            pipo_int_1 = CInt(link_2_suite(scenario_i, i).vitesse_en_ms_en_charge * 3.6)
 
             ' Closed links and connectors stay gainsboro. The bands are the same as in the
             ' empty-network map.
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL = True AndAlso link_1_fixe(LinkIndex).est_connecteur_virtuel = False Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL = True AndAlso link_1_fixe(i).est_connecteur_virtuel = False Then
 
 
                 If pipo_int_1 < 10 Then
@@ -468,10 +468,10 @@ Partial Public Class Form1
 
             End If
 
-            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+            StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+            StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+            EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+            EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
             'la position du point de la node reste le centre de tous les traits arrivant a la meme node
             'Vecteur orthogonle VO de x=-y2+y1  et y=-x1+x2
@@ -516,15 +516,15 @@ Partial Public Class Form1
         taille_texte = demi_largeur_19
 
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
             ' Labels only open links with a positive loaded speed, connectors included.
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL = True AndAlso link_2_suite(scenario_i, LinkIndex).vitesse_en_ms_en_charge > 0 Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL = True AndAlso link_2_suite(scenario_i, i).vitesse_en_ms_en_charge > 0 Then
 
-                If link_1_fixe(LinkIndex).est_connecteur_virtuel = False Then
+                If link_1_fixe(i).est_connecteur_virtuel = False Then
 
 
-                    pippox_double = (link_1_fixe(LinkIndex).capacity * coeff_largeur_trait_troncons_dbl)
+                    pippox_double = (link_1_fixe(i).capacity * coeff_largeur_trait_troncons_dbl)
 
 
                 Else   'Si connecteur
@@ -538,13 +538,13 @@ Partial Public Class Form1
                     demi_largeur_trait_dbl = 1.0
                 End If
 
-                pipo_int_1 = CInt(link_2_suite(scenario_i, LinkIndex).vitesse_en_ms_en_charge * 3.6)
+                pipo_int_1 = CInt(link_2_suite(scenario_i, i).vitesse_en_ms_en_charge * 3.6)
 
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 coord_x = StartX + EndX
                 coord_x /= 2
@@ -588,42 +588,42 @@ Partial Public Class Form1
         '''Noeuds
 
 
-        For NodeIndex = 1 To num_id_noeud_max
+        For id = 1 To num_id_noeud_max
             ' Same id loop as the empty-network map. Every id up to num_id_noeud_max must map to a
             ' row.
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe = True Then
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
 
                 ' Default for unmatched types. The zone check comes last and overrides the type.
                 demi_largeur_du_noeud = 7
                 couleur_du_noeud = "grey"  'rien
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "feux" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "feux" Then
                     demi_largeur_du_noeud = 8
                     couleur_du_noeud = "red"
                 End If
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "gira" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "gira" Then
                     demi_largeur_du_noeud = 5
                     couleur_du_noeud = "black"
                 End If
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "prio" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "prio" Then
                     demi_largeur_du_noeud = 8
                     couleur_du_noeud = "lime"
                 End If
 
                 'Voir si rien et Sinon
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "rien" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "rien" Then
                     demi_largeur_du_noeud = 3
                     couleur_du_noeud = "silver"
                 End If
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone = True Then
+                If Nodes(row_noeud_du_id_noeud(id)).est_une_zone = True Then
                     demi_largeur_du_noeud = 12
                     couleur_du_noeud = "fuchsia"
                 End If
 
-                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
+                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
                 'NC410 = <rect width="20" height="20" x="110" y="170" fill="yellow"/>  dansle sens x puis y
                 fw.WriteLine(ligne_as_string)
             End If
@@ -631,11 +631,11 @@ Partial Public Class Form1
 
 
         'Les numéros des node apres pour ne pas être masqués
-        For NodeIndex = 1 To num_id_noeud_max
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe = True Then
+        For id = 1 To num_id_noeud_max
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
 
-                ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage + decalage_lignes_parameters_files) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
-                ligne_as_string &= NodeIndex
+                ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + decalage_lignes_parameters_files) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
+                ligne_as_string &= id
                 ligne_as_string &= "</text>"
 
                 fw.WriteLine(ligne_as_string)
@@ -647,16 +647,16 @@ Partial Public Class Form1
         '''ECriture des Zones
         taille_texte = demi_largeur_17  ''''Utilisé également plus loin, optimisé
 
-        For ZoneIndex = 1 To row_max_zone
-            If zone_existe_row(ZoneIndex) = True Then
+        For j = 1 To row_max_zone
+            If zone_existe_row(j) = True Then
 
                 ' Zone rows without a positive node id are skipped.
-                If noeud_id_de_la_zone_row_zone(ZoneIndex) > 0 Then
-                    NodeId = noeud_id_de_la_zone_row_zone(ZoneIndex)
+                If noeud_id_de_la_zone_row_zone(j) > 0 Then
+                    id_noeud = noeud_id_de_la_zone_row_zone(j)
 
-                    ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(NodeId)).x_pour_affichage + demi_largeur_17) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(NodeId)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & CInt(taille_texte) & "px"">"
+                    ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & CInt(taille_texte) & "px"">"
 
-                    ligne_as_string &= "Zone " & CType(ZoneIndex, String)
+                    ligne_as_string &= "Zone " & CType(j, String)
                     ligne_as_string &= "</text>"
 
                     'cette fois sans le '$' car c'est du svg

@@ -40,7 +40,7 @@ Partial Public Class Form1
         ' only act as the thresholds 10, 30, 40, 50 and 60. The bars go gainsboro (10), palegreen
         ' (20), lawngreen (30) and on up to black (120), the same colour order as the node load
         ' classes.
-        For LinkIndex = 1 To 12 'nbre_de_classes
+        For i = 1 To 12 'nbre_de_classes
             couleur_trait = "gainsboro"
             pipo_int_1 += decalage_lignes_parameters_files
             If pipo_int_1 > 110 Then : couleur_trait = "black"
@@ -66,29 +66,29 @@ Partial Public Class Form1
             ligne_as_string &= " fill=""none"" stroke=""" & couleur_trait & """"
             ligne_as_string &= " stroke-width=""" & 2 * demi_largeur_trait_dbl & "px"" stroke-linecap=""butt""/>"
             outfile.WriteLine(ligne_as_string)
-        Next LinkIndex
+        Next i
         '--------------------------------------------------------------------------------------------------------------
         '   Dessin des troncons
         '--------------------------------------------------------------------------------------------------------------
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
             ' Links not open to VL_PL traffic are not drawn at all.
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
 
                 ' The half-width is the flow in column 0 of the middle index times the scenario
                 ' coefficient. For example, 1500 × 0.01 gives 15, so the stroke is 30px wide and
                 ' offset by 16. Zero or negative flows are raised to 1, so they still show as a
                 ' 2px line.
-                demi_largeur_trait_dbl = Me.debits_uvp_link(scenario_i, 0, LinkIndex) * coeff_largeur_trait_troncons_dbl
+                demi_largeur_trait_dbl = Me.debits_uvp_link(scenario_i, 0, i) * coeff_largeur_trait_troncons_dbl
                 If demi_largeur_trait_dbl < 1.0 Then demi_largeur_trait_dbl = 1.0
                 couleur_trait = "red"
 
                 ' The link's start row is turned into an id and back into a row through
                 ' row_noeud_du_id_noeud, so the position comes from whichever row that table maps
                 ' the id to.
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 '***********************************************************************************************************************
                 '
@@ -127,7 +127,7 @@ Partial Public Class Form1
                 ligne_as_string &= " stroke-width=""" & CInt(Math.Truncate(2 * demi_largeur_trait_dbl)) & "px"" stroke-linecap=""butt""/>"
                 outfile.WriteLine(ligne_as_string)
             End If
-        Next LinkIndex
+        Next i
         '-----------------------------------------------------------------------------------------------------------------
         ligne_as_string = "</svg>"
         outfile.WriteLine(ligne_as_string)
@@ -156,7 +156,7 @@ Partial Public Class Form1
         '   Légende
         '--------------------------------------------------------------------------------------------------------------
         pipo_int_1 = 0
-        For LinkIndex = 1 To 12 'nbre_de_classes
+        For i = 1 To 12 'nbre_de_classes
             couleur_trait = "gainsboro"
             pipo_int_1 += decalage_lignes_parameters_files
             If pipo_int_1 > 110 Then : couleur_trait = "black"
@@ -180,22 +180,22 @@ Partial Public Class Form1
             ligne_as_string &= " fill=""none"" stroke=""" & couleur_trait & """"
             ligne_as_string &= " stroke-width=""" & 2 * demi_largeur_trait_dbl & "px"" stroke-linecap=""butt""/>"
             outfile.WriteLine(ligne_as_string)
-        Next LinkIndex
+        Next i
         '--------------------------------------------------------------------------------------------------------------
         '   Dessin des troncons en gainsboro
         '--------------------------------------------------------------------------------------------------------------
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+        For i = 1 To row_max_link_dont_connecteurs
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
                 ' The width rule matches the red map, so the grey network has the same thickness
                 ' and offsets.
-                demi_largeur_trait_dbl = Me.debits_uvp_link(scenario_i, 0, LinkIndex) * coeff_mult_largeur_trait_dbl(scenario_i)
+                demi_largeur_trait_dbl = Me.debits_uvp_link(scenario_i, 0, i) * coeff_mult_largeur_trait_dbl(scenario_i)
                 If demi_largeur_trait_dbl < 1.0 Then demi_largeur_trait_dbl = 1.0
                 couleur_trait = "Gainsboro"
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 '***********************************************************************************************************************
                 '
@@ -225,25 +225,25 @@ Partial Public Class Form1
                 ligne_as_string &= " stroke-width=""" & CInt(Math.Truncate(2 * demi_largeur_trait_dbl)) & "px"" stroke-linecap=""butt""/>"
                 outfile.WriteLine(ligne_as_string)
             End If
-        Next LinkIndex
+        Next i
         '-----------------------------------------------------------------------------------------------------------------
         '   Dessin des noeuds
         '-----------------------------------------------------------------------------------------------------------------
-        For NodeIndex = 1 To num_id_noeud_max
+        For id = 1 To num_id_noeud_max
             ' Nodes that do not exist, de_construction nodes, zones and impasses are left out of
             ' every node layer.
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe = False Then Continue For
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).de_construction Then Continue For
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone Then Continue For
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = False Then Continue For
+            If Nodes(row_noeud_du_id_noeud(id)).de_construction Then Continue For
+            If Nodes(row_noeud_du_id_noeud(id)).est_une_zone Then Continue For
 
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_impasse Then Continue For
+            If Nodes(row_noeud_du_id_noeud(id)).est_impasse Then Continue For
             ' Every remaining node first gets a fixed grey dot of radius 6. Load circles drawn
             ' later paint over it.
             demi_largeur_du_noeud = 6
             couleur_du_noeud = "grey"
-            ligne_as_string = "<circle r=""" & demi_largeur_du_noeud & """ cx=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage & """ cy=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage & """ fill=""" & couleur_du_noeud & """/>"
+            ligne_as_string = "<circle r=""" & demi_largeur_du_noeud & """ cx=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage & """ cy=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage & """ fill=""" & couleur_du_noeud & """/>"
             outfile.WriteLine(ligne_as_string)
-        Next NodeIndex
+        Next id
         '--------------------------------------------------------------------------------------------------------------
         '   Documents des charges : Charges aux connecteurs
         '--------------------------------------------------------------------------------------------------------------
@@ -333,7 +333,7 @@ Partial Public Class Form1
         '   Légende
         '--------------------------------------------------------------------------------------------------------------
         pipo_int_1 = 0
-        For LinkIndex = 1 To 12 'nbre_de_classes
+        For i = 1 To 12 'nbre_de_classes
             couleur_trait = "gainsboro"
             pipo_int_1 += decalage_lignes_parameters_files
             If pipo_int_1 > 110 Then : couleur_trait = "black"
@@ -357,20 +357,20 @@ Partial Public Class Form1
             ligne_as_string &= " fill=""none"" stroke=""" & couleur_trait & """"
             ligne_as_string &= " stroke-width=""" & 2 * demi_largeur_trait_dbl & "px"" stroke-linecap=""butt""/>"
             outfile.WriteLine(ligne_as_string)
-        Next LinkIndex
+        Next i
         '--------------------------------------------------------------------------------------------------------------
         '   Dessin des troncons en gainsboro
         '--------------------------------------------------------------------------------------------------------------
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
-                demi_largeur_trait_dbl = Me.debits_uvp_link(scenario_i, 0, LinkIndex) * coeff_mult_largeur_trait_dbl(scenario_i)
+        For i = 1 To row_max_link_dont_connecteurs
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+                demi_largeur_trait_dbl = Me.debits_uvp_link(scenario_i, 0, i) * coeff_mult_largeur_trait_dbl(scenario_i)
                 If demi_largeur_trait_dbl < 1.0 Then demi_largeur_trait_dbl = 1.0
                 couleur_trait = "Gainsboro"
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 '***********************************************************************************************************************
                 '
@@ -398,7 +398,7 @@ Partial Public Class Form1
                 ligne_as_string &= " stroke-width=""" & CInt(Math.Truncate(2 * demi_largeur_trait_dbl)) & "px"" stroke-linecap=""butt""/>"
                 outfile.WriteLine(ligne_as_string)
             End If
-        Next LinkIndex
+        Next i
         '-----------------------------------------------------------------------------------------------------------------
         '   Dessin des noeuds
         '-----------------------------------------------------------------------------------------------------------------

@@ -52,7 +52,7 @@ Partial Public Class Form1
         pipo_int_1 = 0
         ' Twelve legend bars. pipo_int_1 goes 10, 20 … 120, and each bar gets the colour of the
         ' highest threshold it passes.
-        For LinkIndex = 1 To 12
+        For i = 1 To 12
 
             couleur_trait = "gainsboro"
 
@@ -124,25 +124,25 @@ Partial Public Class Form1
 
             myStreamWriter.WriteLine(ligne_as_string)
 
-        Next LinkIndex
+        Next i
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+        For i = 1 To row_max_link_dont_connecteurs
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
 
                 ' Half-width is capacity/70, with a floor of 1 so that low-capacity links stay
                 ' visible. For example, 1400 gives a half-width of 20, which is a 40 px stroke.
-                demi_largeur_trait_dbl = link_1_fixe(LinkIndex).capacity / 70.0
+                demi_largeur_trait_dbl = link_1_fixe(i).capacity / 70.0
                 If demi_largeur_trait_dbl < 1.0 Then
 
                     demi_largeur_trait_dbl = 1.0
 
                 End If
                 couleur_trait = "Gainsboro"
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
 
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 ' (-dy, dx) is the link direction turned a quarter turn. In SVG's y-down axes this
                 ' points to the right of travel, so the two directions of a two-way link are drawn
@@ -179,29 +179,29 @@ Partial Public Class Form1
 
             End If
 
-        Next LinkIndex
+        Next i
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+        For i = 1 To row_max_link_dont_connecteurs
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
 
                 ' This uses the same /70 scale and the same offset rule as the capacity band. The
                 ' flow band therefore starts at the same inner edge and sits inside the capacity
                 ' band while flow is below capacity. For example, a flow of 700 (h = 10) covers 1
                 ' to 21 px.
-                demi_largeur_trait_dbl = debits_uvp_link(scenario_i, 0, LinkIndex) / 70.0
+                demi_largeur_trait_dbl = debits_uvp_link(scenario_i, 0, i) / 70.0
                 If demi_largeur_trait_dbl < 1.0 Then
 
                     demi_largeur_trait_dbl = 1.0
 
                 End If
 
-                pipo_double_0 = 100.0 * debits_uvp_link(scenario_i, 0, LinkIndex)
-                pipo_int_1 = CInt(Fix(pipo_double_0 / link_1_fixe(LinkIndex).capacity))
+                pipo_double_0 = 100.0 * debits_uvp_link(scenario_i, 0, i)
+                pipo_int_1 = CInt(Fix(pipo_double_0 / link_1_fixe(i).capacity))
 
                 couleur_trait = "gainsboro"
                 ' Scenario 1 is the reference. A difference of more than 15 s either way colours
                 ' the link; anything within ±15 s stays grey.
-                pipo_double_1 = link_2_suite(scenario_i, LinkIndex).tps_parcours_en_charge_en_s - link_2_suite(1, LinkIndex).tps_parcours_en_charge_en_s
+                pipo_double_1 = link_2_suite(scenario_i, i).tps_parcours_en_charge_en_s - link_2_suite(1, i).tps_parcours_en_charge_en_s
 
                 If pipo_double_1 > 15.0 Then
 
@@ -217,11 +217,11 @@ Partial Public Class Form1
 
                 End If
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
 
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 decalage_x = -EndY + StartY
                 decalage_y = -StartX + EndX
@@ -251,7 +251,7 @@ Partial Public Class Form1
 
                 ' The id is the link row so that the textPath below can refer to it. It must stay
                 ' unique within the file.
-                ligne_as_string = "<path id=" & Chr(34) & LinkIndex & Chr(34) & " d="
+                ligne_as_string = "<path id=" & Chr(34) & i & Chr(34) & " d="
                 ' The path runs from the end node to the start node. The label placed along it
                 ' follows that direction.
                 ligne_as_string = ligne_as_string & Chr(34) & "M " & EndX & "," & EndY
@@ -264,27 +264,27 @@ Partial Public Class Form1
 
             End If
 
-        Next LinkIndex
+        Next i
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
             ' Only links that carry flow get a time label.
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL AndAlso debits_uvp_link(scenario_i, 0, LinkIndex) > 0.0 Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL AndAlso debits_uvp_link(scenario_i, 0, i) > 0.0 Then
 
                 ' This half-width uses /60, unlike the /70 bands. Here it only sets the label's dy
                 ' lift.
-                demi_largeur_trait_dbl = debits_uvp_link(scenario_i, 0, LinkIndex) / 60.0
+                demi_largeur_trait_dbl = debits_uvp_link(scenario_i, 0, i) / 60.0
                 If demi_largeur_trait_dbl < 1.0 Then
 
                     demi_largeur_trait_dbl = 1.0
 
                 End If
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
 
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 coord_x = StartX + EndX
                 coord_x = coord_x / 2.0
@@ -313,24 +313,24 @@ Partial Public Class Form1
                 ' example, flow 300 and length 200 give 500/1000 × 40 = 20.
                 pippox_double = 0.0
 
-                If debits_uvp_link(scenario_i, 0, LinkIndex) > 500.0 Then
+                If debits_uvp_link(scenario_i, 0, i) > 500.0 Then
 
                     pippox_double = 500.0
 
                 Else
 
-                    pippox_double = debits_uvp_link(scenario_i, 0, LinkIndex)
+                    pippox_double = debits_uvp_link(scenario_i, 0, i)
 
 
                 End If
 
-                If link_1_fixe(LinkIndex).longueur_en_m > 500 Then
+                If link_1_fixe(i).longueur_en_m > 500 Then
 
                     pippox_double = pippox_double + 500.0
 
                 Else
 
-                    pippox_double = pippox_double + link_1_fixe(LinkIndex).longueur_en_m
+                    pippox_double = pippox_double + link_1_fixe(i).longueur_en_m
 
                 End If
 
@@ -343,7 +343,7 @@ Partial Public Class Form1
                 ' over 250. The font-size written is three times the base, so 33 to 120 px.
                 If taille_texte > decalage_lignes_parameters_files Then
 
-                    pipo_double_1 = link_2_suite(scenario_i, LinkIndex).tps_parcours_en_charge_en_s - link_2_suite(1, LinkIndex).tps_parcours_en_charge_en_s
+                    pipo_double_1 = link_2_suite(scenario_i, i).tps_parcours_en_charge_en_s - link_2_suite(1, i).tps_parcours_en_charge_en_s
 
                     ' Minutes and seconds are both truncated toward zero, so a negative difference
                     ' gives two negative parts. For example, -75 s gives -1 and -15.
@@ -413,7 +413,7 @@ Partial Public Class Form1
 
                     ' This reference resolves only if the xlink prefix is declared in the svg
                     ' header.
-                    ligne_as_string = ligne_as_string & "><textPath xlink:href=" & Chr(34) & "#" & LinkIndex & Chr(34) & " startOffset=" & Chr(34) & "50%" & Chr(34) & ">"
+                    ligne_as_string = ligne_as_string & "><textPath xlink:href=" & Chr(34) & "#" & i & Chr(34) & " startOffset=" & Chr(34) & "50%" & Chr(34) & ">"
                     ligne_as_string = ligne_as_string & pipo_str_1 & ""
                     ligne_as_string = ligne_as_string & "</textPath></text>"
 
@@ -426,32 +426,32 @@ Partial Public Class Form1
         Next
 
         ' dessin des noeuds avt les numeros 20190112
-        For NodeIndex = 1 To num_id_noeud_max
+        For id = 1 To num_id_noeud_max
 
             ' This loop walks node ids, not rows. Every id from 1 to num_id_noeud_max must map to
             ' a row, and ids without a node need a row whose noeud_existe is False.
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe = True Then
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
 
                 demi_largeur_du_noeud = 6
                 couleur_du_noeud = "grey"
 
                 ' The tests run in sequence and the last match wins. A zone overrides "gira",
                 ' which overrides "feux".
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "feux" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "feux" Then
 
                     demi_largeur_du_noeud = 10
                     couleur_du_noeud = "red"
 
                 End If
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "gira" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "gira" Then
 
                     demi_largeur_du_noeud = 6
                     couleur_du_noeud = "black"
 
                 End If
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone Then
+                If Nodes(row_noeud_du_id_noeud(id)).est_une_zone Then
 
                     demi_largeur_du_noeud = 10
                     couleur_du_noeud = "fuchsia"
@@ -460,12 +460,12 @@ Partial Public Class Form1
 
                 ' The square is centred on the node: its corner is at position minus half-width
                 ' and its side is twice the half-width.
-                ligne_as_string = "<rect width=" & Chr(34) & 2 * demi_largeur_du_noeud & Chr(34) & " height=" & Chr(34) & 2 * demi_largeur_du_noeud & Chr(34) & " x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage - demi_largeur_du_noeud & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage - demi_largeur_du_noeud & Chr(34) & " fill=" & Chr(34) & couleur_du_noeud & Chr(34) & "/>"
+                ligne_as_string = "<rect width=" & Chr(34) & 2 * demi_largeur_du_noeud & Chr(34) & " height=" & Chr(34) & 2 * demi_largeur_du_noeud & Chr(34) & " x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage - demi_largeur_du_noeud & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage - demi_largeur_du_noeud & Chr(34) & " fill=" & Chr(34) & couleur_du_noeud & Chr(34) & "/>"
                 myStreamWriter.WriteLine(ligne_as_string)
 
             End If
 
-        Next NodeIndex
+        Next id
 
         For row_i_noeud = 1 To row_max_noeud
 
@@ -541,16 +541,16 @@ Partial Public Class Form1
         ' Zone names use a fixed size of 50 px.
         taille_texte = demi_largeur_17
 
-        For ZoneIndex = 1 To row_max_zone
+        For j = 1 To row_max_zone
 
-            If zone_existe_row(ZoneIndex) Then
-                If ZoneIndex > 0 Then
+            If zone_existe_row(j) Then
+                If j > 0 Then
 
                     ' The zone row is used directly as a node row, so zone k must be stored in
                     ' node row k.
-                    row_i_noeud = ZoneIndex
+                    row_i_noeud = j
                     ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + demi_largeur_17 & Chr(34) & " y=" & Chr(34) & Nodes(row_i_noeud).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "lightgrey" & Chr(34) & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"
-                    ligne_as_string = ligne_as_string & "Zone " & ZoneIndex & ""
+                    ligne_as_string = ligne_as_string & "Zone " & j & ""
                     ligne_as_string = ligne_as_string & "</text>"
 
                     myStreamWriter.WriteLine(ligne_as_string)
@@ -558,7 +558,7 @@ Partial Public Class Form1
                 End If
             End If
 
-        Next ZoneIndex
+        Next j
 
         ' Everything must be written before this closing tag.
         ligne_as_string = "</svg>"

@@ -20,26 +20,26 @@ Partial Public Class Form1
         ' ecriture de l'en tête
         En_tete_du_fichier_svg_inkscape(sw, fichier)
         ' déssiner les links en circulation 1 sens simple 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
 
-                demi_largeur_trait_dbl = debits_uvp_link(scenario_i, 0, LinkIndex) * coeff_largeur_trait_troncons_dbl
+                demi_largeur_trait_dbl = debits_uvp_link(scenario_i, 0, i) * coeff_largeur_trait_troncons_dbl
                 ' A floor of 1 keeps zero-flow links visible as a 2px line and keeps the offset at
                 ' 2px or more.
                 If demi_largeur_trait_dbl < 1 Then demi_largeur_trait_dbl = 1
 
-                pipo_double_0 = 100.0# * debits_uvp_link(scenario_i, 0, LinkIndex)
-                pipo_int_1 = CInt(Fix(pipo_double_0 / link_1_fixe(LinkIndex).capacity))
+                pipo_double_0 = 100.0# * debits_uvp_link(scenario_i, 0, i)
+                pipo_int_1 = CInt(Fix(pipo_double_0 / link_1_fixe(i).capacity))
 
                 couleur_trait = "silver"
 
                 ' The departure row goes to an id and back to a row. This only works if
                 ' row_noeud_du_id_noeud maps each node's id back to that node's row.
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 ' calcul du décalage vers la droite
                 decalage_x = -EndY + StartY
@@ -74,23 +74,23 @@ Partial Public Class Form1
             End If
 
 
-        Next LinkIndex
+        Next i
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+        For i = 1 To row_max_link_dont_connecteurs
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
 
 
                 ' Only links this tree loads are drawn in red. Links it leaves empty keep only the
                 ' silver base band.
-                If debits_uvp_link(scenario_i, arbo, LinkIndex) > 0 Then ' on trace 
-                    demi_largeur_trait_dbl = debits_uvp_link(scenario_i, arbo, LinkIndex) * coeff_largeur_trait_troncons_dbl
+                If debits_uvp_link(scenario_i, arbo, i) > 0 Then ' on trace 
+                    demi_largeur_trait_dbl = debits_uvp_link(scenario_i, arbo, i) * coeff_largeur_trait_troncons_dbl
                     If demi_largeur_trait_dbl < 1 Then demi_largeur_trait_dbl = 1
 
                     couleur_trait = "red"
-                    StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                    StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                    EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                    EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                    StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                    StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                    EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                    EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                     ' calcul du décalage vers la droite
                     decalage_x = -EndY + StartY
@@ -119,7 +119,7 @@ Partial Public Class Form1
                     ligne_as_string = ligne_as_string & " x2=""" & CInt(Fix(EndX)) & """ y2=""" & CInt(Fix(EndY)) & """"
                     ' The tree's key link, row_link_de_l_arbo(arbo), uses the same geometry but is
                     ' drawn purple instead of red.
-                    If row_link_de_l_arbo(arbo) = LinkIndex Then
+                    If row_link_de_l_arbo(arbo) = i Then
                         ligne_as_string = ligne_as_string & " fill=""none"" stroke=""" & "purple" & """ stroke-width=""" & CInt(Fix(2.0# * demi_largeur_trait_dbl)) & "px"" stroke-linecap=""butt""/>"
                     Else
                         ligne_as_string = ligne_as_string & " fill=""none"" stroke=""" & couleur_trait & """ stroke-width=""" & CInt(Fix(2.0# * demi_largeur_trait_dbl)) & "px"" stroke-linecap=""butt""/>"
@@ -132,21 +132,21 @@ Partial Public Class Form1
             End If
 
 
-        Next LinkIndex
+        Next i
 
         taille_texte = 20
 
         ' écrire les textes des débits uvp
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
-                If debits_uvp_link(scenario_i, arbo, LinkIndex) > 0 Then ' on trace 
-                    demi_largeur_trait_dbl = debits_uvp_link(scenario_i, arbo, LinkIndex) * coeff_largeur_trait_troncons_dbl
+        For i = 1 To row_max_link_dont_connecteurs
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+                If debits_uvp_link(scenario_i, arbo, i) > 0 Then ' on trace 
+                    demi_largeur_trait_dbl = debits_uvp_link(scenario_i, arbo, i) * coeff_largeur_trait_troncons_dbl
                     If demi_largeur_trait_dbl < 1 Then demi_largeur_trait_dbl = 1
 
-                    StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                    StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                    EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                    EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                    StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                    StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                    EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                    EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
                     ' This is the midpoint of the un-offset segment.
                     coord_x = StartX + EndX
                     coord_x = coord_x / 2.0#
@@ -174,42 +174,42 @@ Partial Public Class Form1
 
                     ligne_as_string = "<text x=""" & CInt(Fix(coord_x)) & """ y=""" & CInt(Fix(coord_y)) & """ stroke=""" & "red" & """ font-size=""" & taille_texte & "px"">"
                     ' Flows are written truncated, so 12.9 shows as 12.
-                    ligne_as_string = ligne_as_string & CInt(Fix(debits_uvp_link(scenario_i, arbo, LinkIndex)))
+                    ligne_as_string = ligne_as_string & CInt(Fix(debits_uvp_link(scenario_i, arbo, i)))
                     ligne_as_string = ligne_as_string & "</text>"
                     sw.WriteLine(ligne_as_string)
                 End If
             End If
-        Next LinkIndex
+        Next i
 
         ' dessin des noeuds
-        For NodeIndex = 1 To num_id_noeud_max
+        For id = 1 To num_id_noeud_max
 
             ' Nodes flagged de_construction are never drawn.
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe AndAlso Nodes(row_noeud_du_id_noeud(NodeIndex)).de_construction = False Then
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe AndAlso Nodes(row_noeud_du_id_noeud(id)).de_construction = False Then
 
                 demi_largeur_du_noeud = 6
                 couleur_du_noeud = "grey"
                 ' Later tests override earlier ones. A zone with type "feux" ends up as an 8px red
                 ' square, because the zone style is applied first here.
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone Then
+                If Nodes(row_noeud_du_id_noeud(id)).est_une_zone Then
                     demi_largeur_du_noeud = 5
                     couleur_du_noeud = "grey"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "feux" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "feux" Then
                     demi_largeur_du_noeud = 8
                     couleur_du_noeud = "red"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "gira" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "gira" Then
                     demi_largeur_du_noeud = 6
                     couleur_du_noeud = "black"
                 End If
 
                 ' Each node is a square of side 2×half width centered on its display point.
-                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
+                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
                 sw.WriteLine(ligne_as_string)
             End If
 
-        Next NodeIndex
+        Next id
 
 
         ligne_as_string = "</svg>"
@@ -240,19 +240,19 @@ Partial Public Class Form1
         En_tete_du_fichier_svg_inkscape(sw, fichier)
 
         ' déssiner les links en circulation 1 sens simple 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
-            If link_2_suite(1, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            If link_2_suite(1, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
 
-                demi_largeur_trait_dbl = debits_uvp_link(1, 0, LinkIndex) * coeff_mult_largeur_trait_dbl(scenario_i)
+                demi_largeur_trait_dbl = debits_uvp_link(1, 0, i) * coeff_mult_largeur_trait_dbl(scenario_i)
                 If demi_largeur_trait_dbl < 1 Then demi_largeur_trait_dbl = 1
 
                 couleur_trait = "silver"
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 ' calcul du décalage vers la droite
                 decalage_x = -EndY + StartY
@@ -277,7 +277,7 @@ Partial Public Class Form1
                 sw.WriteLine(ligne_as_string)
             End If
 
-        Next LinkIndex
+        Next i
 
 
         '' déssiner une légende
@@ -286,7 +286,7 @@ Partial Public Class Form1
         ' spacing; with 80px strokes that leaves 20px gaps. The colors run: 10 gainsboro, 20
         ' palegreen, 30 lawngreen, 40 limegreen, 50 yellow, 60 khaki, 70 gold, 80 orange, 90
         ' tomato, 100 red, 110 darkred, 120 black.
-        For LinkIndex = 1 To 12
+        For i = 1 To 12
             couleur_trait = "gainsboro"
             pipo_int_1 += decalage_lignes_parameters_files
             If pipo_int_1 > 110 Then
@@ -326,26 +326,26 @@ Partial Public Class Form1
             ligne_as_string = ligne_as_string & " x2=""" & CInt(Fix(EndX)) & """ y2=""" & CInt(Fix(EndY)) & """"
             ligne_as_string = ligne_as_string & " fill=""none"" stroke=""" & couleur_trait & """ stroke-width=""" & 2 * demi_largeur_trait_dbl & "px"" stroke-linecap=""butt""/>"
             sw.WriteLine(ligne_as_string)
-        Next LinkIndex
+        Next i
 
 
         '' déssiner les links en circulation 2 sens simples sur un seul
         ' le sens par rapport à la charge 1 est pris en compte , link 1 et i, le sens de i en fonction de 1
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
             ' A link is drawn if either network has it open. Or evaluates both sides, which costs
             ' nothing here.
-            If link_2_suite(1, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Or link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then ' ici on traite les 3 cas ou dans au moins un des réseau est ouvert à la circul
+            If link_2_suite(1, i).est_ouvert_a_la_circulation_des_veh_VL_PL Or link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then ' ici on traite les 3 cas ou dans au moins un des réseau est ouvert à la circul
                 ' The width shows the size of the change only. A fall and a rise of the same
                 ' amount draw equally wide.
-                demi_largeur_trait_dbl = Math.Abs((debits_uvp_link(scenario_i, 0, LinkIndex) - debits_uvp_link(1, 0, LinkIndex)) * coeff_mult_largeur_trait_dbl(scenario_i))
+                demi_largeur_trait_dbl = Math.Abs((debits_uvp_link(scenario_i, 0, i) - debits_uvp_link(1, 0, i)) * coeff_mult_largeur_trait_dbl(scenario_i))
                 If demi_largeur_trait_dbl < 1 Then demi_largeur_trait_dbl = 1
 
                 ' Assigning a Double to an Integer rounds to nearest, with halves going to even. A
                 ' change of 50.4 becomes 50 and falls in the gainsboro band, which covers −50 < d
                 ' ≤ 50. Rises are colored from yellow (>50) to darkred (>550), and falls from
                 ' palegreen to limegreen (≤ −250).
-                pipo_int_1 = debits_uvp_link(scenario_i, 0, LinkIndex) - debits_uvp_link(1, 0, LinkIndex)
+                pipo_int_1 = debits_uvp_link(scenario_i, 0, i) - debits_uvp_link(1, 0, i)
 
                 couleur_trait = "blue"
                 If pipo_int_1 > 550 Then
@@ -371,13 +371,13 @@ Partial Public Class Form1
                 End If
 
                 ' gestion des cas où l'un est ouvert dans le sens principal et l'autre non
-                If link_2_suite(1, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL And link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL = False Then couleur_trait = "royalblue" ' il est ouvert initial et pas ouvert pour ce scenario donc il est fermé
-                If link_2_suite(1, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL = False And link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then couleur_trait = "blue" ' il est fermé initial et il est ouvert donc ouverture
+                If link_2_suite(1, i).est_ouvert_a_la_circulation_des_veh_VL_PL And link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL = False Then couleur_trait = "royalblue" ' il est ouvert initial et pas ouvert pour ce scenario donc il est fermé
+                If link_2_suite(1, i).est_ouvert_a_la_circulation_des_veh_VL_PL = False And link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then couleur_trait = "blue" ' il est fermé initial et il est ouvert donc ouverture
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 ' calcul du décalage vers la droite
                 decalage_x = -EndY + StartY
@@ -403,7 +403,7 @@ Partial Public Class Form1
                 ' The path id is the link row and must be unique in the file, because the textPath
                 ' labels below refer to it. The path runs from the arrival node to the departure
                 ' node, and the label text follows that direction.
-                ligne_as_string = "<path id=""" & LinkIndex & """ d="
+                ligne_as_string = "<path id=""" & i & """ d="
                 ligne_as_string = ligne_as_string & """M " & EndX & "," & EndY
                 ligne_as_string = ligne_as_string & " L " & StartX & "," & StartY & """"
                 ligne_as_string = ligne_as_string & " fill=""none"" stroke=""" & couleur_trait & """ stroke-width=""" & CInt(Fix(2 * demi_largeur_trait_dbl)) & "px"" stroke-linecap=""butt""/>"
@@ -412,20 +412,20 @@ Partial Public Class Form1
 
             End If
 
-        Next LinkIndex
+        Next i
 
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
             ' Labels are only written for links open in the reference. Each of these also got a
             ' path in the previous loop, so the href always resolves.
-            If link_2_suite(1, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            If link_2_suite(1, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
 
-                demi_largeur_trait_dbl = Math.Abs((debits_uvp_link(scenario_i, 0, LinkIndex) - debits_uvp_link(1, 0, LinkIndex)) * coeff_mult_largeur_trait_dbl(scenario_i))
+                demi_largeur_trait_dbl = Math.Abs((debits_uvp_link(scenario_i, 0, i) - debits_uvp_link(1, 0, i)) * coeff_mult_largeur_trait_dbl(scenario_i))
                 If demi_largeur_trait_dbl < 1 Then demi_largeur_trait_dbl = 1
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
                 coord_x = StartX + EndX
                 coord_x = coord_x / 2.0#
                 coord_y = StartY + EndY
@@ -451,15 +451,15 @@ Partial Public Class Form1
                 pippox_double = 0
                 ' Font size = (min(|change|,500) + min(length m,500)) / 1000 × 40, which gives
                 ' 0..40. For example, a change of 300 on a 200m link gives 20, written as 60px.
-                If Math.Abs(debits_uvp_link(scenario_i, 0, LinkIndex) - debits_uvp_link(1, 0, LinkIndex)) > 500 Then
+                If Math.Abs(debits_uvp_link(scenario_i, 0, i) - debits_uvp_link(1, 0, i)) > 500 Then
                     pippox_double = 500
                 Else
-                    pippox_double = Math.Abs(debits_uvp_link(scenario_i, 0, LinkIndex) - debits_uvp_link(1, 0, LinkIndex))
+                    pippox_double = Math.Abs(debits_uvp_link(scenario_i, 0, i) - debits_uvp_link(1, 0, i))
                 End If
-                If link_1_fixe(LinkIndex).longueur_en_m > 500 Then
+                If link_1_fixe(i).longueur_en_m > 500 Then
                     pippox_double += 500
                 Else
-                    pippox_double += link_1_fixe(LinkIndex).longueur_en_m
+                    pippox_double += link_1_fixe(i).longueur_en_m
                 End If
 
                 pippox_double = pippox_double / 1000.0
@@ -472,9 +472,9 @@ Partial Public Class Form1
                 If taille_texte > 6 Then
                     ' dy lifts the text off the path by the band's half width.
                     ligne_as_string = "<text stroke=""" & "red" & """ font-size=""" & 3 * taille_texte & "px"" style=""text-anchor: middle"" dy=""-" & CInt(Fix(demi_largeur_trait_dbl)) & """"
-                    ligne_as_string = ligne_as_string & "><textPath xlink:href=""#" & LinkIndex & """ startOffset=""50%"">"
+                    ligne_as_string = ligne_as_string & "><textPath xlink:href=""#" & i & """ startOffset=""50%"">"
                     ' The label is signed and truncated: scenario minus reference.
-                    ligne_as_string = ligne_as_string & CInt(Fix(debits_uvp_link(scenario_i, 0, LinkIndex) - debits_uvp_link(1, 0, LinkIndex)))
+                    ligne_as_string = ligne_as_string & CInt(Fix(debits_uvp_link(scenario_i, 0, i) - debits_uvp_link(1, 0, i)))
                     ligne_as_string = ligne_as_string & "</textPath></text>"
                     sw.WriteLine(ligne_as_string)
 
@@ -483,66 +483,66 @@ Partial Public Class Form1
             End If
 
 
-        Next LinkIndex
+        Next i
 
         ' dessin des noeuds
-        For NodeIndex = 1 To num_id_noeud_max
+        For id = 1 To num_id_noeud_max
 
             ' The zone test comes last here, so a zone is always fuchsia, even when it is a signal
             ' or roundabout node.
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe AndAlso Nodes(row_noeud_du_id_noeud(NodeIndex)).de_construction = False Then
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe AndAlso Nodes(row_noeud_du_id_noeud(id)).de_construction = False Then
 
                 demi_largeur_du_noeud = 6
                 couleur_du_noeud = "grey"
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "feux" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "feux" Then
                     demi_largeur_du_noeud = 8
                     couleur_du_noeud = "red"
                 End If
 
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "gira" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "gira" Then
                     demi_largeur_du_noeud = 6
                     couleur_du_noeud = "black"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone Then
+                If Nodes(row_noeud_du_id_noeud(id)).est_une_zone Then
                     demi_largeur_du_noeud = 6
                     couleur_du_noeud = "fuchsia"
                 End If
 
-                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
+                ligne_as_string = "<rect width=""" & 2 * demi_largeur_du_noeud & """ height=""" & 2 * demi_largeur_du_noeud & """ x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage - demi_largeur_du_noeud & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage - demi_largeur_du_noeud & """ fill=""" & couleur_du_noeud & """/>"
                 sw.WriteLine(ligne_as_string)
             End If
 
-        Next NodeIndex
+        Next id
 
         ' ecriture des étiquettes, ici numéro de noeud sous le noeud
-        For NodeIndex = 1 To num_id_noeud_max
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe AndAlso Nodes(row_noeud_du_id_noeud(NodeIndex)).de_construction = False Then
+        For id = 1 To num_id_noeud_max
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe AndAlso Nodes(row_noeud_du_id_noeud(id)).de_construction = False Then
 
-                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage + decalage_lignes_parameters_files & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage + 20 ' descendre le numéro de noeud un peu en dessous 
+                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + decalage_lignes_parameters_files & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 ' descendre le numéro de noeud un peu en dessous 
                 ligne_as_string = ligne_as_string & """ stroke=""" & "grey" & """ font-size=""" & taille_texte_numero_noeud & "px"">"
-                ligne_as_string = ligne_as_string & NodeIndex
+                ligne_as_string = ligne_as_string & id
                 ligne_as_string = ligne_as_string & "</text>"
                 sw.WriteLine(ligne_as_string)
             End If
 
-        Next NodeIndex
+        Next id
 
         ' ecriture des étiquettes, ici les zones
         taille_texte = demi_largeur_17
-        For ZoneIndex = 1 To row_max_zone
-            If zone_existe_row(ZoneIndex) Then
-                If noeud_id_de_la_zone_row_zone(ZoneIndex) > 0 Then
-                    NodeId = noeud_id_de_la_zone_row_zone(ZoneIndex)
+        For j = 1 To row_max_zone
+            If zone_existe_row(j) Then
+                If noeud_id_de_la_zone_row_zone(j) > 0 Then
+                    id_noeud = noeud_id_de_la_zone_row_zone(j)
 
-                    ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(NodeId)).x_pour_affichage + demi_largeur_17 & """ y=""" & Nodes(row_noeud_du_id_noeud(NodeId)).y_pour_affichage + 20 ' descendre le numéro de noeud un peu en dessous 
+                    ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17 & """ y=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 ' descendre le numéro de noeud un peu en dessous 
                     ligne_as_string = ligne_as_string & """ stroke=""" & "grey" & """ font-size=""" & taille_texte & "px"">"
-                    ligne_as_string = ligne_as_string & "Zone " & ZoneIndex
+                    ligne_as_string = ligne_as_string & "Zone " & j
                     ligne_as_string = ligne_as_string & "</text>"
                     sw.WriteLine(ligne_as_string)
 
                 End If
             End If
-        Next ZoneIndex
+        Next j
 
 
         ' This must stay the last line written. Anything after it would fall outside the root

@@ -30,17 +30,17 @@ Partial Public Class Form1
 
         '   2) Trait rouge derriere flux comptabilisés
         '   ------------------------------------------
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
             ' Links closed to traffic are skipped in every pass. A count of zero or less means the
             ' link gets no coloured band and no labels.
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL And link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser > 0 Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL And link_2_suite(scenario_i, i).comptages_a_utiliser > 0 Then
 
                 ' The comparison is strict, so a link whose count equals the model flow gets only
                 ' its grey band.
-                If link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser > debits_tv_link(scenario_i, 0, LinkIndex) Then
+                If link_2_suite(scenario_i, i).comptages_a_utiliser > debits_tv_link(scenario_i, 0, i) Then
 
-                    demi_largeur_trait_dbl = Abs(link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser * coeff_largeur_trait_troncons_dbl)
+                    demi_largeur_trait_dbl = Abs(link_2_suite(scenario_i, i).comptages_a_utiliser * coeff_largeur_trait_troncons_dbl)
                     ' The floor of 1 keeps a zero or tiny flow visible as a 2px line.
                     If demi_largeur_trait_dbl < 1 Then
                         demi_largeur_trait_dbl = 1
@@ -48,11 +48,11 @@ Partial Public Class Form1
 
                     couleur_trait = "red"
 
-                    StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage 'le x du noeud est en metres
-                    StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage 'le y du noeud est en metres
+                    StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage 'le x du noeud est en metres
+                    StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage 'le y du noeud est en metres
 
-                    EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                    EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                    EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                    EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                     'on se décale de la demi distance de largeur du trait, le trait étant à 90° par rapport à la ligne
                     '------------------------------------------------------------------------------------------------
@@ -100,28 +100,28 @@ Partial Public Class Form1
 
             End If
 
-        Next LinkIndex
+        Next i
 
         '   3) Trait gris
         '   -------------
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL Then
 
                 ' The grey band width comes from the model flow with the same factor as the
                 ' counted bands, so grey and coloured widths compare directly.
-                demi_largeur_trait_dbl = debits_tv_link(scenario_i, 0, LinkIndex) * coeff_mult_largeur_trait_dbl(1) * 2
+                demi_largeur_trait_dbl = debits_tv_link(scenario_i, 0, i) * coeff_mult_largeur_trait_dbl(1) * 2
                 If demi_largeur_trait_dbl < 1 Then
                     demi_largeur_trait_dbl = 1
                 End If
 
                 couleur_trait = "silver"
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
 
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 '------------------------------------------------------------------------------------------------
 
@@ -153,14 +153,14 @@ Partial Public Class Form1
 
             End If
 
-        Next LinkIndex
+        Next i
 
         '   1) on dessine les légendes
         '   -------------------------
         pipo_int_1 = 0
         ' The 12 rows get pipo_int_1 = 10, 20, ... 120. The first row, at 10, matches no threshold
         ' and stays gainsboro. The rows then run palegreen up to black.
-        For LinkIndex = 1 To 12
+        For i = 1 To 12
 
             couleur_trait = "gainsboro"
 
@@ -209,30 +209,30 @@ Partial Public Class Form1
             ligne_as_string = ligne_as_string & " fill=" & Chr(34) & "none" & Chr(34) & " stroke=" & Chr(34) & couleur_trait & Chr(34) & " stroke-width=" & Chr(34) & 2 * demi_largeur_trait_dbl & "px" & Chr(34) & " stroke-linecap=" & Chr(34) & "butt" & Chr(34) & "/>"
             sw.WriteLine(ligne_as_string)
 
-        Next LinkIndex
+        Next i
 
         '   2) Trait lawngeen derriere pour véhicules comptabilisés
         '   -----------------------------------------------------
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL And link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser > 0 Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL And link_2_suite(scenario_i, i).comptages_a_utiliser > 0 Then
 
                 ' The green band is drawn after the grey one and is narrower, so the grey left
                 ' visible beside it is the excess of the model over the count.
-                If link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser < debits_tv_link(scenario_i, 0, LinkIndex) Then
+                If link_2_suite(scenario_i, i).comptages_a_utiliser < debits_tv_link(scenario_i, 0, i) Then
 
-                    demi_largeur_trait_dbl = Abs(link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser * coeff_largeur_trait_troncons_dbl)
+                    demi_largeur_trait_dbl = Abs(link_2_suite(scenario_i, i).comptages_a_utiliser * coeff_largeur_trait_troncons_dbl)
                     If demi_largeur_trait_dbl < 1 Then
                         demi_largeur_trait_dbl = 1
                     End If
 
                     couleur_trait = "lawngreen"
 
-                    StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage 'le x du noeud est en metres
-                    StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage 'le y du noeud est en metres
+                    StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage 'le x du noeud est en metres
+                    StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage 'le y du noeud est en metres
 
-                    EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                    EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                    EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                    EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                     'on se décale de la demi distance de largeur du trait, le trait étant à 90° par rapport à la ligne
                     '------------------------------------------------------------------------------------------------
@@ -267,28 +267,28 @@ Partial Public Class Form1
 
             End If
 
-        Next LinkIndex
+        Next i
 
         '   4) On affiche les flux non encore relies en rouge
         '   -------------------------------------------------
 
         taille_texte = 20
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
             ' Both operands of the Or test the same value, so this pass labels the same links as
             ' the difference pass.
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL And (link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser > 0 Or link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser > 0) Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL And (link_2_suite(scenario_i, i).comptages_a_utiliser > 0 Or link_2_suite(scenario_i, i).comptages_a_utiliser > 0) Then
 
-                demi_largeur_trait_dbl = Abs(debits_tv_link(scenario_i, 0, LinkIndex) * coeff_largeur_trait_troncons_dbl)
+                demi_largeur_trait_dbl = Abs(debits_tv_link(scenario_i, 0, i) * coeff_largeur_trait_troncons_dbl)
                 If demi_largeur_trait_dbl < 1 Then
                     demi_largeur_trait_dbl = 1
                 End If
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
 
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 coord_x = StartX + EndX
                 coord_x = coord_x / 2
@@ -315,33 +315,33 @@ Partial Public Class Form1
                 coord_y = Truncate(coord_y + 2 * decalage_y)
 
                 ligne_as_string = "<text x=" & Chr(34) & CInt(Fix(coord_x)) & Chr(34) & " y=" & Chr(34) & CInt(Fix(coord_y)) & Chr(34) & " stroke=" & Chr(34) & "red" & Chr(34) & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"
-                ligne_as_string = ligne_as_string & CInt(Fix(debits_tv_link(scenario_i, 0, LinkIndex))) & ""
+                ligne_as_string = ligne_as_string & CInt(Fix(debits_tv_link(scenario_i, 0, i))) & ""
                 ligne_as_string = ligne_as_string & "</text>"
                 sw.WriteLine(ligne_as_string)
 
             End If
 
-        Next LinkIndex
+        Next i
 
         '   2 - 5) on affiche les flux non encore relies en rouge
         '   -----------------------------------------------------
         taille_texte = 40
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
+        For i = 1 To row_max_link_dont_connecteurs
 
-            If link_2_suite(scenario_i, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL And link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser > 0 Then
+            If link_2_suite(scenario_i, i).est_ouvert_a_la_circulation_des_veh_VL_PL And link_2_suite(scenario_i, i).comptages_a_utiliser > 0 Then
 
                 ' The factor 1.5 pushes this label to 3*half width + 2 from the axis, which is 32
                 ' for a half width of 10. That keeps it clear of the flow label.
-                demi_largeur_trait_dbl = Abs(1.5 * debits_tv_link(scenario_i, 0, LinkIndex) * coeff_largeur_trait_troncons_dbl)
+                demi_largeur_trait_dbl = Abs(1.5 * debits_tv_link(scenario_i, 0, i) * coeff_largeur_trait_troncons_dbl)
                 If demi_largeur_trait_dbl < 1 Then
                     demi_largeur_trait_dbl = 1
                 End If
 
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage 'le x du noeud est en metres
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage 'le y du noeud est en metres
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage 'le x du noeud est en metres
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage 'le y du noeud est en metres
 
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
 
                 coord_x = StartX + EndX
                 coord_x = coord_x / 2
@@ -368,76 +368,76 @@ Partial Public Class Form1
                 ligne_as_string = "<text x=" & Chr(34) & CInt(Fix(coord_x)) & Chr(34) & " y=" & Chr(34) & CInt(Fix(coord_y)) & Chr(34) & " stroke=" & Chr(34) & "red" & Chr(34) & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"
                 ' The figure is model minus count. It is negative on red links and positive on
                 ' green ones, truncated toward zero.
-                ligne_as_string = ligne_as_string & CInt(Fix(debits_tv_link(scenario_i, 0, LinkIndex) - link_2_suite(scenario_i, LinkIndex).comptages_a_utiliser)) & ""
+                ligne_as_string = ligne_as_string & CInt(Fix(debits_tv_link(scenario_i, 0, i) - link_2_suite(scenario_i, i).comptages_a_utiliser)) & ""
                 ligne_as_string = ligne_as_string & "</text>"
                 sw.WriteLine(ligne_as_string)
 
             End If
 
-        Next LinkIndex
+        Next i
 
         '   6) on met les noeuds
         '   --------------------
 
-        For NodeIndex = 1 To num_id_noeud_max
+        For id = 1 To num_id_noeud_max
             ' Every id from 1 to num_id_noeud_max is looked up. row_noeud_du_id_noeud needs an
             ' entry for each id, and its row's noeud_existe decides whether anything is drawn.
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe = True Then
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
                 demi_largeur_du_noeud = 6
                 couleur_du_noeud = "grey"
                 ' Later tests override earlier ones, so a zone node is always fuchsia whatever its
                 ' intersection type.
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "feux" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "feux" Then
                     demi_largeur_du_noeud = 10
                     couleur_du_noeud = "red"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "gira" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "gira" Then
                     demi_largeur_du_noeud = 6
                     couleur_du_noeud = "black"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone = True Then
+                If Nodes(row_noeud_du_id_noeud(id)).est_une_zone = True Then
                     demi_largeur_du_noeud = 6
                     couleur_du_noeud = "fuchsia"
                 End If
 
                 ' The square is centred on the node: the half width is subtracted from x and y. A
                 ' "feux" node gives a 20 by 20 square starting 10 up and left.
-                ligne_as_string = "<rect" & " width=" & Chr(34) & 2 * demi_largeur_du_noeud & Chr(34) & " height=" & Chr(34) & 2 * demi_largeur_du_noeud & Chr(34) & " x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage - demi_largeur_du_noeud & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage - demi_largeur_du_noeud & Chr(34) & " fill=" & Chr(34) & couleur_du_noeud & Chr(34) & "/>"
+                ligne_as_string = "<rect" & " width=" & Chr(34) & 2 * demi_largeur_du_noeud & Chr(34) & " height=" & Chr(34) & 2 * demi_largeur_du_noeud & Chr(34) & " x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage - demi_largeur_du_noeud & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage - demi_largeur_du_noeud & Chr(34) & " fill=" & Chr(34) & couleur_du_noeud & Chr(34) & "/>"
                 sw.WriteLine(ligne_as_string)
             End If
-        Next NodeIndex
+        Next id
 
         '   8) on ecrit les numeros de noeud
         '   --------------------------------
 
-        For NodeIndex = 1 To num_id_noeud_max
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe = True Then
+        For id = 1 To num_id_noeud_max
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
                 ' The label shows the node id, not its row, placed 10 right and 20 below the node.
-                ligne_as_string = "<text x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage + decalage_lignes_parameters_files & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud & "px" & Chr(34) & ">"
-                ligne_as_string = ligne_as_string & CInt(NodeIndex) & ""
+                ligne_as_string = "<text x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + decalage_lignes_parameters_files & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud & "px" & Chr(34) & ">"
+                ligne_as_string = ligne_as_string & CInt(id) & ""
                 ligne_as_string = ligne_as_string & "</text>"
                 sw.WriteLine(ligne_as_string)
             End If
-        Next NodeIndex
+        Next id
 
         '   9) on ajoute les zones
         '   ----------------------
         taille_texte = demi_largeur_17
 
-        For ZoneIndex = 1 To row_max_zone
-            If zone_existe_row(ZoneIndex) = True Then
+        For j = 1 To row_max_zone
+            If zone_existe_row(j) = True Then
                 ' Zones whose node id is zero or less get no label.
-                If noeud_id_de_la_zone_row_zone(ZoneIndex) > 0 Then
-                    NodeId = noeud_id_de_la_zone_row_zone(ZoneIndex)
+                If noeud_id_de_la_zone_row_zone(j) > 0 Then
+                    id_noeud = noeud_id_de_la_zone_row_zone(j)
 
-                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(NodeId)).x_pour_affichage + demi_largeur_17 & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(NodeId)).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"
+                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17 & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"
                     ' The zone number written is the zone row index.
-                    ligne_as_string = ligne_as_string & "Zone " & CInt(ZoneIndex) & ""
+                    ligne_as_string = ligne_as_string & "Zone " & CInt(j) & ""
                     ligne_as_string = ligne_as_string & "</text>"
                     sw.WriteLine(ligne_as_string)
                 End If
             End If
-        Next ZoneIndex
+        Next j
 
         ' This closes the element opened by the header written before the first band.
         ligne_as_string = "</svg>"

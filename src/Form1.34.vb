@@ -49,12 +49,12 @@ Partial Public Class Form1
         En_tete_du_fichier_svg_inkscape(flux_texte, fichier)
 
         'Link avec épaisseur donnant le débit VL
-        For LinkIndex = 1 To row_max_link_dont_connecteurs
-            If link_2_suite(1, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL = True Then
+        For i = 1 To row_max_link_dont_connecteurs
+            If link_2_suite(1, i).est_ouvert_a_la_circulation_des_veh_VL_PL = True Then
                 ' The half width is the flow times the scenario coefficient. Example: flow 500
                 ' with coefficient 0.02 gives a half width of 10 and a stroke of 20px. The floor
                 ' of 1 keeps links with little or no flow visible at 2px.
-                demi_largeur_trait_dbl = debits_tv_link(1, 0, LinkIndex) * coeff_largeur_trait_troncons_dbl
+                demi_largeur_trait_dbl = debits_tv_link(1, 0, i) * coeff_largeur_trait_troncons_dbl
                 If demi_largeur_trait_dbl < 1 Then
                     demi_largeur_trait_dbl = 1
                 End If
@@ -62,10 +62,10 @@ Partial Public Class Form1
 
                 ' This resolves row -> id -> row. It returns the link's own start node only if
                 ' row_noeud_du_id_noeud maps each id back to the row that holds it.
-                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
-                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).x_pour_affichage
-                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(LinkIndex)).id_noeud)).y_pour_affichage
+                StartX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).x_pour_affichage
+                StartY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_depart_du_row_link(i)).id_noeud)).y_pour_affichage
+                EndX = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).x_pour_affichage
+                EndY = Nodes(row_noeud_du_id_noeud(Nodes(noeud_row_arrivee_du_row_link(i)).id_noeud)).y_pour_affichage
                 ' This is the link's direction turned a quarter turn: (StartY - EndY, EndX -
                 ' StartX). Dividing by the length and scaling by half width + 1 shifts the line
                 ' sideways. Two opposite links between the same nodes then land on opposite sides
@@ -95,7 +95,7 @@ Partial Public Class Form1
 
         'tracé d'une légende principale
         pipo_int_1 = 0
-        For LinkIndex = 1 To 12
+        For i = 1 To 12
             couleur_trait = "gainsboro"
             ' The counter runs 10, 20, ... 120. It is both the colour key and the vertical spacing
             ' (times 10). Rows are 100 apart and the stroke is 80px thick, leaving 20px gaps
@@ -144,21 +144,21 @@ Partial Public Class Form1
         'Fin du tracé d'une légende principale
 
         '  *********** création du fichier SVG pour inkscape
-        For NodeIndex = 1 To num_id_noeud_max
-            If Nodes(row_noeud_du_id_noeud(NodeIndex)).noeud_existe = True Then
+        For id = 1 To num_id_noeud_max
+            If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
                 demi_largeur_du_noeud = 6
                 couleur_du_noeud = "grey"
                 ' Later tests overwrite earlier ones. A zone beats "gira", which beats "feux",
                 ' which beats the grey default.
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "feux" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "feux" Then
                     demi_largeur_du_noeud = 10
                     couleur_du_noeud = "red"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).type_intersection = "gira" Then
+                If Nodes(row_noeud_du_id_noeud(id)).type_intersection = "gira" Then
                     demi_largeur_du_noeud = 6
                     couleur_du_noeud = "black"
                 End If
-                If Nodes(row_noeud_du_id_noeud(NodeIndex)).est_une_zone = True Then
+                If Nodes(row_noeud_du_id_noeud(id)).est_une_zone = True Then
                     demi_largeur_du_noeud = 6
                     couleur_du_noeud = "fuchsia"
                 End If
@@ -167,12 +167,12 @@ Partial Public Class Form1
                 ligne_as_string = ligne_as_string & """ height=""" & CStr(2 * demi_largeur_du_noeud) & """ "
                 ' Subtracting the half size centres the square on the node instead of placing its
                 ' corner there.
-                ligne_as_string = ligne_as_string & "x=""" & CStr(Nodes(row_noeud_du_id_noeud(NodeIndex)).x_pour_affichage - demi_largeur_du_noeud) & """ "
-                ligne_as_string = ligne_as_string & "y=""" & CStr(Nodes(row_noeud_du_id_noeud(NodeIndex)).y_pour_affichage - demi_largeur_du_noeud) & """ "
+                ligne_as_string = ligne_as_string & "x=""" & CStr(Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage - demi_largeur_du_noeud) & """ "
+                ligne_as_string = ligne_as_string & "y=""" & CStr(Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage - demi_largeur_du_noeud) & """ "
                 ligne_as_string = ligne_as_string & "fill=""" + couleur_du_noeud + """/>"
                 flux_texte.WriteLine(ligne_as_string)
             End If
-        Next NodeIndex
+        Next id
 
 
         'Links de liaison reliant les générateurs (pas de largeur des links)
@@ -278,14 +278,14 @@ Partial Public Class Form1
         Next
         '3ème nommage des zones : ******************** écriture du texte pour les zones (générateurs) *************
         taille_texte = 90
-        For ZoneIndex = 1 To Me.row_max_zone
-            If zone_existe_row(ZoneIndex) = True Then
+        For j = 1 To Me.row_max_zone
+            If zone_existe_row(j) = True Then
                 ' Zones with node id 0 have no node to place a label on and are skipped.
-                If noeud_id_de_la_zone_row_zone(ZoneIndex) > 0 Then
-                    NodeId = noeud_id_de_la_zone_row_zone(ZoneIndex)
-                    ligne_as_string = "<text x=""" & CStr(Nodes(row_noeud_du_id_noeud(NodeId)).x_pour_affichage + demi_largeur_17) & """ y=""" & CStr(Nodes(row_noeud_du_id_noeud(NodeId)).y_pour_affichage + 20) _
+                If noeud_id_de_la_zone_row_zone(j) > 0 Then
+                    id_noeud = noeud_id_de_la_zone_row_zone(j)
+                    ligne_as_string = "<text x=""" & CStr(Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17) & """ y=""" & CStr(Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20) _
                     & """ stroke=""grey"" font-size=""" & CStr(taille_texte) & "px"">"
-                    ligne_as_string = ligne_as_string & "Zone " & ZoneIndex & "</text>"
+                    ligne_as_string = ligne_as_string & "Zone " & j & "</text>"
                     flux_texte.WriteLine(ligne_as_string)
                 End If
             End If
@@ -464,33 +464,33 @@ Partial Public Class Form1
                             If noeud_row_depart_du_row_link(numero_de_row_ordre_du_link) = row_i_noeud Then
                                 Nodes(row_i_noeud).Nbre_de_links_partant += 1
                                 'recherche de l'existence d'un link inverse
-                                For LinkIndex = 1 To row_max_link_dont_connecteurs
-                                    If link_2_suite(1, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL = True Then
+                                For i = 1 To row_max_link_dont_connecteurs
+                                    If link_2_suite(1, i).est_ouvert_a_la_circulation_des_veh_VL_PL = True Then
                                         ' A link going the other way between the same two nodes
                                         ' cancels this departure. A two-way pair A->B and B->A
                                         ' leaves A at 0 leaving and 0 arriving, so only one-way
                                         ' links stay counted. Each duplicate reverse link
                                         ' subtracts again, so the count can go below 0.
-                                        If noeud_row_arrivee_du_row_link(LinkIndex) = noeud_row_depart_du_row_link(numero_de_row_ordre_du_link) Then
-                                            If noeud_row_depart_du_row_link(LinkIndex) = noeud_row_arrivee_du_row_link(numero_de_row_ordre_du_link) Then
+                                        If noeud_row_arrivee_du_row_link(i) = noeud_row_depart_du_row_link(numero_de_row_ordre_du_link) Then
+                                            If noeud_row_depart_du_row_link(i) = noeud_row_arrivee_du_row_link(numero_de_row_ordre_du_link) Then
                                                 Nodes(row_i_noeud).Nbre_de_links_partant -= 1
                                             End If
                                         End If
                                     End If
-                                Next LinkIndex
+                                Next i
                             End If
                             If noeud_row_arrivee_du_row_link(numero_de_row_ordre_du_link) = row_i_noeud Then
                                 Nodes(row_i_noeud).Nbre_de_links_arrivant += 1
                                 'recherche de l'existence d'un link inverse
-                                For LinkIndex = 1 To row_max_link_dont_connecteurs
-                                    If link_2_suite(1, LinkIndex).est_ouvert_a_la_circulation_des_veh_VL_PL = True Then
-                                        If noeud_row_depart_du_row_link(LinkIndex) = noeud_row_arrivee_du_row_link(numero_de_row_ordre_du_link) Then
-                                            If noeud_row_arrivee_du_row_link(LinkIndex) = noeud_row_depart_du_row_link(numero_de_row_ordre_du_link) Then
+                                For i = 1 To row_max_link_dont_connecteurs
+                                    If link_2_suite(1, i).est_ouvert_a_la_circulation_des_veh_VL_PL = True Then
+                                        If noeud_row_depart_du_row_link(i) = noeud_row_arrivee_du_row_link(numero_de_row_ordre_du_link) Then
+                                            If noeud_row_arrivee_du_row_link(i) = noeud_row_depart_du_row_link(numero_de_row_ordre_du_link) Then
                                                 Nodes(row_i_noeud).Nbre_de_links_arrivant -= 1
                                             End If
                                         End If
                                     End If
-                                Next LinkIndex
+                                Next i
 
                             End If
                         End If

@@ -9,6 +9,8 @@ Partial Public Class Form1
     ''' 1..380 and every column within 1..20, or the array access throws.
     ''' </summary>
     Public Sub Prog_0_Mise_en_forme_des_tabs()
+        Dim i As Integer
+        Dim j As Integer
 
         ' ReDim without Preserve discards everything an earlier call stored, so each run rebuilds
         ' the whole layout. A bound of 380 allows indexes 0..380. Row 0 is never written in this

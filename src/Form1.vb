@@ -196,9 +196,9 @@ Partial Public Class Form1
 
     'Les variables entières générales
     'iiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiiii
-    Public LinkIndex, ZoneIndex, k, l, Counter As Integer
+    Public i, j, k, l, m As Integer
     Public pipo_int_1, pipo_int_2, ilouf, valeur_int, pipaf, pipotage As Integer
-    Public TempOne, pipo2, pipo3, pipo4, NodeIndex As Integer
+    Public pipo1, pipo2, pipo3, pipo4, id As Integer
 
     'Variables double
     Public pipo_double_0, pipo_double_1, pipo_double_2, pipo_double_3 As Double
@@ -344,7 +344,7 @@ Partial Public Class Form1
 
     Public noeud_i As Integer
     Public i_noeud As Integer
-    Public NodeId As Integer
+    Public id_noeud As Integer
     Public iteration_i As Integer
     Public scenario_i As Integer
     Public nbre_de_scenarios As Integer
