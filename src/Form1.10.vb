@@ -77,7 +77,7 @@ Partial Public Class Form1
         ' unchanged, and avec_pole_d_echange is set True whenever the cell is non-empty, even if
         ' the file does not exist.
         multiple_col = 2
-        cell_string = var_array_parameters_string(ligne_0_du_tab + decalage_lignes_parameters_files, multiple_col)
+        cell_string = var_array_parameters_string(ligne_0_du_tab + 10, multiple_col)
         If Cell_pas_vide(cell_string) Then
             avec_pole_d_echange = True
             If Not File.Exists(folder_de_l_application_et_folder_root + "\" + cell_string) Then
@@ -286,7 +286,7 @@ Partial Public Class Form1
         ' when its Id in column 2 is a positive integer, so rows with a blank or zero Id are
         ' skipped entirely.
         ligne_0_du_tab = 223
-        For i = 1 To demi_largeur_17
+        For i = 1 To 50
             multiple_col = 2
             cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
             If Cell_est_integer_strictement_positif(cell_string) Then
@@ -635,7 +635,7 @@ Partial Public Class Form1
         file_name_avec_extension_zones_geojson = Recupere_le_nom_du_fichier_avec_extension_depuis_l_adresse_complete(adresse_complete_zones_geojson)
 
         multiple_col = 2
-        cell_string = var_array_parameters_string(ligne_0_du_tab + decalage_lignes_parameters_files, multiple_col)
+        cell_string = var_array_parameters_string(ligne_0_du_tab + 10, multiple_col)
         ' When the exchange poles cell is empty only the flag is cleared; the three exchange poles
         ' path variables keep whatever values they held before.
         If Cell_pas_vide(cell_string) Then

@@ -460,7 +460,7 @@ Partial Public Class Form1
                         ' The constant serves as a column number here: column 10 holds the
                         ' priority. Only the exact lower-case "major" (2) and "minor" (1) are
                         ' recognized; anything else leaves 0.
-                        multiple_col = decalage_lignes_parameters_files
+                        multiple_col = 10
                         cell_string = var_array_parameters_string(ligne_0_du_tab + 4 + i, multiple_col)
                         If Cell_pas_vide(cell_string) Then
                             If cell_string = "major" Then categorie_troncons(row_category).priority = 2

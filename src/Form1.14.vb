@@ -116,7 +116,7 @@ Partial Public Class Form1
         nbre_links_identiques = 0
 
         ReDim liste_des_50_links_identiques(nbre_max_category - 1)
-        For i = 1 To demi_largeur_17
+        For i = 1 To 50
             liste_des_50_links_identiques(i) = 0
         Next
         ' The inner loop starts at row_link_i + 1, so each unordered pair is tested once and the
@@ -140,9 +140,9 @@ Partial Public Class Form1
                         link_1_fixe(row_link_i).vertices_count + 3 > link_1_fixe(row_link_k).vertices_count) Then
 
                         nbre_links_identiques = nbre_links_identiques + 1
-                        ' Only the first demi_largeur_17 ids are kept, so that index must stay
+                        ' Only the first 50 ids are kept, so that index must stay
                         ' within the array sized at nbre_max_category - 1.
-                        If nbre_links_identiques <= demi_largeur_17 Then liste_des_50_links_identiques(nbre_links_identiques) = link_1_fixe(row_link_i).id_link
+                        If nbre_links_identiques <= 50 Then liste_des_50_links_identiques(nbre_links_identiques) = link_1_fixe(row_link_i).id_link
                     End If
 
                 End If
@@ -154,8 +154,8 @@ Partial Public Class Form1
             Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "___________________________________________________")
             Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "WARNING - " & CStr(nbre_links_identiques) & " duplicate links :")
             Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "  (note that all the coordinates are truncated to the meter)")
-            If nbre_links_identiques >= demi_largeur_17 Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "First 50 duplicate links : ")
-            For i = 1 To demi_largeur_17
+            If nbre_links_identiques >= 50 Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "First 50 duplicate links : ")
+            For i = 1 To 50
                 If i <= nbre_links_identiques Then Affichage_verbose_log_fenetre_log_retour_ligne(True, True, False, " " & CStr(liste_des_50_links_identiques(i)))
             Next
         End If

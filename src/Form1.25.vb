@@ -218,7 +218,7 @@ Partial Public Class Form1
 
         Next
 
-        taille_texte = decalage_lignes_parameters_files
+        taille_texte = 10
 
         For i = 1 To row_max_link_dont_connecteurs
 
@@ -315,7 +315,7 @@ Partial Public Class Form1
         Next
 
         ' The font size below is CInt(50 / 3) = 17 px.
-        taille_texte = demi_largeur_17
+        taille_texte = 50
 
         For j = 1 To row_max_zone
             If zone_existe_row(j) Then

@@ -194,7 +194,7 @@ Partial Public Class Form1
 
 
         'Pour les vitesses on réinitialise taille_texte car ell' a été modifiée dans l'écriture des parcours 
-        taille_texte = demi_largeur_19
+        taille_texte = 60
 
 
         For i = 1 To row_max_link_dont_connecteurs
@@ -321,10 +321,9 @@ Partial Public Class Form1
         For id = 1 To num_id_noeud_max
             If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
 
-                ' decalage_lignes_parameters_files is used here only as a 10 px x offset. The
-                ' number sits 10 right of and 20 below the node centre. The font size comes from
+                ' The number sits 10 right of and 20 below the node centre. The font size comes from
                 ' taille_texte_numero_noeud, which this method never sets.
-                ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + decalage_lignes_parameters_files) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
+                ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + 10) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
                 ' id is the node id, not its row.
                 ligne_as_string &= id
                 ligne_as_string &= "</text>"
@@ -336,18 +335,17 @@ Partial Public Class Form1
 
 
         '''ECriture des Zones
-        taille_texte = demi_largeur_17  ''''Utilisé également plus loin, optimisé
+        taille_texte = 50  ''''Utilisé également plus loin, optimisé
 
         For j = 1 To row_max_zone
             If zone_existe_row(j) = True Then
 
                 ' Zone rows whose node id is zero or less get no label. The label is offset 50
-                ' right and 20 down, and its font size is also 50, both taken from
-                ' demi_largeur_17.
+                ' right and 20 down, and its font size is also 50.
                 If noeud_id_de_la_zone_row_zone(j) > 0 Then
                     id_noeud = noeud_id_de_la_zone_row_zone(j)
 
-                    ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & CInt(taille_texte) & "px"">"
+                    ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 50) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & CInt(taille_texte) & "px"">"
 
                     ligne_as_string &= "Zone " & CType(j, String)
                     ligne_as_string &= "</text>"
@@ -513,7 +511,7 @@ Partial Public Class Form1
 
 
         'Pour les vitesses on réinitialise taille_texte car ell' a été modifiée dans l'écriture des parcours 
-        taille_texte = demi_largeur_19
+        taille_texte = 60
 
 
         For i = 1 To row_max_link_dont_connecteurs
@@ -634,7 +632,7 @@ Partial Public Class Form1
         For id = 1 To num_id_noeud_max
             If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
 
-                ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + decalage_lignes_parameters_files) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
+                ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + 10) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & taille_texte_numero_noeud & "px"">"
                 ligne_as_string &= id
                 ligne_as_string &= "</text>"
 
@@ -645,7 +643,7 @@ Partial Public Class Form1
 
 
         '''ECriture des Zones
-        taille_texte = demi_largeur_17  ''''Utilisé également plus loin, optimisé
+        taille_texte = 50  ''''Utilisé également plus loin, optimisé
 
         For j = 1 To row_max_zone
             If zone_existe_row(j) = True Then
@@ -654,7 +652,7 @@ Partial Public Class Form1
                 If noeud_id_de_la_zone_row_zone(j) > 0 Then
                     id_noeud = noeud_id_de_la_zone_row_zone(j)
 
-                    ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & CInt(taille_texte) & "px"">"
+                    ligne_as_string = "<text x=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 50) & """ y=""" & CInt(Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20) & """ stroke=""black"" font-size=""" & CInt(taille_texte) & "px"">"
 
                     ligne_as_string &= "Zone " & CType(j, String)
                     ligne_as_string &= "</text>"

@@ -35,7 +35,7 @@ Partial Public Class Form1
         ' gainsboro, 20 palegreen, 100 red, 110 darkred and 120 black.
         For i = 1 To 12
             couleur_trait = "gainsboro"
-            pipo_int_1 += decalage_lignes_parameters_files
+            pipo_int_1 += 10
             If pipo_int_1 > 110 Then
                 couleur_trait = "black"
             Else
@@ -51,22 +51,22 @@ Partial Public Class Form1
                             If pipo_int_1 > 70 Then
                                 couleur_trait = "orange"
                             Else
-                                If pipo_int_1 > demi_largeur_19 Then
+                                If pipo_int_1 > 60 Then
                                     couleur_trait = "gold"
                                 Else
-                                    If pipo_int_1 > demi_largeur_17 Then
+                                    If pipo_int_1 > 50 Then
                                         couleur_trait = "khaki"
                                     Else
-                                        If pipo_int_1 > demi_largeur_trait_legende_40 Then
+                                        If pipo_int_1 > 40 Then
                                             couleur_trait = "yellow"
                                         Else
-                                            If pipo_int_1 > nbre_col_supp_du_tableau_links Then
+                                            If pipo_int_1 > 30 Then
                                                 couleur_trait = "limegreen"
                                             Else
                                                 If pipo_int_1 > 20 Then
                                                     couleur_trait = "lawngreen"
                                                 Else
-                                                    If pipo_int_1 > decalage_lignes_parameters_files Then
+                                                    If pipo_int_1 > 10 Then
                                                         couleur_trait = "palegreen"
                                                     End If
                                                 End If
@@ -83,8 +83,8 @@ Partial Public Class Form1
             EndX = marge_des_graphes_en_metre + 400
             ' Bars sit 100 units apart (10 times the step), from margin+100 to margin+1200, each
             ' 400 long and 80 wide (twice 40), so neighbouring bars touch.
-            StartY = marge_des_graphes_en_metre + (decalage_lignes_parameters_files * pipo_int_1)
-            EndY = marge_des_graphes_en_metre + (decalage_lignes_parameters_files * pipo_int_1)
+            StartY = marge_des_graphes_en_metre + (10 * pipo_int_1)
+            EndY = marge_des_graphes_en_metre + (10 * pipo_int_1)
             demi_largeur_trait_dbl = demi_largeur_trait_legende_40
 
             ligne_as_string = "<line" & " x1=""" & CInt(Fix(StartX)) & """" & " y1=""" & CInt(Fix(StartY)) & """"
@@ -126,22 +126,22 @@ Partial Public Class Form1
                                 If pipo_int_1 > 70 Then
                                     couleur_trait = "orange"
                                 Else
-                                    If pipo_int_1 > demi_largeur_19 Then
+                                    If pipo_int_1 > 60 Then
                                         couleur_trait = "gold"
                                     Else
-                                        If pipo_int_1 > demi_largeur_17 Then
+                                        If pipo_int_1 > 50 Then
                                             couleur_trait = "khaki"
                                         Else
-                                            If pipo_int_1 > demi_largeur_trait_legende_40 Then
+                                            If pipo_int_1 > 40 Then
                                                 couleur_trait = "yellow"
                                             Else
-                                                If pipo_int_1 > nbre_col_supp_du_tableau_links Then
+                                                If pipo_int_1 > 30 Then
                                                     couleur_trait = "limegreen"
                                                 Else
                                                     If pipo_int_1 > 20 Then
                                                         couleur_trait = "lawngreen"
                                                     Else
-                                                        If pipo_int_1 > decalage_lignes_parameters_files Then
+                                                        If pipo_int_1 > 10 Then
                                                             couleur_trait = "palegreen"
                                                         End If
                                                     End If
@@ -297,7 +297,7 @@ Partial Public Class Form1
         For id = 1 To num_id_noeud_max
             If Nodes(row_noeud_du_id_noeud(id)).noeud_existe _
                     AndAlso Not Nodes(row_noeud_du_id_noeud(id)).de_construction Then
-                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + decalage_lignes_parameters_files _
+                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + 10 _
                                 & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 _
                                 & """ stroke=""grey"" font-size=""" & taille_texte_numero_noeud & "px"">"
                 ligne_as_string = ligne_as_string & CStr(id)
@@ -308,14 +308,14 @@ Partial Public Class Form1
 
         ' Zone labels use a fixed font size of 50 and sit 50 units right of and 20 below their
         ' node.
-        taille_texte = demi_largeur_17
+        taille_texte = 50
         For j = 1 To row_max_zone
             If zone_existe_row(j) Then
                 ' A zone with node id 0 or less has no node to place its label on and is skipped.
                 If noeud_id_de_la_zone_row_zone(j) > 0 Then
                     id_noeud = noeud_id_de_la_zone_row_zone(j)
 
-                    ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17 _
+                    ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 50 _
                                     & """ y=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 _
                                 & """ stroke=""grey"" font-size=""" & taille_texte & "px"">"
                     ligne_as_string = ligne_as_string & "Zone " & j
@@ -350,7 +350,7 @@ Partial Public Class Form1
         pipo_int_1 = 0
         For i = 1 To 12
             couleur_trait = "gainsboro"
-            pipo_int_1 += decalage_lignes_parameters_files
+            pipo_int_1 += 10
             If pipo_int_1 > 110 Then
                 couleur_trait = "black"
             Else
@@ -366,22 +366,22 @@ Partial Public Class Form1
                             If pipo_int_1 > 70 Then
                                 couleur_trait = "orange"
                             Else
-                                If pipo_int_1 > demi_largeur_19 Then
+                                If pipo_int_1 > 60 Then
                                     couleur_trait = "gold"
                                 Else
-                                    If pipo_int_1 > demi_largeur_17 Then
+                                    If pipo_int_1 > 50 Then
                                         couleur_trait = "khaki"
                                     Else
-                                        If pipo_int_1 > demi_largeur_trait_legende_40 Then
+                                        If pipo_int_1 > 40 Then
                                             couleur_trait = "yellow"
                                         Else
-                                            If pipo_int_1 > nbre_col_supp_du_tableau_links Then
+                                            If pipo_int_1 > 30 Then
                                                 couleur_trait = "limegreen"
                                             Else
                                                 If pipo_int_1 > 20 Then
                                                     couleur_trait = "lawngreen"
                                                 Else
-                                                    If pipo_int_1 > decalage_lignes_parameters_files Then
+                                                    If pipo_int_1 > 10 Then
                                                         couleur_trait = "palegreen"
                                                     End If
                                                 End If
@@ -396,8 +396,8 @@ Partial Public Class Form1
             End If
             StartX = marge_des_graphes_en_metre + 0
             EndX = marge_des_graphes_en_metre + 400
-            StartY = marge_des_graphes_en_metre + (decalage_lignes_parameters_files * pipo_int_1)
-            EndY = marge_des_graphes_en_metre + (decalage_lignes_parameters_files * pipo_int_1)
+            StartY = marge_des_graphes_en_metre + (10 * pipo_int_1)
+            EndY = marge_des_graphes_en_metre + (10 * pipo_int_1)
             demi_largeur_trait_dbl = demi_largeur_trait_legende_40
 
             ligne_as_string = "<line" & " x1=""" & CInt(Fix(StartX)) & """" & " y1=""" & CInt(Fix(StartY)) & """"
@@ -433,22 +433,22 @@ Partial Public Class Form1
                                 If pipo_int_1 > 70 Then
                                     couleur_trait = "orange"
                                 Else
-                                    If pipo_int_1 > demi_largeur_19 Then
+                                    If pipo_int_1 > 60 Then
                                         couleur_trait = "gold"
                                     Else
-                                        If pipo_int_1 > demi_largeur_17 Then
+                                        If pipo_int_1 > 50 Then
                                             couleur_trait = "khaki"
                                         Else
-                                            If pipo_int_1 > demi_largeur_trait_legende_40 Then
+                                            If pipo_int_1 > 40 Then
                                                 couleur_trait = "yellow"
                                             Else
-                                                If pipo_int_1 > nbre_col_supp_du_tableau_links Then
+                                                If pipo_int_1 > 30 Then
                                                     couleur_trait = "limegreen"
                                                 Else
                                                     If pipo_int_1 > 20 Then
                                                         couleur_trait = "lawngreen"
                                                     Else
-                                                        If pipo_int_1 > decalage_lignes_parameters_files Then
+                                                        If pipo_int_1 > 10 Then
                                                             couleur_trait = "palegreen"
                                                         End If
                                                     End If
@@ -572,7 +572,7 @@ Partial Public Class Form1
         For id = 1 To num_id_noeud_max
             If Nodes(row_noeud_du_id_noeud(id)).noeud_existe _
                     AndAlso Not Nodes(row_noeud_du_id_noeud(id)).de_construction Then
-                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + decalage_lignes_parameters_files _
+                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + 10 _
                                 & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 _
                                 & """ stroke=""grey"" font-size=""" & taille_texte_numero_noeud & "px"">"
                 ligne_as_string = ligne_as_string & CStr(id)
@@ -581,13 +581,13 @@ Partial Public Class Form1
             End If
         Next
 
-        taille_texte = demi_largeur_17
+        taille_texte = 50
         For j = 1 To row_max_zone
             If zone_existe_row(j) Then
                 If noeud_id_de_la_zone_row_zone(j) > 0 Then
                     id_noeud = noeud_id_de_la_zone_row_zone(j)
 
-                    ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17 _
+                    ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 50 _
                                     & """ y=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 _
                                 & """ stroke=""grey"" font-size=""" & taille_texte & "px"">"
                     ligne_as_string = ligne_as_string & "Zone " & j

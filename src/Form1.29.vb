@@ -42,24 +42,24 @@ Partial Public Class Form1
         ' classes.
         For i = 1 To 12 'nbre_de_classes
             couleur_trait = "gainsboro"
-            pipo_int_1 += decalage_lignes_parameters_files
+            pipo_int_1 += 10
             If pipo_int_1 > 110 Then : couleur_trait = "black"
             ElseIf pipo_int_1 > 100 Then : couleur_trait = "darkred"
             ElseIf pipo_int_1 > 90 Then : couleur_trait = "red"
             ElseIf pipo_int_1 > 80 Then : couleur_trait = "tomato"
             ElseIf pipo_int_1 > 70 Then : couleur_trait = "orange"
-            ElseIf pipo_int_1 > demi_largeur_19 Then : couleur_trait = "gold"
-            ElseIf pipo_int_1 > demi_largeur_17 Then : couleur_trait = "khaki"
-            ElseIf pipo_int_1 > demi_largeur_trait_legende_40 Then : couleur_trait = "yellow"
-            ElseIf pipo_int_1 > nbre_col_supp_du_tableau_links Then : couleur_trait = "limegreen"
+            ElseIf pipo_int_1 > 60 Then : couleur_trait = "gold"
+            ElseIf pipo_int_1 > 50 Then : couleur_trait = "khaki"
+            ElseIf pipo_int_1 > 40 Then : couleur_trait = "yellow"
+            ElseIf pipo_int_1 > 30 Then : couleur_trait = "limegreen"
             ElseIf pipo_int_1 > 20 Then : couleur_trait = "lawngreen"
-            ElseIf pipo_int_1 > decalage_lignes_parameters_files Then : couleur_trait = "palegreen"
+            ElseIf pipo_int_1 > 10 Then : couleur_trait = "palegreen"
             End If
 
             StartX = marge_des_graphes_en_metre + 0 : EndX = marge_des_graphes_en_metre + 400
             ' Bars sit 100 units apart (10 × pipo_int_1), starting 100 past the margin. Each bar
             ' is 80 wide (2 × 40), which leaves a 20-unit gap between bars.
-            StartY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
+            StartY = marge_des_graphes_en_metre + 10 * pipo_int_1
             EndY = StartY
             demi_largeur_trait_dbl = demi_largeur_trait_legende_40
             ligne_as_string = "<line" : ligne_as_string &= " x1=""" & CInt(Math.Truncate(StartX)) & """ y1=""" & CInt(Math.Truncate(StartY)) & """" : ligne_as_string &= " x2=""" & CInt(Math.Truncate(EndX)) & """ y2=""" & CInt(Math.Truncate(EndY)) & """"
@@ -158,22 +158,22 @@ Partial Public Class Form1
         pipo_int_1 = 0
         For i = 1 To 12 'nbre_de_classes
             couleur_trait = "gainsboro"
-            pipo_int_1 += decalage_lignes_parameters_files
+            pipo_int_1 += 10
             If pipo_int_1 > 110 Then : couleur_trait = "black"
             ElseIf pipo_int_1 > 100 Then : couleur_trait = "darkred"
             ElseIf pipo_int_1 > 90 Then : couleur_trait = "red"
             ElseIf pipo_int_1 > 80 Then : couleur_trait = "tomato"
             ElseIf pipo_int_1 > 70 Then : couleur_trait = "orange"
-            ElseIf pipo_int_1 > demi_largeur_19 Then : couleur_trait = "gold"
-            ElseIf pipo_int_1 > demi_largeur_17 Then : couleur_trait = "khaki"
-            ElseIf pipo_int_1 > demi_largeur_trait_legende_40 Then : couleur_trait = "yellow"
-            ElseIf pipo_int_1 > nbre_col_supp_du_tableau_links Then : couleur_trait = "limegreen"
+            ElseIf pipo_int_1 > 60 Then : couleur_trait = "gold"
+            ElseIf pipo_int_1 > 50 Then : couleur_trait = "khaki"
+            ElseIf pipo_int_1 > 40 Then : couleur_trait = "yellow"
+            ElseIf pipo_int_1 > 30 Then : couleur_trait = "limegreen"
             ElseIf pipo_int_1 > 20 Then : couleur_trait = "lawngreen"
-            ElseIf pipo_int_1 > decalage_lignes_parameters_files Then : couleur_trait = "palegreen"
+            ElseIf pipo_int_1 > 10 Then : couleur_trait = "palegreen"
             End If
 
             StartX = marge_des_graphes_en_metre + 0 : EndX = marge_des_graphes_en_metre + 400
-            StartY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
+            StartY = marge_des_graphes_en_metre + 10 * pipo_int_1
             EndY = StartY
             demi_largeur_trait_dbl = demi_largeur_trait_legende_40
             ligne_as_string = "<line" : ligne_as_string &= " x1=""" & CInt(Math.Truncate(StartX)) & """ y1=""" & CInt(Math.Truncate(StartY)) & """" : ligne_as_string &= " x2=""" & CInt(Math.Truncate(EndX)) & """ y2=""" & CInt(Math.Truncate(EndY)) & """"
@@ -301,7 +301,7 @@ Partial Public Class Form1
             taille_texte = CInt(Math.Truncate(pippox_double))
 
             ' The text is anchored 30 units left of and 30 above the node centre.
-            ligne_as_string = "<text x=""" & Nodes(row_i_noeud).x_pour_affichage - nbre_col_supp_du_tableau_links & """ y=""" & Nodes(row_i_noeud).y_pour_affichage - nbre_col_supp_du_tableau_links & """ stroke=""grey"" font-size=""" & taille_texte & "px"">"
+            ligne_as_string = "<text x=""" & Nodes(row_i_noeud).x_pour_affichage - 30 & """ y=""" & Nodes(row_i_noeud).y_pour_affichage - 30 & """ stroke=""grey"" font-size=""" & taille_texte & "px"">"
             ligne_as_string &= CInt(Math.Truncate(charge_row_noeud(row_i_noeud, scenario_i))) & "</text>"
             outfile.WriteLine(ligne_as_string)
         Next row_i_noeud
@@ -335,22 +335,22 @@ Partial Public Class Form1
         pipo_int_1 = 0
         For i = 1 To 12 'nbre_de_classes
             couleur_trait = "gainsboro"
-            pipo_int_1 += decalage_lignes_parameters_files
+            pipo_int_1 += 10
             If pipo_int_1 > 110 Then : couleur_trait = "black"
             ElseIf pipo_int_1 > 100 Then : couleur_trait = "darkred"
             ElseIf pipo_int_1 > 90 Then : couleur_trait = "red"
             ElseIf pipo_int_1 > 80 Then : couleur_trait = "tomato"
             ElseIf pipo_int_1 > 70 Then : couleur_trait = "orange"
-            ElseIf pipo_int_1 > demi_largeur_19 Then : couleur_trait = "gold"
-            ElseIf pipo_int_1 > demi_largeur_17 Then : couleur_trait = "khaki"
-            ElseIf pipo_int_1 > demi_largeur_trait_legende_40 Then : couleur_trait = "yellow"
-            ElseIf pipo_int_1 > nbre_col_supp_du_tableau_links Then : couleur_trait = "limegreen"
+            ElseIf pipo_int_1 > 60 Then : couleur_trait = "gold"
+            ElseIf pipo_int_1 > 50 Then : couleur_trait = "khaki"
+            ElseIf pipo_int_1 > 40 Then : couleur_trait = "yellow"
+            ElseIf pipo_int_1 > 30 Then : couleur_trait = "limegreen"
             ElseIf pipo_int_1 > 20 Then : couleur_trait = "lawngreen"
-            ElseIf pipo_int_1 > decalage_lignes_parameters_files Then : couleur_trait = "palegreen"
+            ElseIf pipo_int_1 > 10 Then : couleur_trait = "palegreen"
             End If
 
             StartX = marge_des_graphes_en_metre + 0 : EndX = marge_des_graphes_en_metre + 400
-            StartY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
+            StartY = marge_des_graphes_en_metre + 10 * pipo_int_1
             EndY = StartY
             demi_largeur_trait_dbl = demi_largeur_trait_legende_40
             ligne_as_string = "<line" : ligne_as_string &= " x1=""" & CInt(Math.Truncate(StartX)) & """ y1=""" & CInt(Math.Truncate(StartY)) & """" : ligne_as_string &= " x2=""" & CInt(Math.Truncate(EndX)) & """ y2=""" & CInt(Math.Truncate(EndY)) & """"
@@ -473,7 +473,7 @@ Partial Public Class Form1
             taille_texte = demi_largeur_du_noeud
 
             ' The label sits 40 units left of and 20 below the node centre.
-            ligne_as_string = "<text x=""" & Nodes(row_i_noeud).x_pour_affichage - demi_largeur_trait_legende_40 & """ y=""" & Nodes(row_i_noeud).y_pour_affichage + 20 & """ stroke=""grey"" font-size=""" & taille_texte & "px"">"
+            ligne_as_string = "<text x=""" & Nodes(row_i_noeud).x_pour_affichage - 40 & """ y=""" & Nodes(row_i_noeud).y_pour_affichage + 20 & """ stroke=""grey"" font-size=""" & taille_texte & "px"">"
             ' The percentage is measured against the base and truncated toward zero. Base 2000
             ' with load 2300 gives "15 %", and with load 1700 gives "-15 %". A zero base with a
             ' non-zero load divides Doubles, so the label shows infinity instead of raising an

@@ -49,7 +49,7 @@ Partial Public Class Form1
         '
         Me.Label_titre_programme.AutoSize = True
         Me.Label_titre_programme.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Label_titre_programme.Location = New System.Drawing.Point(4, decalage_lignes_parameters_files)
+        Me.Label_titre_programme.Location = New System.Drawing.Point(4, 10)
         Me.Label_titre_programme.Name = "Label_titre_programme"
         Me.Label_titre_programme.Size = New System.Drawing.Size(135, 15)
         Me.Label_titre_programme.TabIndex = 6
@@ -61,7 +61,7 @@ Partial Public Class Form1
         Me.Button_run.FlatStyle = System.Windows.Forms.FlatStyle.Popup
         Me.Button_run.Location = New System.Drawing.Point(7, premiere_ligne_du_sub_tab_sub_class)
         Me.Button_run.Name = "Button_run"
-        Me.Button_run.Size = New System.Drawing.Size(122, demi_largeur_11)
+        Me.Button_run.Size = New System.Drawing.Size(122, 33)
         Me.Button_run.TabIndex = 11
         Me.Button_run.Text = "Run"
         Me.Button_run.UseVisualStyleBackColor = False
@@ -132,7 +132,7 @@ Partial Public Class Form1
         Me.GroupBox_lang.Location = New System.Drawing.Point(8, 437)
         Me.GroupBox_lang.Name = "GroupBox_lang"
         Me.GroupBox_lang.Size = New System.Drawing.Size(122, 100)
-        Me.GroupBox_lang.TabIndex = nombre_max_de_reseaux_const
+        Me.GroupBox_lang.TabIndex = 24
         Me.GroupBox_lang.TabStop = False
         Me.GroupBox_lang.Text = "Lang"
         '
@@ -143,7 +143,7 @@ Partial Public Class Form1
         Me.Button_Load_parameters.Location = New System.Drawing.Point(7, 63)
         Me.Button_Load_parameters.Name = "Button_Load_parameters"
         Me.Button_Load_parameters.Size = New System.Drawing.Size(122, 56)
-        Me.Button_Load_parameters.TabIndex = demi_largeur_11
+        Me.Button_Load_parameters.TabIndex = 33
         Me.Button_Load_parameters.Text = "Load parameters (""parameters.csv"" file)"
         Me.Button_Load_parameters.UseVisualStyleBackColor = False
         '
@@ -153,7 +153,7 @@ Partial Public Class Form1
         Me.Button_Save.FlatStyle = System.Windows.Forms.FlatStyle.Popup
         Me.Button_Save.Location = New System.Drawing.Point(7, 134)
         Me.Button_Save.Name = "Button_Save"
-        Me.Button_Save.Size = New System.Drawing.Size(122, demi_largeur_11)
+        Me.Button_Save.Size = New System.Drawing.Size(122, 33)
         Me.Button_Save.TabIndex = 26
         Me.Button_Save.Text = "Save parameters"
         Me.Button_Save.UseVisualStyleBackColor = False
@@ -163,7 +163,7 @@ Partial Public Class Form1
         Me.RadioButton_kmh.AutoSize = True
         Me.RadioButton_kmh.Location = New System.Drawing.Point(6, 42)
         Me.RadioButton_kmh.Name = "RadioButton_kmh"
-        Me.RadioButton_kmh.Size = New System.Drawing.Size(demi_largeur_17, 17)
+        Me.RadioButton_kmh.Size = New System.Drawing.Size(50, 17)
         Me.RadioButton_kmh.TabIndex = 1
         Me.RadioButton_kmh.Text = "km/h"
         Me.RadioButton_kmh.UseVisualStyleBackColor = True

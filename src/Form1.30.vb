@@ -25,7 +25,7 @@ Partial Public Class Form1
         ' gainsboro at 10 to black at 120.
         For i = 1 To 12
             couleur_trait = "gainsboro"
-            pipo_int_1 = pipo_int_1 + decalage_lignes_parameters_files
+            pipo_int_1 = pipo_int_1 + 10
             ' Some thresholds reuse the values of unrelated constants (30, 40, 50, 60), so
             ' changing those constants shifts the bands. The tests must stay identical to the ones
             ' in the flow loop, or the legend stops matching the map.
@@ -39,17 +39,17 @@ Partial Public Class Form1
                 couleur_trait = "tomato"
             ElseIf pipo_int_1 > 70 Then
                 couleur_trait = "orange"
-            ElseIf pipo_int_1 > demi_largeur_19 Then
+            ElseIf pipo_int_1 > 60 Then
                 couleur_trait = "gold"
-            ElseIf pipo_int_1 > demi_largeur_17 Then
+            ElseIf pipo_int_1 > 50 Then
                 couleur_trait = "khaki"
-            ElseIf pipo_int_1 > demi_largeur_trait_legende_40 Then
+            ElseIf pipo_int_1 > 40 Then
                 couleur_trait = "yellow"
-            ElseIf pipo_int_1 > nbre_col_supp_du_tableau_links Then
+            ElseIf pipo_int_1 > 30 Then
                 couleur_trait = "limegreen"
             ElseIf pipo_int_1 > 20 Then
                 couleur_trait = "lawngreen"
-            ElseIf pipo_int_1 > decalage_lignes_parameters_files Then
+            ElseIf pipo_int_1 > 10 Then
                 couleur_trait = "palegreen"
             End If
 
@@ -57,8 +57,8 @@ Partial Public Class Form1
             EndX = marge_des_graphes_en_metre + 400
             ' Rows sit 100 px apart (10 × pipo_int_1) and strokes are 80 px wide, which leaves 20
             ' px gaps between rows.
-            StartY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
-            EndY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
+            StartY = marge_des_graphes_en_metre + 10 * pipo_int_1
+            EndY = marge_des_graphes_en_metre + 10 * pipo_int_1
 
             demi_largeur_trait_dbl = 40
             ligne_as_string = "<line"
@@ -144,17 +144,17 @@ Partial Public Class Form1
                     couleur_trait = "tomato"
                 ElseIf pipo_int_1 > 70 Then
                     couleur_trait = "orange"
-                ElseIf pipo_int_1 > demi_largeur_19 Then
+                ElseIf pipo_int_1 > 60 Then
                     couleur_trait = "gold"
-                ElseIf pipo_int_1 > demi_largeur_17 Then
+                ElseIf pipo_int_1 > 50 Then
                     couleur_trait = "khaki"
-                ElseIf pipo_int_1 > demi_largeur_trait_legende_40 Then
+                ElseIf pipo_int_1 > 40 Then
                     couleur_trait = "yellow"
-                ElseIf pipo_int_1 > nbre_col_supp_du_tableau_links Then
+                ElseIf pipo_int_1 > 30 Then
                     couleur_trait = "limegreen"
                 ElseIf pipo_int_1 > 20 Then
                     couleur_trait = "lawngreen"
-                ElseIf pipo_int_1 > decalage_lignes_parameters_files Then
+                ElseIf pipo_int_1 > 10 Then
                     couleur_trait = "palegreen"
                 End If
 
@@ -266,7 +266,7 @@ Partial Public Class Form1
 
                 ' A label appears only when taille_texte > 10, that is, when capped flow plus
                 ' capped length reaches at least 275.
-                If taille_texte > decalage_lignes_parameters_files Then
+                If taille_texte > 10 Then
                     ' Seconds become whole minutes plus zero-padded whole seconds: 754.6 s gives "
                     ' 12m34" and 65 s gives " 1m05". Str adds the leading space for non-negative
                     ' values.
@@ -351,7 +351,7 @@ Partial Public Class Form1
 
         Next row_i_noeud
 
-        taille_texte = demi_largeur_17
+        taille_texte = 50
 
         For j = 1 To row_max_zone
             If zone_existe_row(j) = True Then
@@ -360,7 +360,7 @@ Partial Public Class Form1
                     ' row k.
                     row_i_noeud = j
 
-                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + demi_largeur_17 & Chr(34)
+                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + 50 & Chr(34)
                     ligne_as_string = ligne_as_string & " y=" & Chr(34) & Nodes(row_i_noeud).y_pour_affichage + 20 & Chr(34)
                     ligne_as_string = ligne_as_string & " stroke=" & Chr(34) & "grey" & Chr(34)
                     ligne_as_string = ligne_as_string & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"

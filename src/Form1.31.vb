@@ -56,7 +56,7 @@ Partial Public Class Form1
 
             couleur_trait = "gainsboro"
 
-            pipo_int_1 = pipo_int_1 + decalage_lignes_parameters_files
+            pipo_int_1 = pipo_int_1 + 10
 
             ' The constants in this chain are used only for their values (60, 50, 40, 30, 10), not
             ' their names. With the strict ">" tests, 10 stays gainsboro, 20 is palegreen and 120
@@ -81,19 +81,19 @@ Partial Public Class Form1
 
                 couleur_trait = "orange"
 
-            ElseIf pipo_int_1 > demi_largeur_19 Then
+            ElseIf pipo_int_1 > 60 Then
 
                 couleur_trait = "gold"
 
-            ElseIf pipo_int_1 > demi_largeur_17 Then
+            ElseIf pipo_int_1 > 50 Then
 
                 couleur_trait = "khaki"
 
-            ElseIf pipo_int_1 > demi_largeur_trait_legende_40 Then
+            ElseIf pipo_int_1 > 40 Then
 
                 couleur_trait = "yellow"
 
-            ElseIf pipo_int_1 > nbre_col_supp_du_tableau_links Then
+            ElseIf pipo_int_1 > 30 Then
 
                 couleur_trait = "limegreen"
 
@@ -101,7 +101,7 @@ Partial Public Class Form1
 
                 couleur_trait = "lawngreen"
 
-            ElseIf pipo_int_1 > decalage_lignes_parameters_files Then
+            ElseIf pipo_int_1 > 10 Then
 
                 couleur_trait = "palegreen"
 
@@ -111,8 +111,8 @@ Partial Public Class Form1
             EndX = marge_des_graphes_en_metre + 400
             ' Bars sit 10 × pipo_int_1 below the margin, so they are 100 px apart. Each one is 80
             ' px thick (2 × 40), which leaves a 20 px gap.
-            StartY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
-            EndY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
+            StartY = marge_des_graphes_en_metre + 10 * pipo_int_1
+            EndY = marge_des_graphes_en_metre + 10 * pipo_int_1
 
             demi_largeur_trait_dbl = demi_largeur_trait_legende_40
 
@@ -341,7 +341,7 @@ Partial Public Class Form1
 
                 ' Labels appear only when the base is above 10, which means flow plus length is
                 ' over 250. The font-size written is three times the base, so 33 to 120 px.
-                If taille_texte > decalage_lignes_parameters_files Then
+                If taille_texte > 10 Then
 
                     pipo_double_1 = link_2_suite(scenario_i, i).tps_parcours_en_charge_en_s - link_2_suite(1, i).tps_parcours_en_charge_en_s
 
@@ -517,15 +517,15 @@ Partial Public Class Form1
 
                 If pipo_double_1 > 30 Then
 
-                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + decalage_lignes_parameters_files & Chr(34) & " y=" & Chr(34) & Nodes(row_i_noeud).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "red" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud + 15 & "px" & Chr(34) & ">"
+                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + 10 & Chr(34) & " y=" & Chr(34) & Nodes(row_i_noeud).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "red" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud + 15 & "px" & Chr(34) & ">"
 
                 ElseIf pipo_double_1 < -30.0 Then
 
-                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + decalage_lignes_parameters_files & Chr(34) & " y=" & Chr(34) & Nodes(row_i_noeud).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "green" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud + 15 & "px" & Chr(34) & ">"
+                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + 10 & Chr(34) & " y=" & Chr(34) & Nodes(row_i_noeud).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "green" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud + 15 & "px" & Chr(34) & ">"
 
                 Else
 
-                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + decalage_lignes_parameters_files & Chr(34) & " y=" & Chr(34) & Nodes(row_i_noeud).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud + 15 & "px" & Chr(34) & ">"
+                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + 10 & Chr(34) & " y=" & Chr(34) & Nodes(row_i_noeud).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud + 15 & "px" & Chr(34) & ">"
 
                 End If
 
@@ -539,7 +539,7 @@ Partial Public Class Form1
         Next
 
         ' Zone names use a fixed size of 50 px.
-        taille_texte = demi_largeur_17
+        taille_texte = 50
 
         For j = 1 To row_max_zone
 
@@ -549,7 +549,7 @@ Partial Public Class Form1
                     ' The zone row is used directly as a node row, so zone k must be stored in
                     ' node row k.
                     row_i_noeud = j
-                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + demi_largeur_17 & Chr(34) & " y=" & Chr(34) & Nodes(row_i_noeud).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "lightgrey" & Chr(34) & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"
+                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_i_noeud).x_pour_affichage + 50 & Chr(34) & " y=" & Chr(34) & Nodes(row_i_noeud).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "lightgrey" & Chr(34) & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"
                     ligne_as_string = ligne_as_string & "Zone " & j & ""
                     ligne_as_string = ligne_as_string & "</text>"
 

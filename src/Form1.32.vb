@@ -288,7 +288,7 @@ Partial Public Class Form1
         ' tomato, 100 red, 110 darkred, 120 black.
         For i = 1 To 12
             couleur_trait = "gainsboro"
-            pipo_int_1 += decalage_lignes_parameters_files
+            pipo_int_1 += 10
             If pipo_int_1 > 110 Then
                 couleur_trait = "black"
             ElseIf pipo_int_1 > 100 Then
@@ -299,13 +299,13 @@ Partial Public Class Form1
                 couleur_trait = "tomato"
             ElseIf pipo_int_1 > 70 Then
                 couleur_trait = "orange"
-            ElseIf pipo_int_1 > demi_largeur_19 Then
+            ElseIf pipo_int_1 > 60 Then
                 couleur_trait = "gold"
-            ElseIf pipo_int_1 > demi_largeur_17 Then
+            ElseIf pipo_int_1 > 50 Then
                 couleur_trait = "khaki"
-            ElseIf pipo_int_1 > demi_largeur_trait_legende_40 Then
+            ElseIf pipo_int_1 > 40 Then
                 couleur_trait = "yellow"
-            ElseIf pipo_int_1 > nbre_col_supp_du_tableau_links Then
+            ElseIf pipo_int_1 > 30 Then
                 couleur_trait = "limegreen"
             ElseIf pipo_int_1 > 20 Then
                 couleur_trait = "lawngreen"
@@ -316,8 +316,8 @@ Partial Public Class Form1
 
             StartX = marge_des_graphes_en_metre + 0
             EndX = marge_des_graphes_en_metre + 400
-            StartY = marge_des_graphes_en_metre + (decalage_lignes_parameters_files * pipo_int_1)
-            EndY = marge_des_graphes_en_metre + (decalage_lignes_parameters_files * pipo_int_1)
+            StartY = marge_des_graphes_en_metre + (10 * pipo_int_1)
+            EndY = marge_des_graphes_en_metre + (10 * pipo_int_1)
 
             demi_largeur_trait_dbl = demi_largeur_trait_legende_40
 
@@ -358,7 +358,7 @@ Partial Public Class Form1
                     couleur_trait = "orange"
                 ElseIf pipo_int_1 > 150 Then
                     couleur_trait = "gold"
-                ElseIf pipo_int_1 > demi_largeur_17 Then
+                ElseIf pipo_int_1 > 50 Then
                     couleur_trait = "yellow"
                 ElseIf pipo_int_1 > -50 Then
                     couleur_trait = "gainsboro"
@@ -518,7 +518,7 @@ Partial Public Class Form1
         For id = 1 To num_id_noeud_max
             If Nodes(row_noeud_du_id_noeud(id)).noeud_existe AndAlso Nodes(row_noeud_du_id_noeud(id)).de_construction = False Then
 
-                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + decalage_lignes_parameters_files & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 ' descendre le numéro de noeud un peu en dessous 
+                ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + 10 & """ y=""" & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 ' descendre le numéro de noeud un peu en dessous 
                 ligne_as_string = ligne_as_string & """ stroke=""" & "grey" & """ font-size=""" & taille_texte_numero_noeud & "px"">"
                 ligne_as_string = ligne_as_string & id
                 ligne_as_string = ligne_as_string & "</text>"
@@ -528,13 +528,13 @@ Partial Public Class Form1
         Next id
 
         ' ecriture des étiquettes, ici les zones
-        taille_texte = demi_largeur_17
+        taille_texte = 50
         For j = 1 To row_max_zone
             If zone_existe_row(j) Then
                 If noeud_id_de_la_zone_row_zone(j) > 0 Then
                     id_noeud = noeud_id_de_la_zone_row_zone(j)
 
-                    ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17 & """ y=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 ' descendre le numéro de noeud un peu en dessous 
+                    ligne_as_string = "<text x=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 50 & """ y=""" & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 ' descendre le numéro de noeud un peu en dessous 
                     ligne_as_string = ligne_as_string & """ stroke=""" & "grey" & """ font-size=""" & taille_texte & "px"">"
                     ligne_as_string = ligne_as_string & "Zone " & j
                     ligne_as_string = ligne_as_string & "</text>"

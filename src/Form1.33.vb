@@ -164,7 +164,7 @@ Partial Public Class Form1
 
             couleur_trait = "gainsboro"
 
-            pipo_int_1 = pipo_int_1 + decalage_lignes_parameters_files
+            pipo_int_1 = pipo_int_1 + 10
             If pipo_int_1 > 110 Then
                 couleur_trait = "black"
             ElseIf pipo_int_1 > 100 Then
@@ -175,17 +175,17 @@ Partial Public Class Form1
                 couleur_trait = "tomato"
             ElseIf pipo_int_1 > 70 Then
                 couleur_trait = "orange"
-            ElseIf pipo_int_1 > demi_largeur_19 Then
+            ElseIf pipo_int_1 > 60 Then
                 couleur_trait = "gold"
-            ElseIf pipo_int_1 > demi_largeur_17 Then
+            ElseIf pipo_int_1 > 50 Then
                 couleur_trait = "khaki"
-            ElseIf pipo_int_1 > demi_largeur_trait_legende_40 Then
+            ElseIf pipo_int_1 > 40 Then
                 couleur_trait = "yellow"
-            ElseIf pipo_int_1 > nbre_col_supp_du_tableau_links Then
+            ElseIf pipo_int_1 > 30 Then
                 couleur_trait = "limegreen"
             ElseIf pipo_int_1 > 20 Then
                 couleur_trait = "lawngreen"
-            ElseIf pipo_int_1 > decalage_lignes_parameters_files Then
+            ElseIf pipo_int_1 > 10 Then
                 couleur_trait = "palegreen"
             End If
 
@@ -193,8 +193,8 @@ Partial Public Class Form1
             EndX = marge_des_graphes_en_metre + 400
             ' The rows sit at margin + 100, + 200 ... + 1200. Each is 80 wide and 100 apart,
             ' leaving 20 between rows.
-            StartY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
-            EndY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
+            StartY = marge_des_graphes_en_metre + 10 * pipo_int_1
+            EndY = marge_des_graphes_en_metre + 10 * pipo_int_1
 
             demi_largeur_trait_dbl = demi_largeur_trait_legende_40
 
@@ -413,7 +413,7 @@ Partial Public Class Form1
         For id = 1 To num_id_noeud_max
             If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
                 ' The label shows the node id, not its row, placed 10 right and 20 below the node.
-                ligne_as_string = "<text x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + decalage_lignes_parameters_files & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud & "px" & Chr(34) & ">"
+                ligne_as_string = "<text x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + 10 & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud & "px" & Chr(34) & ">"
                 ligne_as_string = ligne_as_string & CInt(id) & ""
                 ligne_as_string = ligne_as_string & "</text>"
                 sw.WriteLine(ligne_as_string)
@@ -422,7 +422,7 @@ Partial Public Class Form1
 
         '   9) on ajoute les zones
         '   ----------------------
-        taille_texte = demi_largeur_17
+        taille_texte = 50
 
         For j = 1 To row_max_zone
             If zone_existe_row(j) = True Then
@@ -430,7 +430,7 @@ Partial Public Class Form1
                 If noeud_id_de_la_zone_row_zone(j) > 0 Then
                     id_noeud = noeud_id_de_la_zone_row_zone(j)
 
-                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17 & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"
+                    ligne_as_string = "<text x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 50 & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"
                     ' The zone number written is the zone row index.
                     ligne_as_string = ligne_as_string & "Zone " & CInt(j) & ""
                     ligne_as_string = ligne_as_string & "</text>"

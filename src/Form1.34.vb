@@ -100,7 +100,7 @@ Partial Public Class Form1
             ' The counter runs 10, 20, ... 120. It is both the colour key and the vertical spacing
             ' (times 10). Rows are 100 apart and the stroke is 80px thick, leaving 20px gaps
             ' between bands.
-            pipo_int_1 += decalage_lignes_parameters_files
+            pipo_int_1 += 10
             If pipo_int_1 > 110 Then
                 couleur_trait = "black"
             ElseIf pipo_int_1 > 100 Then
@@ -114,24 +114,24 @@ Partial Public Class Form1
                 ' 30, 10). Changing any of those constants also moves these colour bands. The
                 ' first row, at 10, matches none of the tests and stays gainsboro.
                 couleur_trait = "orange"
-            ElseIf pipo_int_1 > demi_largeur_19 Then
+            ElseIf pipo_int_1 > 60 Then
                 couleur_trait = "gold"
-            ElseIf pipo_int_1 > demi_largeur_17 Then
+            ElseIf pipo_int_1 > 50 Then
                 couleur_trait = "khaki"
-            ElseIf pipo_int_1 > demi_largeur_trait_legende_40 Then
+            ElseIf pipo_int_1 > 40 Then
                 couleur_trait = "yellow"
-            ElseIf pipo_int_1 > nbre_col_supp_du_tableau_links Then
+            ElseIf pipo_int_1 > 30 Then
                 couleur_trait = "limegreen"
             ElseIf pipo_int_1 > 20 Then
                 couleur_trait = "lawngreen"
-            ElseIf pipo_int_1 > decalage_lignes_parameters_files Then
+            ElseIf pipo_int_1 > 10 Then
                 couleur_trait = "palegreen"
             End If
             StartX = marge_des_graphes_en_metre + 000
             ' Every legend bar is 400 units long (250 + 50 + 100) and starts at the margin.
-            EndX = marge_des_graphes_en_metre + 250 + demi_largeur_17 + 100
-            StartY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
-            EndY = marge_des_graphes_en_metre + decalage_lignes_parameters_files * pipo_int_1
+            EndX = marge_des_graphes_en_metre + 250 + 50 + 100
+            StartY = marge_des_graphes_en_metre + 10 * pipo_int_1
+            EndY = marge_des_graphes_en_metre + 10 * pipo_int_1
             demi_largeur_trait_dbl = demi_largeur_trait_legende_40
             ligne_as_string = "<line"
 
@@ -283,7 +283,7 @@ Partial Public Class Form1
                 ' Zones with node id 0 have no node to place a label on and are skipped.
                 If noeud_id_de_la_zone_row_zone(j) > 0 Then
                     id_noeud = noeud_id_de_la_zone_row_zone(j)
-                    ligne_as_string = "<text x=""" & CStr(Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + demi_largeur_17) & """ y=""" & CStr(Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20) _
+                    ligne_as_string = "<text x=""" & CStr(Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 50) & """ y=""" & CStr(Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20) _
                     & """ stroke=""grey"" font-size=""" & CStr(taille_texte) & "px"">"
                     ligne_as_string = ligne_as_string & "Zone " & j & "</text>"
                     flux_texte.WriteLine(ligne_as_string)

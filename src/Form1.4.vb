@@ -34,9 +34,8 @@ Partial Public Class Form1
     ' global counterfor loop
 
     ' global constants shared between subroutines but not modifiable in the interface
-    Private Const demi_largeur_11 As Integer = 33
     ''' <summary>
-    ''' Holds 40. It is used as the row that receives the line stipple code.
+    ''' Half width of the stroke drawn in the legends of the SVG maps.
     ''' </summary>
     Private Const demi_largeur_trait_legende_40 As Integer = 40
 
@@ -226,20 +225,20 @@ Partial Public Class Form1
                         var_array_parameters_string(Recupere_ligne_du_ctrl(checkBox.Name), Recupere_colonne_du_ctrl(checkBox.Name)) = "1"
                         ' decodage TIMESTAMP, affichage et traces pour les cases à cocher
                         ' NB les valeurs sont forcées (arbitrairement) lorsque les case sont cochees 
-                        If Recupere_ligne_du_ctrl(checkBox.Name) >= demi_largeur_11 And Recupere_ligne_du_ctrl(checkBox.Name) <= 36 Then
+                        If Recupere_ligne_du_ctrl(checkBox.Name) >= 33 And Recupere_ligne_du_ctrl(checkBox.Name) <= 36 Then
                             ' recuperer index 33-32=1 ... 36-32=4
                             var_array_parameters_string(31, 2) = CStr(Recupere_ligne_du_ctrl(checkBox.Name) - 32)
                         End If
 
                         ' pick up Line stipple item (solid, dash or dot)
                         If Recupere_ligne_du_ctrl(checkBox.Name) = 39 Then
-                            var_array_parameters_string(demi_largeur_trait_legende_40, 2) = "0"
+                            var_array_parameters_string(40, 2) = "0"
                             If Recupere_colonne_du_ctrl(checkBox.Name) = 2 Then
-                                var_array_parameters_string(demi_largeur_trait_legende_40, 2) = "1"
+                                var_array_parameters_string(40, 2) = "1"
                             End If
 
                             If Recupere_colonne_du_ctrl(checkBox.Name) = 4 Then
-                                var_array_parameters_string(demi_largeur_trait_legende_40, 2) = "2"
+                                var_array_parameters_string(40, 2) = "2"
                             End If
 
                         End If
@@ -364,7 +363,7 @@ Partial Public Class Form1
                 multiple_col = 2
                 ' Row 10, column 2 holds the local address of the network file. Zones use row 12,
                 ' P+R row 14, trip matrices row 19 and results row 21.
-                var_array_parameters_string(decalage_lignes_parameters_files, multiple_col) = adresse_locale_reseau_geojson
+                var_array_parameters_string(10, multiple_col) = adresse_locale_reseau_geojson
                 ' Forces labels and parameters to this  array
                 Parameters_array_forced_in_Labels_and_Tab_dynamic_controls()
 
@@ -583,7 +582,7 @@ Partial Public Class Form1
                         multiple_col = 3
                         'Lignes 033 à 036 - renommage en anglais ou français
                         If ActifLabel.Name = "Label_" + "033_" + multiple_col.ToString("D3") Then
-                            ActifLabel.Text = var_array_parameters_string(demi_largeur_11, multiple_col)
+                            ActifLabel.Text = var_array_parameters_string(33, multiple_col)
                         End If
 
                         If ActifLabel.Name = "Label_" + "034_" + multiple_col.ToString("D3") Then

@@ -9,7 +9,6 @@ Partial Public Class Form1
     Private Const nombre_max_de_reseaux_const As Integer = 24
     Private Const nombre_max_de_scenarios_const As Integer = 41
     Private Const nbre_col_supp_du_tableau_links As Integer = 30
-    Private Const demi_largeur_17 As Integer = 50
     Private Const longueur_ligne_de_separation_dans_les_tabs As Integer = 740
     Private Const premiere_ligne_du_tab_scenarios As Integer = 27
     Private Const premiere_ligne_du_tab_vehicles As Integer = 172
@@ -42,7 +41,7 @@ Partial Public Class Form1
         Dim checkbox_227_242_lig As List(Of CheckBox)
         Dim Helplabel As Label
 
-        decalage_y_affichage = demi_largeur_trait_legende_40
+        decalage_y_affichage = 40
         decalage_x_en_colonnes = 0
 
         ' Every row uses the same layout steps: optional separator, optional title, then its
@@ -63,11 +62,10 @@ Partial Public Class Form1
             If i = premiere_ligne_du_tab_miscellaneous - 1 Then decalage_y_affichage = 35
             If i = premiere_ligne_du_tab_curves - 1 Then decalage_y_affichage = 35
 
-            ' The separator row limit nombre_max_de_reseaux_const (24) is also the gap added above
-            ' a separator line. Its 4 px height becomes the row height unless a title or cell is
-            ' taller.
+            ' A gap of 24 is added above a separator line. Its 4 px height becomes the row height
+            ' unless a title or cell is taller.
             If est_ligne_de_separation_a_afficher_avant(i) = True Then
-                decalage_y_affichage = decalage_y_affichage + nombre_max_de_reseaux_const
+                decalage_y_affichage = decalage_y_affichage + 24
 
                 largeur_label = longueur_ligne_de_separation_dans_les_tabs
                 labelline = New Label()
@@ -130,7 +128,7 @@ Partial Public Class Form1
                 End Select
                 targetPanel.Controls.Add(labeltitre)
                 ' A title needs at least 50 px of row height, whatever the cells measure.
-                If hauteur_de_ligne < demi_largeur_17 Then hauteur_de_ligne = demi_largeur_17
+                If hauteur_de_ligne < 50 Then hauteur_de_ligne = 50
                 la_ligne_est_vide = False
             End If
 
@@ -237,7 +235,7 @@ Partial Public Class Form1
                     ' Row 39 reserves 30 extra pixels after its column 3 label before the next
                     ' cell.
                     If i = 39 And j = 3 Then
-                        decalage_x_en_colonnes = decalage_x_en_colonnes + labelui.Width + nbre_col_supp_du_tableau_links
+                        decalage_x_en_colonnes = decalage_x_en_colonnes + labelui.Width + 30
                     Else
                         decalage_x_en_colonnes = decalage_x_en_colonnes + labelui.Width
                     End If
@@ -266,8 +264,8 @@ Partial Public Class Form1
                     If j > 1 Then
                         ' Rows 10, 12, 14, 19 and 21 place their text box with no 25 px gap. These
                         ' are the rows right after the picker rows.
-                        If i <> decalage_lignes_parameters_files And i <> decalage_lignes_parameters_files + 1 + 1 And i <> decalage_lignes_parameters_files + 3 + 1 And
-                       i <> decalage_lignes_parameters_files + 8 + 1 And i <> decalage_lignes_parameters_files + 10 + 1 Then
+                        If i <> 10 And i <> 10 + 1 + 1 And i <> 10 + 3 + 1 And
+                       i <> 10 + 8 + 1 And i <> 10 + 10 + 1 Then
                             decalage_x_en_colonnes = decalage_x_en_colonnes + 25                'espacement avant textbox (et combo donc)
                         End If
                     End If
@@ -304,12 +302,12 @@ Partial Public Class Form1
                     checkBoxCell.Name = "Tab_control_" & i.ToString("D3") & "_" & j.ToString("D3")
 
                     If j > 1 Then
-                        If i >= 31 + 8 + 0 And i <= nombre_max_de_scenarios_const Then
+                        If i >= 31 + 8 + 0 And i <= 41 Then
                             decalage_x_en_colonnes = decalage_x_en_colonnes
                         End If
                         ' Rows 42 to 129 space checkboxes 25 px apart. Rows 39 to 41 get no extra
                         ' gap.
-                        If i > nombre_max_de_scenarios_const And i < 108 + 22 Then
+                        If i > 41 And i < 108 + 22 Then
                             decalage_x_en_colonnes = decalage_x_en_colonnes + 25
                         End If
 
@@ -528,9 +526,9 @@ Partial Public Class Form1
         Next
 
         'On crée les listes de radio button par intervalles successifs
-        checkbox_panel_0_6_lig = Create_list_of_CheckBoxes(dynamicPanel_Parameters_Scenarios_2, demi_largeur_11, 36, 2, 2)
+        checkbox_panel_0_6_lig = Create_list_of_CheckBoxes(dynamicPanel_Parameters_Scenarios_2, 33, 36, 2, 2)
         ' The checkbox groups are built after the loop, once every checkbox is on its panel. The
-        ' groups are rows 33 to 36 (demi_largeur_11 is used here as a row number), row 39 alone,
+        ' groups are rows 33 to 36, row 39 alone,
         ' and rows 130 to 170, all on Scenarios, plus rows 206 to 221 on Vehicles. These bounds
         ' must follow the row-range spacing rules above.
         checkbox37_130 = Create_list_of_CheckBoxes(dynamicPanel_Parameters_Scenarios_2, 39, 39, 2, 5)

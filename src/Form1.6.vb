@@ -72,12 +72,9 @@ Partial Public Class Form1
 
         ' Extra vertical space inserted after the given row.
         affichage_decalage_vertical_supp_apres_la_ligne(5) = 25
-        ' decalage_lignes_parameters_files is used here as a spacing amount, two lines down as a
-        ' row index, and later as a column index. Changing its value shifts all of these uses at
-        ' once.
-        affichage_decalage_vertical_supp_apres_la_ligne(8) = decalage_lignes_parameters_files
+        affichage_decalage_vertical_supp_apres_la_ligne(8) = 10
         affichage_decalage_vertical_supp_apres_la_ligne(9) = 18
-        affichage_decalage_vertical_supp_apres_la_ligne(decalage_lignes_parameters_files) = 42
+        affichage_decalage_vertical_supp_apres_la_ligne(10) = 42
         affichage_decalage_vertical_supp_apres_la_ligne(11) = 18
         affichage_decalage_vertical_supp_apres_la_ligne(12) = 42
         affichage_decalage_vertical_supp_apres_la_ligne(13) = 18
@@ -88,38 +85,34 @@ Partial Public Class Form1
         affichage_decalage_vertical_supp_apres_la_ligne(19) = 42
         affichage_decalage_vertical_supp_apres_la_ligne(20) = 18
         affichage_decalage_vertical_supp_apres_la_ligne(36) = 35
-        affichage_decalage_vertical_supp_apres_la_ligne(79) = decalage_lignes_parameters_files
-        affichage_decalage_vertical_supp_apres_la_ligne(187) = demi_largeur_17
-        affichage_decalage_vertical_supp_apres_la_ligne(204) = demi_largeur_17
-        affichage_decalage_vertical_supp_apres_la_ligne(226) = decalage_lignes_parameters_files
+        affichage_decalage_vertical_supp_apres_la_ligne(79) = 10
+        affichage_decalage_vertical_supp_apres_la_ligne(187) = 50
+        affichage_decalage_vertical_supp_apres_la_ligne(204) = 50
+        affichage_decalage_vertical_supp_apres_la_ligne(226) = 10
         affichage_decalage_vertical_supp_apres_la_ligne(229) = 25
         affichage_decalage_vertical_supp_apres_la_ligne(premiere_ligne_du_tab_miscellaneous) = 25
 
-        ' Column 1 widths. Rows whose width is nbre_col_supp_du_tableau_links all take it from
-        ' that constant, so that constant sets the width of every numbered ID column below.
+        ' Column 1 widths.
         ui_cell(5, 1).label_largeur = 560
 
         ui_cell(7, 1).label_largeur = 400
         ui_cell(31, 1).label_largeur = 194
-        ' The loop starts at demi_largeur_11, which is used as a row index. The time-period rows
-        ' up to 36 share width 180.
-        For i = demi_largeur_11 To 36
+        ' The time-period rows 33 to 36 share width 180.
+        For i = 33 To 36
             ui_cell(i, 1).label_largeur = 180
         Next
         ui_cell(39, 1).label_largeur = 180
-        ' nombre_max_de_scenarios_const is used as a row index here and for the same row's gray
-        ' flag, checkbox and tooltip further down.
-        ui_cell(nombre_max_de_scenarios_const, 1).label_largeur = 180
+        ui_cell(41, 1).label_largeur = 180
         For i = 47 To 71
-            ui_cell(i, 1).label_largeur = nbre_col_supp_du_tableau_links
+            ui_cell(i, 1).label_largeur = 30
         Next
         ui_cell(78, 1).label_largeur = 150
         For i = 80 To 122
-            ui_cell(i, 1).label_largeur = nbre_col_supp_du_tableau_links
+            ui_cell(i, 1).label_largeur = 30
         Next
-        ui_cell(129, 1).label_largeur = nbre_col_supp_du_tableau_links
+        ui_cell(129, 1).label_largeur = 30
         For i = 130 To 170
-            ui_cell(i, 1).label_largeur = nbre_col_supp_du_tableau_links
+            ui_cell(i, 1).label_largeur = 30
         Next
         For i = 176 To 182
             ui_cell(i, 1).label_largeur = 20
@@ -136,7 +129,7 @@ Partial Public Class Form1
         Next
         ui_cell(225, 1).label_largeur = 560
         For i = 227 To 277
-            ui_cell(i, 1).label_largeur = nbre_col_supp_du_tableau_links
+            ui_cell(i, 1).label_largeur = 30
         Next
         ui_cell(282, 1).label_largeur = 220
         ui_cell(283, 1).label_largeur = 220
@@ -155,10 +148,10 @@ Partial Public Class Form1
         ui_cell(318, 1).label_largeur = 220
         ui_cell(319, 1).label_largeur = 220
         For i = 329 To 332
-            ui_cell(i, 1).label_largeur = nbre_col_supp_du_tableau_links
+            ui_cell(i, 1).label_largeur = 30
         Next
         For i = 338 To 341
-            ui_cell(i, 1).label_largeur = nbre_col_supp_du_tableau_links
+            ui_cell(i, 1).label_largeur = 30
         Next
         ' Column 2 widths for the file and folder labels. Their textboxes sit on the row below
         ' each label.
@@ -167,7 +160,7 @@ Partial Public Class Form1
         ui_cell(13, 2).label_largeur = 250
         ui_cell(18, 2).label_largeur = 470
         ui_cell(20, 2).label_largeur = 250
-        ui_cell(31, 2).label_largeur = demi_largeur_trait_legende_40
+        ui_cell(31, 2).label_largeur = 40
 
         ui_cell(47, 2).label_largeur = 190
 
@@ -190,10 +183,10 @@ Partial Public Class Form1
         ui_cell(nombre_de_lignes_max_des_fichiers_csv, 2).label_largeur = 90
         ui_cell(341, 2).label_largeur = 90
 
-        ui_cell(demi_largeur_11, 3).label_largeur = demi_largeur_19
-        ui_cell(34, 3).label_largeur = demi_largeur_19
-        ui_cell(35, 3).label_largeur = demi_largeur_19
-        ui_cell(36, 3).label_largeur = demi_largeur_19
+        ui_cell(33, 3).label_largeur = 60
+        ui_cell(34, 3).label_largeur = 60
+        ui_cell(35, 3).label_largeur = 60
+        ui_cell(36, 3).label_largeur = 60
         ui_cell(39, 3).label_largeur = 165
         For i = 47 To 71
             ui_cell(i, 3).label_largeur = 70
@@ -201,7 +194,7 @@ Partial Public Class Form1
         ui_cell(81, 3).label_largeur = 460
         ui_cell(129, 3).label_largeur = 110
         ui_cell(191, 3).label_largeur = 80
-        ui_cell(205, 3).label_largeur = demi_largeur_17
+        ui_cell(205, 3).label_largeur = 50
         ui_cell(227, 3).label_largeur = 82
         ui_cell(329, 3).label_largeur = 62
         ui_cell(338, 3).label_largeur = 62
@@ -220,9 +213,9 @@ Partial Public Class Form1
         ui_cell(nombre_de_lignes_max_des_fichiers_csv, 4).label_largeur = 110
         ui_cell(341, 4).label_largeur = 110
 
-        ui_cell(39, 5).label_largeur = demi_largeur_17
+        ui_cell(39, 5).label_largeur = 50
         ui_cell(129, 5).label_largeur = 90
-        ui_cell(191, 5).label_largeur = demi_largeur_17
+        ui_cell(191, 5).label_largeur = 50
         ui_cell(205, 5).label_largeur = 102
         ui_cell(227, 5).label_largeur = 59
         ui_cell(228, 5).label_largeur = 80
@@ -230,25 +223,25 @@ Partial Public Class Form1
         ui_cell(329, 5).label_largeur = 62
         ui_cell(338, 5).label_largeur = 62
 
-        ui_cell(191, 6).label_largeur = demi_largeur_trait_legende_40
+        ui_cell(191, 6).label_largeur = 40
         ui_cell(227, 6).label_largeur = 59
         ui_cell(228, 6).label_largeur = 80
         ui_cell(229, 6).label_largeur = 80
         ui_cell(329, 6).label_largeur = 115
         ui_cell(338, 6).label_largeur = 115
 
-        ui_cell(191, 7).label_largeur = demi_largeur_17
+        ui_cell(191, 7).label_largeur = 50
         ui_cell(227, 7).label_largeur = 80
         ui_cell(228, 7).label_largeur = 80
         ui_cell(229, 7).label_largeur = 80
 
         ui_cell(227, 8).label_largeur = 80
 
-        ui_cell(205, 9).label_largeur = demi_largeur_17
+        ui_cell(205, 9).label_largeur = 50
         ui_cell(227, 9).label_largeur = 80
 
-        ui_cell(205, decalage_lignes_parameters_files).label_largeur = demi_largeur_17
-        ui_cell(227, decalage_lignes_parameters_files).label_largeur = 80
+        ui_cell(205, 10).label_largeur = 50
+        ui_cell(227, 10).label_largeur = 80
 
         ui_cell(227, 11).label_largeur = 97
         ui_cell(227, 12).label_largeur = 97
@@ -264,7 +257,7 @@ Partial Public Class Form1
         For i = 32 To 36
             ui_cell(i, 1).label_color_is_gray = True
         Next
-        ui_cell(nombre_max_de_scenarios_const, 1).label_color_is_gray = True
+        ui_cell(41, 1).label_color_is_gray = True
         ui_cell(129, 1).label_color_is_gray = True
         For i = 130 To 170
             ui_cell(i, 1).label_color_is_gray = True
@@ -293,7 +286,7 @@ Partial Public Class Form1
         ui_cell(318, 1).label_color_is_gray = True
         ui_cell(319, 1).label_color_is_gray = True
 
-        ui_cell(nombre_max_de_scenarios_const, 2).label_color_is_gray = True
+        ui_cell(41, 2).label_color_is_gray = True
         For i = 177 To 182
             ui_cell(i, 2).label_color_is_gray = True
         Next
@@ -319,11 +312,11 @@ Partial Public Class Form1
         For i = 206 To 221
             ui_cell(i, 8).label_color_is_gray = True
         Next
-        ui_cell(205, decalage_lignes_parameters_files).label_color_is_gray = True
+        ui_cell(205, 10).label_color_is_gray = True
         ui_cell(227, 7).label_color_is_gray = True
         ui_cell(227, 8).label_color_is_gray = True
         ui_cell(227, 9).label_color_is_gray = True
-        ui_cell(227, decalage_lignes_parameters_files).label_color_is_gray = True
+        ui_cell(227, 10).label_color_is_gray = True
 
         ' Bold marks the header row of each table.
         ui_cell(47, 1).label_bold = True
@@ -402,7 +395,7 @@ Partial Public Class Form1
         ui_cell(227, 7).label_a_centrer = True
         ui_cell(227, 8).label_a_centrer = True
         ui_cell(227, 9).label_a_centrer = True
-        ui_cell(227, decalage_lignes_parameters_files).label_a_centrer = True
+        ui_cell(227, 10).label_a_centrer = True
         ui_cell(227, 11).label_a_centrer = True
         ui_cell(227, 12).label_a_centrer = True
         ui_cell(227, 13).label_a_centrer = True
@@ -416,12 +409,12 @@ Partial Public Class Form1
         ui_cell(5, 1).label_txt_a_afficher = "All files, folders, and subfolders must be located in the folder of the program Q-Traf.exe. This is currently : " & folder_de_l_application_et_folder_root
         ui_cell(7, 1).label_txt_a_afficher = "The coordinates of the geojson files must be in ""meter"" unit. In QGIS :" & vbCrLf & "=> Choose a CRS (coordinate reference system) with coordinates in meter." & vbCrLf & "=> Select : ""Project > Properties > General > Length unit"" => ""meter"""
         ui_cell(31, 1).label_txt_a_afficher = "Time period"
-        ui_cell(demi_largeur_11, 1).label_txt_a_afficher = "Morning hour :"
+        ui_cell(33, 1).label_txt_a_afficher = "Morning hour :"
         ui_cell(34, 1).label_txt_a_afficher = "Evening hour :"
         ui_cell(35, 1).label_txt_a_afficher = "Working day (24h) :"
         ui_cell(36, 1).label_txt_a_afficher = "Calendar day (24h) :"
         ui_cell(39, 1).label_txt_a_afficher = "Create arborescence files"
-        ui_cell(nombre_max_de_scenarios_const, 1).label_txt_a_afficher = "Matrix calibration"
+        ui_cell(41, 1).label_txt_a_afficher = "Matrix calibration"
         ui_cell(47, 1).label_txt_a_afficher = "ID"
         ' The integer is converted to text on assignment: row 48 shows "1" and row 71 shows "24".
         ' This gives 24 network rows, matching Net_01..Net_24 in column 3.
@@ -531,7 +524,7 @@ Partial Public Class Form1
         ui_cell(341, 2).label_txt_a_afficher = "( t / t0 ) =      1 + "
 
         ' Codes shown beside the four time-period checkboxes in column 2.
-        ui_cell(demi_largeur_11, 3).label_txt_a_afficher = "APH"
+        ui_cell(33, 3).label_txt_a_afficher = "APH"
         ui_cell(34, 3).label_txt_a_afficher = "PPH"
         ui_cell(35, 3).label_txt_a_afficher = "AAWT"
         ui_cell(36, 3).label_txt_a_afficher = "AADT"
@@ -586,9 +579,9 @@ Partial Public Class Form1
         ui_cell(227, 8).label_txt_a_afficher = "Free-flow (not used)"
 
         ui_cell(205, 9).label_txt_a_afficher = "Pax"
-        ui_cell(205, decalage_lignes_parameters_files).label_txt_a_afficher = "Matrix to calibrate"
+        ui_cell(205, 10).label_txt_a_afficher = "Matrix to calibrate"
         ui_cell(227, 9).label_txt_a_afficher = "type 1 (not used)"
-        ui_cell(227, decalage_lignes_parameters_files).label_txt_a_afficher = "Type 2 (not used)"
+        ui_cell(227, 10).label_txt_a_afficher = "Type 2 (not used)"
         ui_cell(227, 11).label_txt_a_afficher = "cost_factor Car (x100)"
         ui_cell(227, 12).label_txt_a_afficher = "cost_factor Truck (x100)"
         ui_cell(227, 13).label_txt_a_afficher = "cost_factor Bus (x100)"
@@ -598,12 +591,12 @@ Partial Public Class Form1
 
         ' Single checkboxes for the time periods, the arborescence choice and matrix calibration,
         ' each with width 15 set below.
-        ui_cell(demi_largeur_11, 2).est_checkbox = True
+        ui_cell(33, 2).est_checkbox = True
         ui_cell(34, 2).est_checkbox = True
         ui_cell(35, 2).est_checkbox = True
         ui_cell(36, 2).est_checkbox = True
         ui_cell(39, 2).est_checkbox = True
-        ui_cell(nombre_max_de_scenarios_const, 2).est_checkbox = True
+        ui_cell(41, 2).est_checkbox = True
         ' Each scenario row gets two checkboxes: column 2 matches header "Scenario(s) to compute"
         ' and column 3 matches "Base Scenario".
         For i = 130 To 170
@@ -619,12 +612,12 @@ Partial Public Class Form1
             ui_cell(i, 8).est_checkbox = True
         Next
 
-        ui_cell(demi_largeur_11, 2).checkbox_largeur = 15
+        ui_cell(33, 2).checkbox_largeur = 15
         ui_cell(34, 2).checkbox_largeur = 15
         ui_cell(35, 2).checkbox_largeur = 15
         ui_cell(36, 2).checkbox_largeur = 15
         ui_cell(39, 2).checkbox_largeur = 15
-        ui_cell(nombre_max_de_scenarios_const, 2).checkbox_largeur = 15
+        ui_cell(41, 2).checkbox_largeur = 15
 
         For i = 130 To 170
             ui_cell(i, 2).checkbox_largeur = 70
@@ -635,13 +628,12 @@ Partial Public Class Form1
         Next
         ui_cell(39, 4).checkbox_largeur = 15
         For i = 206 To 221
-            ui_cell(i, 8).checkbox_largeur = demi_largeur_17
+            ui_cell(i, 8).checkbox_largeur = 50
         Next
 
-        ' Each path label gets its 700-wide textbox on the next row: 12 under 11, 14 under 13, 19
-        ' under 18, 21 under 20. The links-file textbox row comes from
-        ' decalage_lignes_parameters_files.
-        ui_cell(decalage_lignes_parameters_files, 2).est_var_dynamic_textbox = True
+        ' Each path label gets its 700-wide textbox on the next row: 10 under 9, 12 under 11, 14
+        ' under 13, 19 under 18, 21 under 20.
+        ui_cell(10, 2).est_var_dynamic_textbox = True
         ui_cell(12, 2).est_var_dynamic_textbox = True
         ui_cell(14, 2).est_var_dynamic_textbox = True
         ui_cell(19, 2).est_var_dynamic_textbox = True
@@ -762,7 +754,7 @@ Partial Public Class Form1
             ui_cell(i, 9).est_var_dynamic_textbox = True
         Next
         For i = 228 To 277
-            ui_cell(i, decalage_lignes_parameters_files).est_var_dynamic_textbox = True
+            ui_cell(i, 10).est_var_dynamic_textbox = True
         Next
         For i = 228 To 277
             ui_cell(i, 11).est_var_dynamic_textbox = True
@@ -777,7 +769,7 @@ Partial Public Class Form1
             ui_cell(i, 14).est_var_dynamic_textbox = True
         Next
 
-        ui_cell(decalage_lignes_parameters_files, 2).dynamic_textbox_largeur = 700
+        ui_cell(10, 2).dynamic_textbox_largeur = 700
         ui_cell(12, 2).dynamic_textbox_largeur = 700
         ui_cell(14, 2).dynamic_textbox_largeur = 700
         ui_cell(19, 2).dynamic_textbox_largeur = 700
@@ -825,7 +817,7 @@ Partial Public Class Form1
             ui_cell(i, 3).dynamic_textbox_largeur = 80
         Next
         For i = 206 To 221
-            ui_cell(i, 3).dynamic_textbox_largeur = demi_largeur_17
+            ui_cell(i, 3).dynamic_textbox_largeur = 50
         Next
         For i = 228 To 277
             ui_cell(i, 3).dynamic_textbox_largeur = 100
@@ -854,7 +846,7 @@ Partial Public Class Form1
             ui_cell(i, 5).dynamic_textbox_largeur = 90
         Next
         For i = 192 To 200
-            ui_cell(i, 5).dynamic_textbox_largeur = demi_largeur_17
+            ui_cell(i, 5).dynamic_textbox_largeur = 50
         Next
         For i = 206 To 221
             ui_cell(i, 5).dynamic_textbox_largeur = 125
@@ -870,7 +862,7 @@ Partial Public Class Form1
         Next
 
         For i = 192 To 200
-            ui_cell(i, 6).dynamic_textbox_largeur = demi_largeur_19
+            ui_cell(i, 6).dynamic_textbox_largeur = 60
         Next
         For i = 230 To 277
             ui_cell(i, 6).dynamic_textbox_largeur = 80
@@ -883,7 +875,7 @@ Partial Public Class Form1
         Next
 
         For i = 206 To 221
-            ui_cell(i, 7).dynamic_textbox_largeur = demi_largeur_17
+            ui_cell(i, 7).dynamic_textbox_largeur = 50
         Next
         For i = 230 To 277
             ui_cell(i, 7).dynamic_textbox_largeur = 80
@@ -896,7 +888,7 @@ Partial Public Class Form1
             ui_cell(i, 9).dynamic_textbox_largeur = 80
         Next
         For i = 228 To 277
-            ui_cell(i, decalage_lignes_parameters_files).dynamic_textbox_largeur = 80
+            ui_cell(i, 10).dynamic_textbox_largeur = 80
         Next
         For i = 228 To 277
             ui_cell(i, 11).dynamic_textbox_largeur = nombre_de_colonnes_max_des_fichiers_reseaux_nodes_geojson
@@ -929,7 +921,7 @@ Partial Public Class Form1
 
         ' The tooltip sits in column 6 of row 39, next to the "All links" label in column 5.
         ui_cell(39, 6).est_tooltip_texte_a_afficher = "Beware - ""All"" consumes a lot of memory and" & vbCrLf & "disk size for a large network -  (Max ! 3000 links)"
-        ui_cell(nombre_max_de_scenarios_const, 4).est_tooltip_texte_a_afficher = "Not yet implemented" & vbCrLf & "Let empty"
+        ui_cell(41, 4).est_tooltip_texte_a_afficher = "Not yet implemented" & vbCrLf & "Let empty"
 
 
         ui_cell(47, 2).est_tooltip_texte_a_afficher = "This name here is only used for the result files."

@@ -94,7 +94,7 @@ Partial Public Class Form1
         ' All of them end with the run number, so each run keeps its own copies instead of
         ' replacing earlier ones.
         Fichier_qgis_reseau_geojson(dossier_qgis_7_save_input + "\", array_translation_string(32, column_lang) + "_" + Recupere_le_nom_du_fichier_ss_extension_depuis_l_adresse_complete(file_name_avec_extension_reseau_geojson) & "_" & Numero_du_run_as_str, extension_geojson)
-        Fichier_qgis_reseau_geojson(dossier_qgis_7_save_input + "\", array_translation_string(demi_largeur_11, column_lang) + "_" + Recupere_le_nom_du_fichier_ss_extension_depuis_l_adresse_complete(file_name_avec_extension_reseau_geojson) & "_" & Numero_du_run_as_str, extension_geojson)
+        Fichier_qgis_reseau_geojson(dossier_qgis_7_save_input + "\", array_translation_string(33, column_lang) + "_" + Recupere_le_nom_du_fichier_ss_extension_depuis_l_adresse_complete(file_name_avec_extension_reseau_geojson) & "_" & Numero_du_run_as_str, extension_geojson)
 
         ' ICI il faut déterminer s'il y a deja un scenario avec calcul pour les modes de type parent
         For type_sub_parent_i = 1 To row_max_of_sub_parent_modes
@@ -212,11 +212,11 @@ Partial Public Class Form1
 
                         If creer_les_fichiers_arbo_0_1_2 > 0 Then ' au cas ou, on peut toujours changr d'avis ! - si le réseau existe, autre que réseau 0
                             ' Creation d'un sous dossier pour écrire toutes les arbos depuis toutes les zones sur toutes les zones pour tous les modes 
-                            dossier_qgis_3_arbo_zones = dossier_racine_output_result_qgis + "\" & array_translation_string(nombre_max_de_reseaux_const, column_lang) ' creation du lieu où sont stockées les données de calcul des zones et des noeuds
+                            dossier_qgis_3_arbo_zones = dossier_racine_output_result_qgis + "\" & array_translation_string(24, column_lang) ' creation du lieu où sont stockées les données de calcul des zones et des noeuds
                             Cree_directory_only_if_doesn_t_exist(dossier_qgis_3_arbo_zones)
                             ' The per-mode zone folder is created before the zone loop, because
                             ' all three writers inside it target that folder.
-                            Cree_directory_only_if_doesn_t_exist(dossier_qgis_3_arbo_zones + "\" & array_translation_string(nombre_max_de_reseaux_const, column_lang) + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string) ' creation du sous sous répertoire pour un réseau donné
+                            Cree_directory_only_if_doesn_t_exist(dossier_qgis_3_arbo_zones + "\" & array_translation_string(24, column_lang) + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string) ' creation du sous sous répertoire pour un réseau donné
 
                             ' Zone rows run from 1 to row_max_zone, and rows without a zone are
                             ' skipped. Each existing zone gives three files, one per last argument
@@ -225,14 +225,14 @@ Partial Public Class Form1
                             For row_i_zone = 1 To row_max_zone
                                 If zone_existe_row(row_i_zone) = True Then
                                     ' On creer un fichier pour chaque arborescence en geojson vers chaque zone ( chaque zone alimente les autres zones )
-                                    Fichier_qgis_par_scenario_geojson_tableau_zone_arbo_TV_VL_PL_proc_lente(dossier_qgis_3_arbo_zones + "\" & array_translation_string(nombre_max_de_reseaux_const, column_lang) + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "\",
-                                        prefixe_4_nom_fichier_arbo_pour_qgis + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "_" & array_translation_string(nombre_max_de_reseaux_const, column_lang) & "_" & array_translation_string(102, column_lang) & "_" & noeud_id_de_la_zone_row_zone(row_i_zone), extension_geojson, row_i_zone, type_sub_parent_i, 1)
+                                    Fichier_qgis_par_scenario_geojson_tableau_zone_arbo_TV_VL_PL_proc_lente(dossier_qgis_3_arbo_zones + "\" & array_translation_string(24, column_lang) + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "\",
+                                        prefixe_4_nom_fichier_arbo_pour_qgis + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "_" & array_translation_string(24, column_lang) & "_" & array_translation_string(102, column_lang) & "_" & noeud_id_de_la_zone_row_zone(row_i_zone), extension_geojson, row_i_zone, type_sub_parent_i, 1)
                                     ' On creer un fichier en geojson pour chaque arborescence en geojson depuis une zone vers les autres zones
-                                    Fichier_qgis_par_scenario_geojson_tableau_zone_arbo_TV_VL_PL_proc_lente(dossier_qgis_3_arbo_zones + "\" & array_translation_string(nombre_max_de_reseaux_const, column_lang) + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "\",
-                                            prefixe_4_nom_fichier_arbo_pour_qgis + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "_" & array_translation_string(nombre_max_de_reseaux_const, column_lang) & "_" & array_translation_string(103, column_lang) & "_" & noeud_id_de_la_zone_row_zone(row_i_zone), extension_geojson, row_i_zone, type_sub_parent_i, 2)
+                                    Fichier_qgis_par_scenario_geojson_tableau_zone_arbo_TV_VL_PL_proc_lente(dossier_qgis_3_arbo_zones + "\" & array_translation_string(24, column_lang) + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "\",
+                                            prefixe_4_nom_fichier_arbo_pour_qgis + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "_" & array_translation_string(24, column_lang) & "_" & array_translation_string(103, column_lang) & "_" & noeud_id_de_la_zone_row_zone(row_i_zone), extension_geojson, row_i_zone, type_sub_parent_i, 2)
                                     ' on affiche l'arbo de la zone dans les deux directions avec une valeur incrémentée sur chacun des noeuds pour montrer le trajet et le nombre d'empilement sur chaque noeud par '0'
-                                    Fichier_qgis_par_scenario_geojson_tableau_zone_arbo_TV_VL_PL_proc_lente(dossier_qgis_3_arbo_zones + "\" & array_translation_string(nombre_max_de_reseaux_const, column_lang) + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "\",
-                                       prefixe_4_nom_fichier_arbo_pour_qgis + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "_" & array_translation_string(nombre_max_de_reseaux_const, column_lang) & "_" & noeud_id_de_la_zone_row_zone(row_i_zone), extension_geojson, row_i_zone, type_sub_parent_i, 3)
+                                    Fichier_qgis_par_scenario_geojson_tableau_zone_arbo_TV_VL_PL_proc_lente(dossier_qgis_3_arbo_zones + "\" & array_translation_string(24, column_lang) + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "\",
+                                       prefixe_4_nom_fichier_arbo_pour_qgis + "_" + type_sub_parent_link_autorization_veh(type_sub_parent_i).name_as_string + "_" & array_translation_string(24, column_lang) & "_" & noeud_id_de_la_zone_row_zone(row_i_zone), extension_geojson, row_i_zone, type_sub_parent_i, 3)
                                 End If
                             Next
                         End If
@@ -294,9 +294,9 @@ Partial Public Class Form1
             Fichier_qgis_par_scenario_noeuds_zones_geojson_resultats_colonnes(dossier_qgis_3_zones + "\", prefixe_4_nom_fichier_noeuds_pour_qgis & "_" & array_translation_string(54, column_lang) & "_" & array_translation_string(104, column_lang) & "_" & file_name_text_run & Numero_du_run_as_str, extension_geojson)
 
             ' option no 2 des noeuds
-            Fichier_qgis_par_scenario_noeuds_zones_geojson_resultats_colonnes(dossier_qgis_3_zones + "\", prefixe_4_nom_fichier_noeuds_pour_qgis & "_" & array_translation_string(demi_largeur_17, column_lang) & "_" & array_translation_string(102, column_lang) & "_" & file_name_text_run & Numero_du_run_as_str, extension_geojson)
-            Fichier_qgis_par_scenario_noeuds_zones_geojson_resultats_colonnes(dossier_qgis_3_zones + "\", prefixe_4_nom_fichier_noeuds_pour_qgis & "_" & array_translation_string(demi_largeur_17, column_lang) & "_" & array_translation_string(103, column_lang) & "_" & file_name_text_run & Numero_du_run_as_str, extension_geojson)
-            Fichier_qgis_par_scenario_noeuds_zones_geojson_resultats_colonnes(dossier_qgis_3_zones + "\", prefixe_4_nom_fichier_noeuds_pour_qgis & "_" & array_translation_string(demi_largeur_17, column_lang) & "_" & array_translation_string(104, column_lang) & "_" & file_name_text_run & Numero_du_run_as_str, extension_geojson)
+            Fichier_qgis_par_scenario_noeuds_zones_geojson_resultats_colonnes(dossier_qgis_3_zones + "\", prefixe_4_nom_fichier_noeuds_pour_qgis & "_" & array_translation_string(50, column_lang) & "_" & array_translation_string(102, column_lang) & "_" & file_name_text_run & Numero_du_run_as_str, extension_geojson)
+            Fichier_qgis_par_scenario_noeuds_zones_geojson_resultats_colonnes(dossier_qgis_3_zones + "\", prefixe_4_nom_fichier_noeuds_pour_qgis & "_" & array_translation_string(50, column_lang) & "_" & array_translation_string(103, column_lang) & "_" & file_name_text_run & Numero_du_run_as_str, extension_geojson)
+            Fichier_qgis_par_scenario_noeuds_zones_geojson_resultats_colonnes(dossier_qgis_3_zones + "\", prefixe_4_nom_fichier_noeuds_pour_qgis & "_" & array_translation_string(50, column_lang) & "_" & array_translation_string(104, column_lang) & "_" & file_name_text_run & Numero_du_run_as_str, extension_geojson)
 
             ' option no 3 des noeuds
             Fichier_qgis_par_scenario_noeuds_zones_geojson_resultats_colonnes(dossier_qgis_3_zones + "\", prefixe_4_nom_fichier_noeuds_pour_qgis & "_" & array_translation_string(nbre_max_category, column_lang) & "_" & array_translation_string(102, column_lang) & "_" & file_name_text_run & Numero_du_run_as_str, extension_geojson)

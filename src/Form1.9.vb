@@ -41,19 +41,19 @@ Partial Public Class Form1
         annee_as_string = CStr(maintenant.Year - 2000)
         month_as_string = CStr(maintenant.Month)
         ' Parts below 10 get a leading zero so each one has two digits, e.g. month 3 becomes "03".
-        If maintenant.Month < decalage_lignes_parameters_files Then
+        If maintenant.Month < 10 Then
             month_as_string = "0" & month_as_string
         End If
         day_as_string = CStr(maintenant.Day)
-        If maintenant.Day < decalage_lignes_parameters_files Then
+        If maintenant.Day < 10 Then
             day_as_string = "0" & day_as_string
         End If
         hour_as_string = CStr(maintenant.Hour)
-        If maintenant.Hour < decalage_lignes_parameters_files Then
+        If maintenant.Hour < 10 Then
             hour_as_string = "0" & hour_as_string
         End If
         min_as_string = CStr(maintenant.Minute)
-        If maintenant.Minute < decalage_lignes_parameters_files Then
+        If maintenant.Minute < 10 Then
             min_as_string = "0" & min_as_string
         End If
         ' Builds names in the pattern yyMMdd_HHhmm. The two shorter forms drop the minutes, then

@@ -132,22 +132,10 @@ Partial Public Class Form1
     'Coeffficients des roads Geometry dans le viewer
     Const coeff_correcteur_longueur_link_a_vol_d_oiseau As Double = 1.15
 
-    ''' <summary>
-    ''' The number in each name is not its value: demi_largeur_2 is 15 and demi_largeur_19 is 60.
-    ''' </summary>
-    Const demi_largeur_1 As Integer = 1
-    Const demi_largeur_2 As Integer = 15
-    Const demi_largeur_4 As Integer = 20
-    Const demi_largeur_5 As Integer = 25
-    Const demi_largeur_14 As Integer = 42
-    Const demi_largeur_18 As Integer = 55
-    Const demi_largeur_19 As Integer = 60
-
     Const separation_inter_colonne As Integer = 25
     Const hauteur_min_de_ligne As Integer = 0 'Ca c'est la hauteur de ligne minimale à afficher dans le tableau
     '                                                                                                de tes charges (et débit ) de links ainsi que dans les contraintes
     Const nbre_max_curves As Integer = 3
-    Const decalage_lignes_parameters_files As Integer = 10
 
     'Cte sur le numero de ligne  de départ de la visualisation des parameters_from file dans les ui_cell()
     Const premiere_ligne_du_tab_log As Integer = 1
