@@ -412,8 +412,8 @@ Partial Public Class Form1
 
         ' With no existing zone the diameter stays 0, so nb_max_loop is 0 too.
         nb_max_loop = 3 * diametre_du_reseau
-        ' Path tracing (Form1.18.vb) stops after nb_max_loop passes and logs that stop against
-        ' this limit, so the limit is the same.
+        ' Path tracing (Form1.ShortestPathFlows.vb) stops after nb_max_loop passes and logs that
+        ' stop against this limit, so the limit is the same.
         longueur_max_chemin_en_links_sans_correspondance_sans_effet = nb_max_loop
     End Sub
 
