@@ -115,7 +115,7 @@ Partial Public Class Form1
     Public Sub List_links_identiques()
         nbre_links_identiques = 0
 
-        ReDim liste_des_50_links_identiques(nbre_max_category - 1)
+        ReDim liste_des_50_links_identiques(50)
         For i = 1 To 50
             liste_des_50_links_identiques(i) = 0
         Next
@@ -140,8 +140,7 @@ Partial Public Class Form1
                         link_1_fixe(row_link_i).vertices_count + 3 > link_1_fixe(row_link_k).vertices_count) Then
 
                         nbre_links_identiques = nbre_links_identiques + 1
-                        ' Only the first 50 ids are kept, so that index must stay
-                        ' within the array sized at nbre_max_category - 1.
+                        ' Only the first 50 ids are kept, so that index stays within the array.
                         If nbre_links_identiques <= 50 Then liste_des_50_links_identiques(nbre_links_identiques) = link_1_fixe(row_link_i).id_link
                     End If
 

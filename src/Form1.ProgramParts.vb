@@ -87,7 +87,7 @@ Partial Public Class Form1
         For row_de_cell_to_replace_i = 1 To nbre_de_lignes_du_file_parameter
 
             ligne_as_string = ""
-            For col_de_cell_to_replace_j = 1 To 20
+            For col_de_cell_to_replace_j = 1 To nbre_de_colonnes_du_file_parameter
 
                 If var_array_parameters_string(row_de_cell_to_replace_i, col_de_cell_to_replace_j) <> "" Then
                     ligne_as_string &= """" & var_array_parameters_string(row_de_cell_to_replace_i, col_de_cell_to_replace_j) & """" & car_separateur_colonne_csv_output_files
@@ -137,25 +137,24 @@ Partial Public Class Form1
         ' S'assure que le fichier parameters existe afin de le lire
         If Not IO.File.Exists(folder_de_l_application_et_folder_root & "\" & adresse_locale_du_fichier_parameters_csv) Then
             Proc_warning_non_critical_without_termination("There is no file " & folder_de_l_application_et_folder_root & "\" & adresse_locale_du_fichier_parameters_csv)
-            ' ReDim makes bounds 0 to 380 and 0 to 20, but only indices from 1 are filled and
-            ' read. Row 0 and column 0 stay unused.
-            ReDim var_array_parameters_string(nbre_de_lignes_du_file_parameter, 20)
+            ' Only indices from 1 are filled and read. Row 0 and column 0 stay unused.
+            ReDim var_array_parameters_string(nbre_de_lignes_du_file_parameter, nbre_de_colonnes_du_file_parameter)
             For row_de_cell_to_replace_i = 1 To nbre_de_lignes_du_file_parameter
-                For col_de_cell_to_replace_j = 1 To 20
+                For col_de_cell_to_replace_j = 1 To nbre_de_colonnes_du_file_parameter
                     var_array_parameters_string(row_de_cell_to_replace_i, col_de_cell_to_replace_j) = ""
                 Next
             Next
         End If
 
         ' >>>>>>>>>>>>>>>>>>> Charge les données du fichier csv file parameters dans un array
-        Redim_et_remplit_un_tableau_string_a_partir_du_fichier_d_entree_csv_en_cours_avec_choix_delimiter(nbre_de_lignes_du_file_parameter, 20, adresse_complete_du_fichier_parameters_csv)
+        Redim_et_remplit_un_tableau_string_a_partir_du_fichier_d_entree_csv_en_cours_avec_choix_delimiter(nbre_de_lignes_du_file_parameter, nbre_de_colonnes_du_file_parameter, adresse_complete_du_fichier_parameters_csv)
 
         Affichage_verbose_log_fenetre_log_retour_ligne(True, True, True, "> Loaded parameters file : " & adresse_complete_du_fichier_parameters_csv)
 
         ' Remplit le tableau parameter : Recopie ligne par ligne
-        ReDim var_array_parameters_string(nbre_de_lignes_du_file_parameter, 20)
+        ReDim var_array_parameters_string(nbre_de_lignes_du_file_parameter, nbre_de_colonnes_du_file_parameter)
         For row_de_cell_to_replace_i = 1 To nbre_de_lignes_du_file_parameter
-            For col_de_cell_to_replace_j = 1 To 20
+            For col_de_cell_to_replace_j = 1 To nbre_de_colonnes_du_file_parameter
                 var_array_parameters_string(row_de_cell_to_replace_i, col_de_cell_to_replace_j) = array_du_fichier_txt_data_input(row_de_cell_to_replace_i, col_de_cell_to_replace_j)
             Next
         Next

@@ -13,20 +13,18 @@ Partial Public Class Form1
         Dim j As Integer
 
         ' ReDim without Preserve discards everything an earlier call stored, so each run rebuilds
-        ' the whole layout. A bound of 380 allows indexes 0..380. Row 0 is never written in this
-        ' method.
-        ReDim est_ligne_de_separation_a_afficher_avant(380)
-        ReDim est_titre_a_afficher(380)
-        ReDim affichage_decalage_vertical_supp_apres_la_ligne(380)
-        ReDim ui_cell(380, 20)
-        ' Only rows 1 to nbre_de_lignes_du_file_parameter are reset, and that count must not
-        ' exceed 380. Rows past it keep what ReDim gave them, which for the string array of titles
-        ' is Nothing rather than "". Column 0 of ui_cell is never touched.
+        ' the whole layout. Row 0 is never written in this method.
+        ReDim est_ligne_de_separation_a_afficher_avant(nbre_de_lignes_du_file_parameter)
+        ReDim est_titre_a_afficher(nbre_de_lignes_du_file_parameter)
+        ReDim affichage_decalage_vertical_supp_apres_la_ligne(nbre_de_lignes_du_file_parameter)
+        ReDim ui_cell(nbre_de_lignes_du_file_parameter, nbre_de_colonnes_du_file_parameter)
+        ' Rows 1 to nbre_de_lignes_du_file_parameter are reset; row 0 and column 0 of ui_cell are
+        ' never touched.
         For i = 1 To nbre_de_lignes_du_file_parameter
             est_ligne_de_separation_a_afficher_avant(i) = False
             est_titre_a_afficher(i) = ""
             affichage_decalage_vertical_supp_apres_la_ligne(i) = 0
-            For j = 1 To 20
+            For j = 1 To nbre_de_colonnes_du_file_parameter
                 ui_cell(i, j).label_bold = False
                 ui_cell(i, j).label_a_centrer = False
                 ui_cell(i, j).label_a_droite = False
@@ -180,7 +178,7 @@ Partial Public Class Form1
         ui_cell(332, 2).label_largeur = 90
         ui_cell(338, 2).label_largeur = 90
         ui_cell(339, 2).label_largeur = 90
-        ui_cell(nombre_de_lignes_max_des_fichiers_csv, 2).label_largeur = 90
+        ui_cell(340, 2).label_largeur = 90
         ui_cell(341, 2).label_largeur = 90
 
         ui_cell(33, 3).label_largeur = 60
@@ -210,7 +208,7 @@ Partial Public Class Form1
         ui_cell(332, 4).label_largeur = 110
         ui_cell(338, 4).label_largeur = 110
         ui_cell(339, 4).label_largeur = 110
-        ui_cell(nombre_de_lignes_max_des_fichiers_csv, 4).label_largeur = 110
+        ui_cell(340, 4).label_largeur = 110
         ui_cell(341, 4).label_largeur = 110
 
         ui_cell(39, 5).label_largeur = 50
@@ -518,9 +516,7 @@ Partial Public Class Form1
         ui_cell(332, 2).label_txt_a_afficher = "( t / t0 ) =      1 + "
 
         ui_cell(339, 2).label_txt_a_afficher = "( t / t0 ) =      1 + "
-        ' The row comes from nombre_de_lignes_max_des_fichiers_csv, so that constant's value
-        ' decides which day-curve row gets this label. The same holds for column 4.
-        ui_cell(nombre_de_lignes_max_des_fichiers_csv, 2).label_txt_a_afficher = "( t / t0 ) =      1 + "
+        ui_cell(340, 2).label_txt_a_afficher = "( t / t0 ) =      1 + "
         ui_cell(341, 2).label_txt_a_afficher = "( t / t0 ) =      1 + "
 
         ' Codes shown beside the four time-period checkboxes in column 2.
@@ -551,7 +547,7 @@ Partial Public Class Form1
         ui_cell(331, 4).label_txt_a_afficher = " x ( flow / capacity ) ^ "
         ui_cell(332, 4).label_txt_a_afficher = " x ( flow / capacity ) ^ "
         ui_cell(339, 4).label_txt_a_afficher = " x ( flow / capacity ) ^ "
-        ui_cell(nombre_de_lignes_max_des_fichiers_csv, 4).label_txt_a_afficher = " x ( flow / capacity ) ^ "
+        ui_cell(340, 4).label_txt_a_afficher = " x ( flow / capacity ) ^ "
         ui_cell(341, 4).label_txt_a_afficher = " x ( flow / capacity ) ^ "
 
         ui_cell(39, 5).label_txt_a_afficher = "All links"

@@ -430,12 +430,11 @@ Partial Public Class Form1
 
         Label_version.Text = version_du_programme_as_str
 
-        ' ReDim without Preserve discards any earlier contents. Valid indexes are 0..380 and
-        ' 0..20, so nbre_de_lignes_du_file_parameter must not exceed 380. Row 0 and column 0 are
-        ' never cleared by the loop below.
-        ReDim var_array_parameters_string(380, 20)
+        ' ReDim without Preserve discards any earlier contents. Row 0 and column 0 are never
+        ' cleared by the loop below.
+        ReDim var_array_parameters_string(nbre_de_lignes_du_file_parameter, nbre_de_colonnes_du_file_parameter)
         For row_i = 1 To nbre_de_lignes_du_file_parameter
-            For col_j = 1 To 20
+            For col_j = 1 To nbre_de_colonnes_du_file_parameter
                 ' String elements start as Nothing. Filling them with "" lets later string
                 ' handling of rows 1..nbre_de_lignes_du_file_parameter avoid Nothing.
                 var_array_parameters_string(row_i, col_j) = ""

@@ -127,7 +127,6 @@ Partial Public Class Form1
 
     Const taille_cercle_OD As Integer = 6   'A mon omble le parametre en pixel de la localisation des zones Origine-Destination
 
-    Const nombre_de_lignes_max_des_fichiers_csv As Integer = 340
 
     'Coeffficients des roads Geometry dans le viewer
     Const coeff_correcteur_longueur_link_a_vol_d_oiseau As Double = 1.15
