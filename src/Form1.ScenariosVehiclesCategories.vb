@@ -442,11 +442,11 @@ Partial Public Class Form1
                         If speed_in_kph_unit Then
                             ' km/h to m/s, e.g. 90 km/h gives 25 m/s. speed_in_kph_unit must be
                             ' set before this sub runs.
-                            categorie_troncons(row_category).vitesse_en_ms_a_vide = CDbl(pipa_dble * (1 / 3.6))  'Conversion automatique en m_s
+                            categorie_troncons(row_category).vitesse_en_ms_a_vide = pipa_dble * (1 / 3.6)  'Conversion automatique en m_s
                         Else
                             ' Miles per hour to m/s, e.g. 60 mph gives 60 × 1.609 / 3.6, about
                             ' 26.8 m/s.
-                            categorie_troncons(row_category).vitesse_en_ms_a_vide = CDbl(pipa_dble * (1.609 / 3.6))  'Conversion automatique en m_s
+                            categorie_troncons(row_category).vitesse_en_ms_a_vide = pipa_dble * (1.609 / 3.6)  'Conversion automatique en m_s
                         End If
 
                         multiple_col = 5

@@ -414,7 +414,7 @@ Partial Public Class Form1
             If Nodes(row_noeud_du_id_noeud(id)).noeud_existe = True Then
                 ' The label shows the node id, not its row, placed 10 right and 20 below the node.
                 ligne_as_string = "<text x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).x_pour_affichage + 10 & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id)).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte_numero_noeud & "px" & Chr(34) & ">"
-                ligne_as_string = ligne_as_string & CInt(id) & ""
+                ligne_as_string = ligne_as_string & id
                 ligne_as_string = ligne_as_string & "</text>"
                 sw.WriteLine(ligne_as_string)
             End If
@@ -432,7 +432,7 @@ Partial Public Class Form1
 
                     ligne_as_string = "<text x=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id_noeud)).x_pour_affichage + 50 & Chr(34) & " y=" & Chr(34) & Nodes(row_noeud_du_id_noeud(id_noeud)).y_pour_affichage + 20 & Chr(34) & " stroke=" & Chr(34) & "grey" & Chr(34) & " font-size=" & Chr(34) & taille_texte & "px" & Chr(34) & ">"
                     ' The zone number written is the zone row index.
-                    ligne_as_string = ligne_as_string & "Zone " & CInt(j) & ""
+                    ligne_as_string = ligne_as_string & "Zone " & j
                     ligne_as_string = ligne_as_string & "</text>"
                     sw.WriteLine(ligne_as_string)
                 End If
