@@ -198,49 +198,45 @@ Partial Public Class Form1
             multiple_col = 2
             If var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col) <> "" Then
 
+                multiple_col = 2
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col)
+                If cell_string = "" Then
+                    Proc_warning_non_critical_without_termination("No name in sub class vehicle")
+                    parameters_checked_and_ok_bool = False
+                End If
                 multiple_col = 3
-                If Cell_pas_vide(var_array_parameters_string(ligne_0_du_tab + 7 + ligne, 2)) Then
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col)
+                If Cell_est_integer_strictement_positif(cell_string) Then
 
-                    multiple_col = 2
-                    cell_string = var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col)
-                    If cell_string = "" Then
-                        Proc_warning_non_critical_without_termination("No name in sub class vehicle")
-                        parameters_checked_and_ok_bool = False
-                    End If
-                    multiple_col = 3
-                    cell_string = var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col)
-                    If Cell_est_integer_strictement_positif(cell_string) Then
+                Else
+                    Proc_warning_non_critical_without_termination("Invalid Class vehicle Id in Sub class vehicle")
+                    parameters_checked_and_ok_bool = False
+                End If
 
-                    Else
-                        Proc_warning_non_critical_without_termination("Invalid Class vehicle Id in Sub class vehicle")
-                        parameters_checked_and_ok_bool = False
-                    End If
-
-                    multiple_col = 5
-                    cell_string = var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col)
+                multiple_col = 5
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col)
 
 
-                    ' Accepts a non-zero decimal with point or comma, a positive integer, empty,
-                    ' or "0"; a negative integer is rejected.
-                    If Cell_est_decimal_non_nul_avec_point_ou_virgule(cell_string) Or Cell_est_integer_strictement_positif(cell_string) Or
-                cell_string = "" Or cell_string = "0" Then
-
-                    Else
-                        Proc_warning_non_critical_without_termination("Invalid coeff all vehicule in Sub Class Vehicle")
-                        parameters_checked_and_ok_bool = False
-                    End If
-
-                    multiple_col = 6
-                    cell_string = var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col)
-                    If Cell_est_decimal_non_nul_avec_point_ou_virgule(cell_string) Or Cell_est_integer_strictement_positif(cell_string) Or
+                ' Accepts a non-zero decimal with point or comma, a positive integer, empty,
+                ' or "0"; a negative integer is rejected.
+                If Cell_est_decimal_non_nul_avec_point_ou_virgule(cell_string) Or Cell_est_integer_strictement_positif(cell_string) Or
             cell_string = "" Or cell_string = "0" Then
 
-                    Else
-                        Proc_warning_non_critical_without_termination("Invalid coeff pce in Sub Class Vehicle")
-                        parameters_checked_and_ok_bool = False
-                    End If
-
+                Else
+                    Proc_warning_non_critical_without_termination("Invalid coeff all vehicule in Sub Class Vehicle")
+                    parameters_checked_and_ok_bool = False
                 End If
+
+                multiple_col = 6
+                cell_string = var_array_parameters_string(ligne_0_du_tab + 7 + ligne, multiple_col)
+                If Cell_est_decimal_non_nul_avec_point_ou_virgule(cell_string) Or Cell_est_integer_strictement_positif(cell_string) Or
+        cell_string = "" Or cell_string = "0" Then
+
+                Else
+                    Proc_warning_non_critical_without_termination("Invalid coeff pce in Sub Class Vehicle")
+                    parameters_checked_and_ok_bool = False
+                End If
+
             End If
         Next
 
