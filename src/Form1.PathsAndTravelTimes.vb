@@ -36,19 +36,13 @@ Partial Public Class Form1
 
                             'NB : condition : le trajet doit être entièrement VL
 
-                            For row_i_noeud = 1 To row_max_noeud
-                                noeud_row_xx_atteint(row_i_noeud) = False
-                            Next
-
-                            ' Reach flags are reset here and again for each destination, so every
-                            ' search starts from the origin alone and loop_i counts its own
-                            ' sweeps. Zone rows double as node rows here.
-                            noeud_row_xx_atteint(row_zone_depart) = True
-
                             For row_zone_arrivee = 1 To row_max_zone
 
                                 If (row_zone_depart <> row_zone_arrivee) And (zone_existe_row(row_zone_arrivee) = True) Then
 
+                                    ' Reach flags are reset for each destination, so every search
+                                    ' starts from the origin alone and loop_i counts its own sweeps.
+                                    ' Zone rows double as node rows here.
                                     For row_i_noeud = 1 To row_max_noeud
                                         noeud_row_xx_atteint(row_i_noeud) = False
                                     Next
