@@ -163,7 +163,7 @@ a_j:
                             End If
 
                         End If
-                        If (link_arrivant_a_ce_noeud_ajoute_bool = True) Or (loop_j = pipaf) Then GoTo a_bout_de_j
+                        If (link_arrivant_a_ce_noeud_ajoute_bool = True) Or (loop_j >= pipaf) Then GoTo a_bout_de_j
                         GoTo a_j
 a_bout_de_j:
                     End If
