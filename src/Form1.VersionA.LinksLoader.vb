@@ -490,7 +490,7 @@ Partial Public Class Form1
             For scenario_i = 1 To nbre_de_scenarios
                 For row_link_i = 1 To row_max_link
                     If row_arbo_i > 0 Then
-                        link_1_fixe(row_link_i).est_arbo = 0
+                        If row_arbo_i = 1 Then link_1_fixe(row_link_i).est_arbo = 0
                         If row_link_de_l_arbo(row_arbo_i) = row_link_i Then
                             link_1_fixe(row_link_i).est_arbo = 1
                         End If
