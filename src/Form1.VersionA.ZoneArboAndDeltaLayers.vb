@@ -104,8 +104,6 @@ Partial Public Class Form1
                         End If
                     Next
                     ligne_as_string = ligne_as_string & ";" & CInt(pipotage_double_1)
-                Next
-                For scenario_i = 1 To nbre_de_scenarios
                     pipotage_double_2 = 0
                     For row_zone_arrivee = 1 To row_max_zone
                         If zone_existe_row(row_zone_arrivee) Then
@@ -113,8 +111,6 @@ Partial Public Class Form1
                         End If
                     Next
                     ligne_as_string = ligne_as_string & ";" & CInt(pipotage_double_2)
-                Next
-                For scenario_i = 1 To nbre_de_scenarios
                     pipotage_double_4 = pipotage_double_1 + pipotage_double_2
                     ligne_as_string = ligne_as_string & ";" & CInt(pipotage_double_4)
                 Next
